@@ -107,6 +107,18 @@ Partial Public Class frmMT0103B
         End If
     End Sub
 
+    Private mstr前回Key As String = ""
+
+    ''' <summary>
+    ''' 店番・号機（伝票のキー）が前のレコードと変わったら True（最初のレコードは False）
+    ''' </summary>
+    Private Function fncCheckChange(ByVal strRowData() As String) As Boolean
+        Dim strKey As String = strRowData(1) & "," & strRowData(2)
+        Dim blnChange As Boolean = (mstr前回Key <> "" AndAlso mstr前回Key <> strKey)
+        mstr前回Key = strKey
+        Return blnChange
+    End Function
+
     ''' <summary>
     ''' Returns -2 when the record is rejected, otherwise the add function's result.
     ''' intHacyErrStatus marks records kept despite errors: 1 missing master, 2 missing store, 10

@@ -1,0 +1,7 @@
+create table if not exists HACYT (
+    DENP integer not null default 0,
+    KUBN integer not null default 0,
+    SIIRE integer not null default 0,
+    S_DATE integer not null default 0,
+    TENPO integer not null default 0
+);

@@ -1,0 +1,28 @@
+-- keep: the column order is the index of mbln有効
+create table if not exists REGMF (
+    KAISYA integer not null default 0,
+    TENPO integer not null default 0,
+    CD integer not null default 0,
+    NM varchar(200) not null default '',
+    OPEN_SW integer not null default 0,
+    PC_IP varchar(200) not null default '',
+    TANMATU varchar(200) not null default '',
+    UPDDATE integer not null default 0,
+    UPDTIME integer not null default 0,
+    RECVDATE integer not null default 0,
+    RECVTIME integer not null default 0,
+    RECV integer not null default 0,
+    RECV_CNT integer not null default 0,
+    EODDATE integer not null default 0,
+    EODTIME integer not null default 0,
+    EOD integer not null default 0,
+    EOD_CNT integer not null default 0,
+    SEND_SW integer not null default 0,
+    TNMTNO integer not null default 0,
+    SENDDATE integer not null default 0,
+    SENDTIME integer not null default 0,
+    SEND integer not null default 0,
+    SEND_CNT integer not null default 0,
+    PGMID varchar(200) not null default '',
+    primary key (KAISYA, TENPO, CD)
+);

@@ -1,0 +1,6 @@
+create table if not exists SYOHN_H (
+    HATDATE integer not null default 0,
+    KAISYA integer not null default 0,
+    TENPO integer not null default 0,
+    CD bigint not null default 0
+);

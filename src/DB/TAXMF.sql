@@ -1,0 +1,3 @@
+create table if not exists TAXMF (
+    ZDATE integer not null default 0
+);

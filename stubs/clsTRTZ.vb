@@ -1,0 +1,123 @@
+' スタブ：メーカーの clsTRTZ ライブラリの代わり（列は PostgreSQL の表）
+Namespace clsTRTZ
+
+    Public Class ClsTRTZ
+        Public mcnnMate As System.Data.OracleClient.OracleConnection
+        Public mintKaisya As Integer
+        Public mintMB_udt_Max As Integer
+        Public mintM_Raed_Max As Integer
+        Public mintM_udt_Max As Integer
+        Public mintTNMTNO As Integer
+        Public mintT_udt_Max As Integer
+        Public mlngTANTO As Long
+        Public mobjcommDB As clsCommDB.mclsCommDB
+        Public mstrPGMID As String = ""
+        Public mudtKey As Data_Key
+        Public mudtM As Data_M() = New Data_M(0) {}
+        Public mudtMB As Data_M() = New Data_M(0) {}
+        Public mudtT As Data_T() = New Data_T(0) {}
+        Public Structure Data_Key
+            Public intDDATE As Integer
+            Public intDENP As Integer
+            Public intKUBN As Integer
+            Public intREGNO As Integer
+            Public lngKYAKU As Long
+            Public intS_DATE As Integer
+            Public intTENPO As Integer
+            Public lngCCD As Long
+        End Structure
+        Public Structure Data_M
+            Public intchkDelete As Integer
+            Public decDKEI As Decimal
+            Public decDKEIS As Decimal
+            Public decDKIN As Decimal
+            Public decDKINS As Decimal
+            Public decKOSU As Decimal
+            Public decMIXANBN As Decimal
+            Public decNEBK As Decimal
+            Public decNEBKS As Decimal
+            Public decSKEIANBN As Decimal
+            Public decTAXANBN As Decimal
+            Public decUKEI As Decimal
+            Public decUKEIS As Decimal
+            Public decUKIN As Decimal
+            Public decUKINS As Decimal
+            Public decURKEN As Decimal
+            Public decURKES As Decimal
+            Public decURKIN As Decimal
+            Public decURKINS As Decimal
+            Public decZDKEI_Old As Decimal
+            Public decZKOSU_Old As Decimal
+            Public decZUKEI_Old As Decimal
+            Public intBGYO As Integer
+            Public intBUMON As Integer
+            Public intCOLONO As Integer
+            Public intGENKA As Integer
+            Public intGYO As Integer
+            Public intHINKUBN1 As Integer
+            Public intHINKUBN2 As Integer
+            Public intITAK As Integer
+            Public intJAN_Flag As Integer
+            Public intKIKAKCD1 As Integer
+            Public intKIKAKCD2 As Integer
+            Public intKIKAKCD3 As Integer
+            Public intKIKAKCD4 As Integer
+            Public intKIKAKCD5 As Integer
+            Public intKIKAKCD6 As Integer
+            Public intKISETU As Integer
+            Public intKYKSO As Integer
+            Public intKYKSO1 As Integer
+            Public intKYKSU As Integer
+            Public intLine As Integer
+            Public intMAKER As Integer
+            Public intMIX As Integer
+            Public intMKUBN As Integer
+            Public intNKUBN As Integer
+            Public intPACKFLAG As Integer
+            Public intPRES As Integer
+            Public intSIIRE As Integer
+            Public intSIRTAX As Integer
+            Public intSIZENO As Integer
+            Public intTAXKUBN As Integer
+            Public intTOKUBAI As Integer
+            Public intUTIME As Integer
+            Public intZKOSIN As Integer
+            Public lngJAN As Long
+            Public lngJan_Old As Long
+            Public lngTANTO As Long
+            Public strCOLONAME As String
+            Public strHINBAN As String
+            Public strNAME As String
+            Public strSIZENAME As String
+        End Structure
+        Public Structure Data_T
+            Public DecDATA1 As Decimal
+            Public DecDATA10 As Decimal
+            Public DecDATA11 As Decimal
+            Public DecDATA12 As Decimal
+            Public DecDATA13 As Decimal
+            Public DecDATA2 As Decimal
+            Public DecDATA3 As Decimal
+            Public DecDATA4 As Decimal
+            Public DecDATA5 As Decimal
+            Public DecDATA6 As Decimal
+            Public DecDATA7 As Decimal
+            Public DecDATA8 As Decimal
+            Public DecDATA9 As Decimal
+            Public intDKUBN As Integer
+            Public intGYO As Integer
+            Public intKYKSO As Integer
+            Public intUTIME As Integer
+            Public lngTANTO As Long
+            Public strMEMO1 As String
+            Public strMEMO2 As String
+        End Structure
+        Public Function FncTRTZ_Check(ByVal blnLock As Boolean) As Integer
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function FncTRTZ_Insert_Syori(ByVal blnFirst As Boolean) As Boolean
+            Throw New NotImplementedException()
+        End Function
+    End Class
+End Namespace
