@@ -1,4 +1,4 @@
-' スタブ：メーカーの clsBUMON ライブラリの代わり（列は PostgreSQL の表）
+' スタブ：メーカーの clsBUMON ライブラリ（部門マスター BUMON）の代わり
 Namespace clsBUMON
 
     Public Class mclsBUMON
@@ -23,11 +23,15 @@ Namespace clsBUMON
             Public mstrNM As String
         End Structure
         Public Function fncBumon_Check() As Boolean
-            Throw New NotImplementedException()
+            ' mintKaisya・mintCd の部門があれば名称を mstrBumon_Name へ
+            Dim dtb As DataTable = StubDB.Fill(mcnnMate, "select NM from BUMON where KAISYA = :KAISYA and CD = :CD", _
+                New Dictionary(Of String, Object) From {{"KAISYA", mintKaisya}, {"CD", mintCd}})
+            mstrBumon_Name = If(dtb.Rows.Count = 0, "", dtb.Rows(0)("NM").ToString())
+            Return dtb.Rows.Count > 0
         End Function
 
         Public Function fnc部門_get() As Boolean
-            Throw New NotImplementedException()
+            Return StubDB.GetRow(mcnnMate, "select * from BUMON where KAISYA = :KAISYA and CD = :CD", mudtBUMON(0))
         End Function
     End Class
 End Namespace

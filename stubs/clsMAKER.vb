@@ -1,4 +1,4 @@
-' スタブ：メーカーの clsMAKER ライブラリの代わり（列は PostgreSQL の表）
+' スタブ：メーカーの clsMAKER ライブラリ（メーカーマスター MAKER）の代わり
 Namespace clsMAKER
 
     Public Class mclsMAKER
@@ -7,10 +7,12 @@ Namespace clsMAKER
         Public mintKaisya As Integer
         Public mobjcommDB As clsCommDB.mclsCommDB
         Public mstrMaker_Name As String = ""
-        Public Structure Data
-        End Structure
         Public Function fncMaker_Check() As Boolean
-            Throw New NotImplementedException()
+            ' mintKaisya・mintCd のメーカーがあれば名称を mstrMaker_Name へ
+            Dim dtb As DataTable = StubDB.Fill(mcnnMate, "select NM from MAKER where KAISYA = :KAISYA and CD = :CD", _
+                New Dictionary(Of String, Object) From {{"KAISYA", mintKaisya}, {"CD", mintCd}})
+            mstrMaker_Name = If(dtb.Rows.Count = 0, "", dtb.Rows(0)("NM").ToString())
+            Return dtb.Rows.Count > 0
         End Function
     End Class
 End Namespace

@@ -1,4 +1,4 @@
-' スタブ：メーカーの clsSETMF ライブラリの代わり（列は PostgreSQL の表）
+' スタブ：メーカーの clsSETMF ライブラリ（セットマスター SETMF：セット商品の構成）の代わり
 Namespace clsSETMF
 
     Public Class mclsSETMF
@@ -18,7 +18,14 @@ Namespace clsSETMF
             Public mlngJAN As Long
         End Structure
         Public Function fncGetAll() As Integer
-            Throw New NotImplementedException()
+            ' 会社・店舗・セットの JAN（mlngCd）の構成を行順に mudtSETMF(1～) へ。件数を返す
+            Dim dtb As DataTable = StubDB.Fill(mcnnMate, "select * from SETMF where KAISYA = :KAISYA and TENPO = :TENPO and CD = :CD order by GYO", _
+                New Dictionary(Of String, Object) From {{"KAISYA", mintKaisya}, {"TENPO", mintTenpo}, {"CD", mlngCd}})
+            mudtSETMF = New Data(dtb.Rows.Count) {}
+            For i As Integer = 1 To dtb.Rows.Count
+                StubDB.CopyRow(dtb.Rows(i - 1), mudtSETMF(i))
+            Next
+            Return dtb.Rows.Count
         End Function
     End Class
 End Namespace

@@ -1,4 +1,4 @@
-' スタブ：メーカーの clsSIIRE ライブラリの代わり（列は PostgreSQL の表）
+' スタブ：メーカーの clsSIIRE ライブラリ（仕入先マスター SIIRE）の代わり
 Namespace clsSIIRE
 
     Public Class mclsSIIRE
@@ -23,7 +23,7 @@ Namespace clsSIIRE
             Public mintNCYCLE7 As Integer
         End Structure
         Public Function fnc仕入先_get() As Boolean
-            Throw New NotImplementedException()
+            Return StubDB.GetRow(mcnnMate, "select * from SIIRE where KAISYA = :KAISYA and CD = :CD", mudtSIIRE(0))
         End Function
     End Class
 End Namespace

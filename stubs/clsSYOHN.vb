@@ -1,4 +1,4 @@
-' スタブ：メーカーの clsSYOHN ライブラリの代わり（列は PostgreSQL の表）
+' スタブ：メーカーの clsSYOHN ライブラリ（商品マスター SYOHN）の代わり
 Namespace clsSYOHN
 
     Public Class mclsSYOHN
@@ -64,11 +64,15 @@ Namespace clsSYOHN
         End Function
 
         Public Function fncSyohn_Check() As Boolean
-            Throw New NotImplementedException()
+            ' mintKaisya・mintTenpo・mlngCd の商品があれば名称を mstrSyohn_Name へ
+            Dim dtb As DataTable = StubDB.Fill(mcnnMate, "select NM from SYOHN where KAISYA = :KAISYA and TENPO = :TENPO and CD = :CD", _
+                New Dictionary(Of String, Object) From {{"KAISYA", mintKaisya}, {"TENPO", mintTenpo}, {"CD", mlngCd}})
+            mstrSyohn_Name = If(dtb.Rows.Count = 0, "", dtb.Rows(0)("NM").ToString())
+            Return dtb.Rows.Count > 0
         End Function
 
         Public Function fnc商品_get() As Boolean
-            Throw New NotImplementedException()
+            Return StubDB.GetRow(mcnnMate, "select * from SYOHN where KAISYA = :KAISYA and TENPO = :TENPO and CD = :CD", mudtSYOHN(0))
         End Function
 
         Public Function fnc商品_削除() As Boolean
@@ -84,7 +88,7 @@ Namespace clsSYOHN
         End Function
 
         Public Sub sub商品_Clear_All()
-            Throw New NotImplementedException()
+            mudtSYOHN = New Data(0) {}
         End Sub
     End Class
 End Namespace

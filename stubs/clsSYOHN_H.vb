@@ -1,4 +1,4 @@
-' スタブ：メーカーの clsSYOHN_H ライブラリの代わり（列は PostgreSQL の表）
+' スタブ：メーカーの clsSYOHN_H ライブラリ（発注商品マスター SYOHN_H）の代わり
 Namespace clsSYOHN_H
 
     Public Class mclsSYOHN_H
@@ -12,7 +12,7 @@ Namespace clsSYOHN_H
             Public mlngCD As Long
         End Structure
         Public Function fnc発注商品_get() As Boolean
-            Throw New NotImplementedException()
+            Return StubDB.GetRow(mcnnMate, "select * from SYOHN_H where KAISYA = :KAISYA and TENPO = :TENPO and CD = :CD", mudtSYOHN_H(0))
         End Function
     End Class
 End Namespace

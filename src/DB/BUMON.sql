@@ -1,3 +1,4 @@
+-- keep
 create table if not exists BUMON (
     GENKARITU numeric(15,3) not null default 0,
     CD integer not null default 0,
@@ -10,5 +11,6 @@ create table if not exists BUMON (
     TAXNO integer not null default 0,
     URITAX integer not null default 0,
     KANA varchar(200) not null default '',
-    NM varchar(200) not null default ''
+    NM varchar(200) not null default '',
+    primary key (KAISYA, CD)
 );

@@ -1,3 +1,4 @@
+-- keep
 create table if not exists SIIRE (
     CD integer not null default 0,
     HAHOU integer not null default 0,
@@ -13,5 +14,6 @@ create table if not exists SIIRE (
     NCYCLE4 integer not null default 0,
     NCYCLE5 integer not null default 0,
     NCYCLE6 integer not null default 0,
-    NCYCLE7 integer not null default 0
+    NCYCLE7 integer not null default 0,
+    primary key (KAISYA, CD)
 );

@@ -1,3 +1,4 @@
+-- keep
 create table if not exists SYOHN (
     DELDATE integer not null default 0,
     KINKYU integer not null default 0,
@@ -40,5 +41,6 @@ create table if not exists SYOHN (
     COLOR varchar(200) not null default '',
     HINBAN varchar(200) not null default '',
     NM varchar(200) not null default '',
-    SSIZE varchar(200) not null default ''
+    SSIZE varchar(200) not null default '',
+    primary key (KAISYA, TENPO, CD)
 );

@@ -19,7 +19,7 @@ fi
 psqlq() { asdb psql -p "$port" -v ON_ERROR_STOP=1 -qtA "$@"; }
 [ "$(psqlq -c "select 1 from pg_roles where rolname='$user'")" = 1 ] || psqlq -c "create role $user login password '$pass'"
 [ "$(psqlq -c "select 1 from pg_database where datname='$db'")" = 1 ] || psqlq -c "create database $db owner $user"
-export PGPASSWORD=$pass
+export PGPASSWORD=$pass PGOPTIONS="-c client_min_messages=warning"
 for f in "$here/oracle_compat.sql" "$root"/src/DB/*.sql; do
     psql -h 127.0.0.1 -p "$port" -U "$user" -d "$db" -v ON_ERROR_STOP=1 -q -f "$f" >/dev/null
 done
