@@ -594,7 +594,7 @@ Partial Public Class frmMT0103B
             Using sr As New System.IO.StreamReader( _
                                             System.IO.File.Open(strSocFile, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.None) _
                                            , System.Text.Encoding.Default)
-                Using sw As New System.IO.StreamWriter(strAppendFileName, True, System.Text.Encoding.Default)
+                Using sw As New System.IO.StreamWriter(strAppendFileName, True, System.Text.Encoding.Default) With {.NewLine = vbCrLf}
                     While sr.EndOfStream = False
                         str1Line = sr.ReadLine()
                         If str1Line.Length > 0 Then
