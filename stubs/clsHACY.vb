@@ -50,8 +50,26 @@ Namespace clsHACY
             Public strHINBAN As String
             Public strSIZENAME As String
         End Structure
+        ' 会社 mintKaisya・mudtKey の店舗・区分・仕入先で、この JAN の仕入が済んでいない（SIKOSU < KOSU）発注明細 HACYM を探す。
+        ' 一番古い発注伝票のキーを mudtKey へ、その伝票のこの JAN の明細を行順に mudtM(1～) へ、件数を mintM_Raed_Max へ
         Public Function FncFindJAN(ByVal lngJAN As Long) As Boolean
-            Throw New NotImplementedException()
+            Dim dic As Dictionary(Of String, Object) = StubDB.ValuesOf(mudtKey)
+            dic("KAISYA") = mintKaisya
+            dic("JAN") = lngJAN
+            Dim dtb As DataTable = StubDB.Fill(mcnnMate, "select * from HACYM where KAISYA = :KAISYA and TENPO = :TENPO and KUBN = :KUBN and SIIRE = :SIIRE and JAN = :JAN and SIKOSU < KOSU order by S_DATE, DENP, GYO", dic)
+            mintM_Raed_Max = 0
+            mudtKey.intS_DATE = 0
+            mudtKey.intDENP = 0
+            mudtM = New Data_M(0) {}
+            If dtb.Rows.Count = 0 Then Return False
+            StubDB.CopyRow(dtb.Rows(0), mudtKey)
+            Dim rows() As DataRow = dtb.Select("S_DATE = " & mudtKey.intS_DATE & " and DENP = " & mudtKey.intDENP, "GYO")
+            mudtM = New Data_M(rows.Length) {}
+            For i As Integer = 1 To rows.Length
+                StubDB.CopyRow(rows(i - 1), mudtM(i))
+            Next
+            mintM_Raed_Max = rows.Length
+            Return True
         End Function
     End Class
 End Namespace

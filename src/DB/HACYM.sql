@@ -1,4 +1,10 @@
 create table if not exists HACYM (
+    KAISYA integer not null default 0,
+    S_DATE integer not null default 0,
+    TENPO integer not null default 0,
+    KUBN integer not null default 0,
+    SIIRE integer not null default 0,
+    DENP integer not null default 0,
     DKIN numeric(15,3) not null default 0,
     DKINS numeric(15,3) not null default 0,
     KOSU numeric(15,3) not null default 0,

@@ -1,4 +1,5 @@
 create table if not exists SITZT (
+    KAISYA integer not null default 0,
     CYOUAI integer not null default 0,
     DDATE integer not null default 0,
     DENP integer not null default 0,
@@ -30,5 +31,9 @@ create table if not exists SITZT (
     TANTO bigint not null default 0,
     TEGATA bigint not null default 0,
     ZAN bigint not null default 0,
-    MEMO varchar(200) not null default ''
+    MEMO varchar(200) not null default '',
+    TNMTNO integer not null default 0,
+    PGMID varchar(200) not null default '',
+    DELDATE integer not null default 0,
+    primary key (KAISYA, S_DATE, TENPO, KUBN, SIIRE, DENP)
 );
