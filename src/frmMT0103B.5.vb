@@ -61,11 +61,11 @@ Partial Public Class frmMT0103B
             subCheckInsert()
         End If
 
-		If 0 < mint仕入Count AndAlso (strKbn = "21" Or strKbn = "22" Or strKbn = "23") Then
-			' The slip number is compared with the last purchase row stored. A change writes the
-			' pending slip before the current row is added, and the count resets even if the
-			' insert fails.
-			If CInt(strRowData(3)) <> mint前回仕入伝票 Then
+		If 0 < mint仕入Count AndAlso (strKbn = "21" Or strKbn = "22" Or strKbn = "23" Or strKbn = "50" Or strKbn = "53") Then
+			' The slip number is compared with the last purchase row stored. A change, or a return
+			' row (returns add to the same totals, gobjSITZ.mudtT), writes the pending slip before
+			' the current row is added, and the count resets even if the insert fails.
+			If CInt(strRowData(3)) <> mint前回仕入伝票 Or strKbn = "50" Or strKbn = "53" Then
 				If gintIniMATE = 1 Then
 					blnRet = fnc仕入_1伝票_Insert()
 				Else
@@ -76,9 +76,9 @@ Partial Public Class frmMT0103B
 			End If
 		End If
 
-		If 0 < mint返品Count AndAlso (strKbn = "50" Or strKbn = "53") Then
-			' Same rule for returns: a new slip number flushes the pending return slip.
-			If CInt(strRowData(3)) <> mint前回返品伝票 Then
+		If 0 < mint返品Count AndAlso (strKbn = "50" Or strKbn = "53" Or strKbn = "21" Or strKbn = "22" Or strKbn = "23") Then
+			' Same rule for returns: a new slip number or a purchase row flushes the pending return slip.
+			If CInt(strRowData(3)) <> mint前回返品伝票 Or Not (strKbn = "50" Or strKbn = "53") Then
 				If gintIniMATE = 1 Then
 					blnRet = fnc返品_1伝票_Insert()
 				Else

@@ -145,8 +145,8 @@ Public Class PurchaseTests
             Dim m As DataRow = Lines(1, 301).Rows(0)
             Assert.Equal({555, 1, 20240105, 6, CInt(Today.ToString("yyyyMMdd")), 540D, 20240110}, _
                          {m("HDENP"), m("HGYO"), m("HSDATE"), m("HSIKOSU"), m("HSIENDDATE"), m("DKEI"), m("NDATE")})
-            Assert.Equal(10D, Db.Scalar("select SIKOSU from HACYM where DENP = 555"))
-            Assert.Equal(54D, Slips().Rows(0)("TAXKIN"))
+            Assert.Equal(10D, CDec(Db.Scalar("select SIKOSU from HACYM where DENP = 555")))
+            Assert.Equal(54D, CDec(Slips().Rows(0)("TAXKIN")))
             ' 返品（Mate2）は商品マスターの原価 GENKA
             Assert.Equal({2, 100D, 165D}, {Slips().Rows(1)("KUBN"), Lines(2, 302).Rows(0)("DKEI"), Lines(2, 302).Rows(0)("UKEIS")})
         End Using
