@@ -179,7 +179,7 @@ Module mod売上Pos
                             '売上合計データ基本のみ受け入れ
                             If Trim(strFieldData(12)) = "0" Then
 
-                                Dim intKubn As Integer = gobjURTZ.mudtKey.intKUBN
+                                Dim intKubn As Integer = gobjTRTZ.mudtKey.intKUBN
                                 Dim intRec As Integer = mlstT_TR.Count - 1
 
                                 ' Layaway accepts a narrower cancel range than sales. It drops 28
@@ -240,8 +240,8 @@ Module mod売上Pos
                             '売上合計データ基本のみ受け入れ
                             If Trim(strFieldData(12)) = "0" Then
 
-                                ' Advance payments take their type from the TRTZ key, not the URTZ
-                                ' key used for sales and layaway.
+                                ' Layaway and advance payments take their type from the TRTZ key,
+                                ' not the URTZ key used for sales.
                                 Dim intKubn As Integer = gobjTRTZ.mudtKey.intKUBN
                                 Dim intRec As Integer = mlstT_MA.Count - 1
 
@@ -264,7 +264,7 @@ Module mod売上Pos
 
                                 If intKubn = 29 Then
                                     '29:天気
-                                    intCheck = fncWeather(strFileName, mlstT_TR(0).intDKUBN)
+                                    intCheck = fncWeather(strFileName, mlstT_MA(0).intDKUBN)
                                     mlstM_MA.Clear()
                                     mlstBara_MA.Clear()
                                     mlstT_MA.Clear()

@@ -1,4 +1,4 @@
-' スタブ：メーカーの clsTRTZ ライブラリの代わり（列は PostgreSQL の表）
+' スタブ：メーカーの clsTRTZ ライブラリ（取置・前受の伝票：見出し TRTZT、明細 TRTZM）の代わり
 Namespace clsTRTZ
 
     Public Class ClsTRTZ
@@ -112,12 +112,46 @@ Namespace clsTRTZ
             Public strMEMO1 As String
             Public strMEMO2 As String
         End Structure
-        Public Function FncTRTZ_Check(ByVal blnLock As Boolean) As Integer
-            Throw New NotImplementedException()
+        ' 伝票のキー：会社と mudtKey（売上日・店舗・レジ・区分・得意先・顧客・伝票日付・伝票番号）
+        Private Function KeyValues() As Dictionary(Of String, Object)
+            Dim dic As Dictionary(Of String, Object) = StubDB.ValuesOf(mudtKey)
+            dic("KAISYA") = mintKaisya
+            Return dic
         End Function
 
+        ' 同じ伝票（会社・売上日・店舗・レジ・区分・伝票日付・伝票番号）が TRTZT にあれば 1、無ければ 0
+        Public Function FncTRTZ_Check(ByVal blnLock As Boolean) As Integer
+            Return If(StubDB.Exists(mcnnMate, "select 1 from TRTZT where KAISYA = :KAISYA and S_DATE = :S_DATE and TENPO = :TENPO" & _
+                " and REGNO = :REGNO and KUBN = :KUBN and DDATE = :DDATE and DENP = :DENP" & If(blnLock, " for update", ""), KeyValues()), 1, 0)
+        End Function
+
+        ' 合計 mudtT(1～mintT_udt_Max) を TRTZT へ、明細 mudtM(1～) とバラ mudtMB(1～) を TRTZM へ、
+        ' どれもキーと登録日・端末・PGMID を付けて一度に書く。blnFirst（集計の起動）はこのスタブに集計表が無いので使わない
         Public Function FncTRTZ_Insert_Syori(ByVal blnFirst As Boolean) As Boolean
-            Throw New NotImplementedException()
+            Dim dic As Dictionary(Of String, Object) = KeyValues()
+            dic("SETDATE") = CInt(Now.ToString("yyyyMMdd"))
+            dic("KOSDATE") = dic("SETDATE")
+            dic("KOSTIME") = CInt(Now.ToString("HHmmss"))
+            dic("TNMTNO") = mintTNMTNO
+            dic("PGMID") = mstrPGMID
+            Try
+                StubDB.Execute(mcnnMate, "begin")
+                For i As Integer = 1 To mintT_udt_Max
+                    StubDB.Insert(mcnnMate, "TRTZT", mudtT(i), dic)
+                Next
+                For i As Integer = 1 To mintM_udt_Max
+                    StubDB.Insert(mcnnMate, "TRTZM", mudtM(i), dic)
+                Next
+                For i As Integer = 1 To mintMB_udt_Max
+                    StubDB.Insert(mcnnMate, "TRTZM", mudtMB(i), dic)
+                Next
+                StubDB.Execute(mcnnMate, "commit")
+                Return True
+            Catch ex As Exception
+                StubDB.Execute(mcnnMate, "rollback")
+                mobjcommDB.psbログ出力ERR("FncTRTZ_Insert_Syori", "", ex)
+                Return False
+            End Try
         End Function
     End Class
 End Namespace

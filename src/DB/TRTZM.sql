@@ -1,5 +1,14 @@
+-- keep
 create table if not exists TRTZM (
-    INTCHKDELETE integer not null default 0,
+    KAISYA integer not null default 0,
+    S_DATE integer not null default 0,
+    TENPO integer not null default 0,
+    REGNO integer not null default 0,
+    KUBN integer not null default 0,
+    KYAKU bigint not null default 0,
+    CCD bigint not null default 0,
+    DDATE integer not null default 0,
+    DENP integer not null default 0,
     DKEI numeric(15,3) not null default 0,
     DKEIS numeric(15,3) not null default 0,
     DKIN numeric(15,3) not null default 0,
@@ -57,8 +66,15 @@ create table if not exists TRTZM (
     JAN bigint not null default 0,
     JAN_OLD bigint not null default 0,
     TANTO bigint not null default 0,
-    COLONAME varchar(200) not null default '',
-    HINBAN varchar(200) not null default '',
-    NAME varchar(200) not null default '',
-    SIZENAME varchar(200) not null default ''
+    COLONAME varchar(200) default '',
+    HINBAN varchar(200) default '',
+    NAME varchar(200) default '',
+    SIZENAME varchar(200) default '',
+    SETDATE integer not null default 0,
+    HENDATE integer not null default 0,
+    DELDATE integer not null default 0,
+    KOSDATE integer not null default 0,
+    KOSTIME integer not null default 0,
+    TNMTNO integer not null default 0,
+    PGMID varchar(200) not null default ''
 );
