@@ -583,7 +583,7 @@ Partial Public Class frmMT0103B
         Dim strF As String = gstrAPL_PATH & "\Handy\HtBaihen.dat"
 
         str1row = fncMake1Line(strRowData)
-        My.Computer.FileSystem.WriteAllText(strF, str1row & vbCrLf, True, System.Text.Encoding.Default)
+        My.Computer.FileSystem.WriteAllText(strF, str1row, True, System.Text.Encoding.Default)
 
     End Function
 
@@ -594,7 +594,7 @@ Partial Public Class frmMT0103B
             Using sr As New System.IO.StreamReader( _
                                             System.IO.File.Open(strSocFile, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.None) _
                                            , System.Text.Encoding.Default)
-                Using sw As New System.IO.StreamWriter(strAppendFileName, True, System.Text.Encoding.Default) With {.NewLine = vbCrLf}
+                Using sw As New System.IO.StreamWriter(strAppendFileName, True, If(System.Text.Encoding.Default.GetPreamble().Length = 0, System.Text.Encoding.Default, New System.Text.UTF8Encoding(False))) With {.NewLine = vbCrLf}
                     While sr.EndOfStream = False
                         str1Line = sr.ReadLine()
                         If str1Line.Length > 0 Then

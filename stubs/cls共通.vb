@@ -7,12 +7,14 @@ Namespace cls共通
         Public mintInKeta As Integer
         Public mintInType As Integer
         Public mintTAX As Integer
+        ' 税抜額 mdecTAXOutData から税込額 mdecTAXInData を（税率 mintTAX ％、端数 mintInType、桁 mintInKeta）
         Public Sub subTAXIN()
-            Throw New NotImplementedException()
+            mdecTAXInData = mcls4Out5in.fncRound(mdecTAXOutData * (100 + mintTAX) / 100, mintInKeta, mintInType)
         End Sub
 
+        ' 税込額 mdecTAXInData から税抜額 mdecTAXOutData を
         Public Sub subTAXOut()
-            Throw New NotImplementedException()
+            mdecTAXOutData = mcls4Out5in.fncRound(mdecTAXInData * 100 / (100 + mintTAX), mintInKeta, mintInType)
         End Sub
     End Class
     Public Class mcls4Out5in
@@ -20,9 +22,22 @@ Namespace cls共通
         Public mdecOutData As Decimal
         Public mintInKETA As Integer
         Public mintInType As Integer
+        ' mdecInData を小数 mintInKETA 桁に丸めて mdecOutData へ（mintInType 0:四捨五入 1:切捨 2:切上）
         Public Sub sub4Out5In()
-            Throw New NotImplementedException()
+            mdecOutData = fncRound(mdecInData, mintInKETA, mintInType)
         End Sub
+
+        Friend Shared Function fncRound(ByVal decValue As Decimal, ByVal intKeta As Integer, ByVal intType As Integer) As Decimal
+            Dim decScale As Decimal = CDec(Math.Pow(10, intKeta))
+            Select Case intType
+                Case 1
+                    Return Decimal.Truncate(decValue * decScale) / decScale
+                Case 2
+                    Return Math.Sign(decValue) * Decimal.Ceiling(Math.Abs(decValue) * decScale) / decScale
+                Case Else
+                    Return Math.Round(decValue, intKeta, MidpointRounding.AwayFromZero)
+            End Select
+        End Function
     End Class
     Public Class mClsＪＡＮ管理
         Public mlngInJAN As Long

@@ -1,4 +1,9 @@
 create table if not exists TNATZM (
+    KAISYA integer not null default 0,
+    TENPO integer not null default 0,
+    HTNO integer not null default 0,
+    DENP integer not null default 0,
+    KUBN integer not null default 0,
     DKEI numeric(15,3) not null default 0,
     DKEIS numeric(15,3) not null default 0,
     DKIN numeric(15,3) not null default 0,
@@ -41,8 +46,8 @@ create table if not exists TNATZM (
     TNAERR integer not null default 0,
     JAN bigint not null default 0,
     TANTO bigint not null default 0,
-    COLONAME varchar(200) not null default '',
-    HINBAN varchar(200) not null default '',
-    NAME varchar(200) not null default '',
-    SIZENAME varchar(200) not null default ''
+    COLONAME varchar(200) default '',
+    HINBAN varchar(200) default '',
+    NAME varchar(200) default '',
+    SIZENAME varchar(200) default ''
 );
