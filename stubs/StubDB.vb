@@ -108,7 +108,7 @@ Friend Module StubDB
         End If
         Dim lstCol As New List(Of String)
         For Each strCol As String In ColumnsOf(cnn, strTable)
-            If dic.ContainsKey(strCol) Then lstCol.Add(strCol)
+            If dic.ContainsKey(strCol) AndAlso dic(strCol) IsNot Nothing Then lstCol.Add(strCol)
         Next
         Dim strSQL As String = "insert into " & strTable & " (" & String.Join(", ", lstCol) & ") values (:" & String.Join(", :", lstCol) & ")"
         Return Execute(cnn, strSQL, dic)

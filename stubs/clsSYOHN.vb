@@ -1,8 +1,15 @@
-' スタブ：メーカーの clsSYOHN ライブラリ（商品マスター SYOHN）の代わり
+' スタブ：メーカーの clsSYOHN ライブラリ（商品マスター SYOHN、レジへの送信待ち SSYOHN）の代わり
 Namespace clsSYOHN
 
     Public Class mclsSYOHN
-        Public mbln有効() As Boolean
+        ' mbln有効 の添字は商品の項目の並び（33・34 が売価）
+        Private Shared ReadOnly mstrItems() As String = { _
+            "KAISYA", "TENPO", "CD", "SCD", "NM", "KANA", "HINBAN", "BUMON", "MAKER", "SIIRE", "COLONO", "SIZENO", "COLOR", _
+            "SSIZE", "KISETU", "HINKUBN1", "HINKUBN2", "KIKAKCD1", "KIKAKCD2", "KIKAKCD3", "KIKAKCD4", "KIKAKCD5", "KIKAKCD6", _
+            "SETKUB", "MIX", "ITAK", "PRES", "GENKA", "URITAX", "SIRTAX", "PBAISU", "DKIN", "DKINS", "UKIN", "UKINS", _
+            "SSDATE", "ESDATE", "KINKYU", "DELDATE", "TANTO", "TNMTNO", "PGMID"}
+
+        Public mbln有効(mstrItems.Length - 1) As Boolean
         Public mcnnMate As System.Data.OracleClient.OracleConnection
         Public mintKaisya As Integer
         Public mintSyohnPR_Mode As Integer
@@ -59,8 +66,20 @@ Namespace clsSYOHN
             Public mstrNM As String
             Public mstrSSIZE As String
         End Structure
+        ' mintKaisya・mintTenpo・mlngCd の商品をレジへの送信待ち（SSYOHN）に積む（同じ商品の待ちは積み直す）。
+        ' 呼ばれるのは intMode 1（登録・変更）だけ
         Public Function Fnc送信商品ファイル処理(ByVal intMode As Integer) As Boolean
-            Throw New NotImplementedException()
+            Dim dic As New Dictionary(Of String, Object) From {{"KAISYA", mintKaisya}, {"TENPO", mintTenpo}, {"CD", mlngCd}}
+            Try
+                StubDB.Execute(mcnnMate, "delete from SSYOHN where KAISYA = :KAISYA and TENPO = :TENPO and CD = :CD", dic)
+                Return StubDB.Execute(mcnnMate, "insert into SSYOHN (KAISYA, TENPO, CD, SCD, BUMON, MAKER, KISETU, URITAX, DKIN, DKINS, UKIN, UKINS," & _
+                    " ITAK, SSDATE, MIX, PBAISU, NM, KANA, HINBAN, COLOR, SSIZE, PGMID) select KAISYA, TENPO, CD, SCD, BUMON, MAKER, KISETU, URITAX," & _
+                    " DKIN, DKINS, UKIN, UKINS, ITAK, SSDATE, MIX, PBAISU, NM, KANA, HINBAN, COLOR, SSIZE, PGMID from SYOHN" & _
+                    " where KAISYA = :KAISYA and TENPO = :TENPO and CD = :CD", dic) = 1
+            Catch ex As Exception
+                mobjcommDB.psbログ出力ERR("Fnc送信商品ファイル処理", ex.Message, ex)
+                Return False
+            End Try
         End Function
 
         Public Function fncSyohn_Check() As Boolean
@@ -75,16 +94,42 @@ Namespace clsSYOHN
             Return StubDB.GetRow(mcnnMate, "select * from SYOHN where KAISYA = :KAISYA and TENPO = :TENPO and CD = :CD", mudtSYOHN(0))
         End Function
 
+        ' mintKaisya・mintTenpo・mlngCd の商品を消す（無くてもよい）
         Public Function fnc商品_削除() As Boolean
-            Throw New NotImplementedException()
+            Try
+                StubDB.Execute(mcnnMate, "delete from SYOHN where KAISYA = :KAISYA and TENPO = :TENPO and CD = :CD", _
+                    New Dictionary(Of String, Object) From {{"KAISYA", mintKaisya}, {"TENPO", mintTenpo}, {"CD", mlngCd}})
+            Catch ex As Exception
+                mobjcommDB.psbログ出力ERR("fnc商品_削除", ex.Message, ex)
+                Return False
+            End Try
+            Return True
         End Function
 
+        ' 要素 0 の商品（会社・店舗・CD）の、mbln有効 の項目と端末・PGMID を書き換える
         Public Function fnc商品_変更() As Boolean
-            Throw New NotImplementedException()
+            Dim lstSet As New List(Of String) From {"TNMTNO = :TNMTNO", "PGMID = :PGMID"}
+            For i As Integer = 0 To mstrItems.Length - 1
+                If mbln有効(i) AndAlso Not lstSet.Contains(mstrItems(i) & " = :" & mstrItems(i)) Then lstSet.Add(mstrItems(i) & " = :" & mstrItems(i))
+            Next
+            Try
+                Return StubDB.Execute(mcnnMate, "update SYOHN set " & String.Join(", ", lstSet) & _
+                                      " where KAISYA = :KAISYA and TENPO = :TENPO and CD = :CD", mudtSYOHN(0)) = 1
+            Catch ex As Exception
+                mobjcommDB.psbログ出力ERR("fnc商品_変更", ex.Message, ex)
+                Return False
+            End Try
         End Function
 
+        ' 要素 0 の商品を登録する
         Public Function fnc商品_新規() As Boolean
-            Throw New NotImplementedException()
+            Try
+                StubDB.Insert(mcnnMate, "SYOHN", mudtSYOHN(0))
+            Catch ex As Exception
+                mobjcommDB.psbログ出力ERR("fnc商品_新規", ex.Message, ex)
+                Return False
+            End Try
+            Return True
         End Function
 
         Public Sub sub商品_Clear_All()

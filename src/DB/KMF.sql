@@ -1,3 +1,4 @@
+-- keep
 create table if not exists KMF (
     KAISYA integer not null default 0,
     MARR integer not null default 0,
@@ -9,5 +10,6 @@ create table if not exists KMF (
     CD bigint not null default 0,
     KANA varchar(200) not null default '',
     NM varchar(200) not null default '',
-    PGMID varchar(200) not null default ''
+    PGMID varchar(200) not null default '',
+    primary key (KAISYA, CD)
 );

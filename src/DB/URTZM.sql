@@ -1,5 +1,15 @@
+-- keep
+-- 売上伝票の明細（行 LINE）とセットの構成（親の LINE、構成の行 BGYO）
 create table if not exists URTZM (
-    INTCHKDELETE integer not null default 0,
+    KAISYA integer not null default 0,
+    S_DATE integer not null default 0,
+    TENPO integer not null default 0,
+    REGNO integer not null default 0,
+    KUBN integer not null default 0,
+    KYAKU bigint not null default 0,
+    CCD bigint not null default 0,
+    DDATE integer not null default 0,
+    DENP integer not null default 0,
     DKEI numeric(15,3) not null default 0,
     DKEIS numeric(15,3) not null default 0,
     DKIN numeric(15,3) not null default 0,
@@ -18,9 +28,6 @@ create table if not exists URTZM (
     URKES numeric(15,3) not null default 0,
     URKIN numeric(15,3) not null default 0,
     URKINS numeric(15,3) not null default 0,
-    ZDKEI_OLD numeric(15,3) not null default 0,
-    ZKOSU_OLD numeric(15,3) not null default 0,
-    ZUKEI_OLD numeric(15,3) not null default 0,
     BGYO integer not null default 0,
     BUMON integer not null default 0,
     COLONO integer not null default 0,
@@ -58,11 +65,17 @@ create table if not exists URTZM (
     UTIME integer not null default 0,
     ZKOSIN integer not null default 0,
     JAN bigint not null default 0,
-    JAN_OLD bigint not null default 0,
     TANTO bigint not null default 0,
     COLONAME varchar(200) not null default '',
     HINBAN varchar(200) not null default '',
     MEN_STATE varchar(200) not null default '',
     NAME varchar(200) not null default '',
-    SIZENAME varchar(200) not null default ''
+    SIZENAME varchar(200) not null default '',
+    SETDATE integer not null default 0,
+    HENDATE integer not null default 0,
+    DELDATE integer not null default 0,
+    KOSDATE integer not null default 0,
+    KOSTIME integer not null default 0,
+    TNMTNO integer not null default 0,
+    PGMID varchar(200) not null default ''
 );

@@ -1,4 +1,7 @@
+-- keep
+-- 売上伝票の合計（伝票ごとに合計行 GYO の数だけ）
 create table if not exists URTZT (
+    KAISYA integer not null default 0,
     DDATE integer not null default 0,
     DENP integer not null default 0,
     KUBN integer not null default 0,
@@ -26,5 +29,13 @@ create table if not exists URTZT (
     UTIME integer not null default 0,
     TANTO bigint not null default 0,
     MEMO1 varchar(200) not null default '',
-    MEMO2 varchar(200) not null default ''
+    MEMO2 varchar(200) not null default '',
+    SETDATE integer not null default 0,
+    HENDATE integer not null default 0,
+    DELDATE integer not null default 0,
+    KOSDATE integer not null default 0,
+    KOSTIME integer not null default 0,
+    TNMTNO integer not null default 0,
+    PGMID varchar(200) not null default '',
+    primary key (KAISYA, S_DATE, TENPO, REGNO, KUBN, DDATE, DENP, GYO)
 );
