@@ -1,0 +1,26 @@
+-- POS への配信待ち（送ったら消す）
+create table if not exists SBUMON (
+    KAISYA integer not null default 0,
+    CD integer not null default 0,
+    DELFLAG integer not null default 0,
+    GRUP integer not null default 0,
+    BKUBN2 integer not null default 0,
+    GENKARITU numeric not null default 0,
+    IKUBN integer not null default 0,
+    ISIIRE integer not null default 0,
+    KRRKI integer not null default 0,
+    KYKF integer not null default 0,
+    ZKUBN integer not null default 0,
+    URITAX integer not null default 0,
+    BKUBN1 integer not null default 0,
+    NBRITU numeric not null default 0,
+    NBSDATE integer not null default 0,
+    NBEDATE integer not null default 0,
+    NKUBN2 integer not null default 0,
+    PBAISU integer not null default 0,
+    MKUBN integer not null default 0,
+    MENKUBN integer not null default 0,
+    NM varchar(200) not null default '',
+    KANA varchar(200) not null default '',
+    PGMID varchar(200) not null default ''
+);

@@ -1,0 +1,26 @@
+-- POS への配信待ち（送ったら消す）
+create table if not exists SKMF (
+    KAISYA integer not null default 0,
+    CD bigint not null default 0,
+    DELFLAG integer not null default 0,
+    CHIKU integer not null default 0,
+    TENPO integer not null default 0,
+    TANTO integer not null default 0,
+    NYUKAI integer not null default 0,
+    RANK integer not null default 0,
+    MEIFLG integer not null default 0,
+    POINT integer not null default 0,
+    UDATE integer not null default 0,
+    PRANK integer not null default 0,
+    YUKODATE integer not null default 0,
+    DMFLG integer not null default 0,
+    KANA varchar(200) not null default '',
+    TEL varchar(200) not null default '',
+    NM varchar(200) not null default '',
+    ZIPCD varchar(200) not null default '',
+    ADDR1 varchar(200) not null default '',
+    ADDR2 varchar(200) not null default '',
+    KEITAI varchar(200) not null default '',
+    MEMO varchar(200) not null default '',
+    PGMID varchar(200) not null default ''
+);

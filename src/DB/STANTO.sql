@@ -1,0 +1,25 @@
+-- POS への配信待ち（送ったら消す）
+create table if not exists STANTO (
+    KAISYA integer not null default 0,
+    CD integer not null default 0,
+    DELFLAG integer not null default 0,
+    TENPO integer not null default 0,
+    ANSYO integer not null default 0,
+    OPNFLG integer not null default 0,
+    URIFLG integer not null default 0,
+    HENFLG integer not null default 0,
+    VIDFLG integer not null default 0,
+    TENFLG integer not null default 0,
+    CLSFLG integer not null default 0,
+    JNLFLG integer not null default 0,
+    MONFLG integer not null default 0,
+    XPRFLG integer not null default 0,
+    NIPFLG integer not null default 0,
+    PRMFLG integer not null default 0,
+    KAKFLG integer not null default 0,
+    SYOFLG integer not null default 0,
+    KANFLG integer not null default 0,
+    LEVELNO integer not null default 0,
+    NM varchar(200) not null default '',
+    PGMID varchar(200) not null default ''
+);
