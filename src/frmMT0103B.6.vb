@@ -200,6 +200,7 @@ Partial Public Class frmMT0103B
                         End If
                         myFileStream = New FileStream(strFileName, FileMode.Append, FileAccess.Write, FileShare.Read)
                         sw = New StreamWriter(myFileStream, Encoding.UTF8)
+                        sw.NewLine = vbCrLf     '1行 = 75バイト + CR LF（C_RecSize_JANAL）
 
                     End If
                     strPreFile = strFileName

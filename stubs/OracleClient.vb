@@ -107,6 +107,7 @@ Namespace System.Data.OracleClient
             For Each col As DataColumn In mdtb.Columns
                 col.ColumnName = col.ColumnName.ToUpperInvariant()
             Next
+            OracleNumber.Normalize(mdtb)
         End Sub
 
         Public ReadOnly Property HasRows As Boolean
@@ -172,10 +173,25 @@ Namespace System.Data.OracleClient
                     For Each col As DataColumn In tmp.Columns
                         col.ColumnName = col.ColumnName.ToUpperInvariant()
                     Next
+                    OracleNumber.Normalize(tmp)
                     dtb.Merge(tmp, False, MissingSchemaAction.Add)
                     Return tmp.Rows.Count
                 End Using
             End Using
         End Function
     End Class
+
+    ' Oracle の NUMBER は末尾の 0 を持たない（5.000 でなく 5）ので、numeric の値もそう返す
+    Friend Module OracleNumber
+        Friend Sub Normalize(ByVal dtb As DataTable)
+            For Each col As DataColumn In dtb.Columns
+                If col.DataType Is GetType(Decimal) Then
+                    For Each row As DataRow In dtb.Rows
+                        If Not Convert.IsDBNull(row(col)) Then row(col) = Decimal.Parse(CDec(row(col)).ToString("0.############################", Globalization.CultureInfo.InvariantCulture), Globalization.CultureInfo.InvariantCulture)
+                    Next
+                End If
+            Next
+            dtb.AcceptChanges()
+        End Sub
+    End Module
 End Namespace
