@@ -35,7 +35,7 @@ create table if not exists HACYM (
     TAXKUBN integer not null default 0,
     TOKUBAI integer not null default 0,
     JAN bigint not null default 0,
-    COLONAME varchar(200) default '',
-    HINBAN varchar(200) default '',
-    SIZENAME varchar(200) default ''
+    COLONAME varchar(200) not null default '',
+    HINBAN varchar(200) not null default '',
+    SIZENAME varchar(200) not null default ''
 );

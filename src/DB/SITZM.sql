@@ -72,11 +72,11 @@ create table if not exists SITZM (
     JAN bigint not null default 0,
     JAN_OLD bigint not null default 0,
     TANTO bigint not null default 0,
-    BUMONNM varchar(200) default '',
-    COLONAME varchar(200) default '',
-    HINBAN varchar(200) default '',
-    HINKUBNNM varchar(200) default '',
-    KISETUNM varchar(200) default '',
-    NAME varchar(200) default '',
-    SIZENAME varchar(200) default ''
+    BUMONNM varchar(200) not null default '',
+    COLONAME varchar(200) not null default '',
+    HINBAN varchar(200) not null default '',
+    HINKUBNNM varchar(200) not null default '',
+    KISETUNM varchar(200) not null default '',
+    NAME varchar(200) not null default '',
+    SIZENAME varchar(200) not null default ''
 );

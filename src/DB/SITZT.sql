@@ -31,9 +31,9 @@ create table if not exists SITZT (
     TANTO bigint not null default 0,
     TEGATA bigint not null default 0,
     ZAN bigint not null default 0,
-    MEMO varchar(200) default '',
+    MEMO varchar(200) not null default '',
     TNMTNO integer not null default 0,
-    PGMID varchar(200) default '',
+    PGMID varchar(200) not null default '',
     DELDATE integer not null default 0,
     primary key (KAISYA, S_DATE, TENPO, KUBN, SIIRE, DENP)
 );
