@@ -1,4 +1,4 @@
-' スタブ：メーカーの clsIDOT ライブラリの代わり（列は PostgreSQL の表）
+' スタブ：メーカーの clsIDOT ライブラリ（移動・廃棄伝票 IDOTZT と明細 IDOTZM）の代わり
 Namespace clsIDOT
 
     Public Class ClsIDOT
@@ -75,7 +75,43 @@ Namespace clsIDOT
             Public strSIZENAME As String
         End Structure
         Public Function FncIdotz_Insert_Syori() As Boolean
-            Throw New NotImplementedException()
+            ' mudtKey の伝票を IDOTZT へ、明細 mudtM(1～) とセット構成 mudtMB(1～) を IDOTZM へ１トランザクションで書く。
+            ' 伝票NO が 0 なら会社・店舗の最大＋1 を採り、書けたら mudtKey.intDENP へ返す。明細が無ければ何も書かない
+            If mintM_udt_Max < 1 Then Return True
+            Dim intDENP As Integer = mudtKey.intDENP
+            Try
+                StubDB.Execute(mcnnMate, "begin")
+                If intDENP = 0 Then
+                    intDENP = CInt(StubDB.Fill(mcnnMate, "select coalesce(max(DENP), 0) + 1 from IDOTZT where KAISYA = :KAISYA and TENPO = :TENPO", mudtKey).Rows(0)(0))
+                End If
+                Dim dicKey As New Dictionary(Of String, Object) From {{"KAISYA", mudtKey.intKAISYA}, {"TENPO", mudtKey.intTENPO}, {"DENP", intDENP}}
+                StubDB.Insert(mcnnMate, "IDOTZT", mudtKey, New Dictionary(Of String, Object)(dicKey) From {{"TANTO", mlngTANTO}, {"TNMTNO", mintTNMTNO}, {"PGMID", mstrPGMID}})
+                For i As Integer = 1 To mintM_udt_Max
+                    StubDB.Insert(mcnnMate, "IDOTZM", LineValues(mudtM(i)), dicKey)
+                Next
+                For i As Integer = 1 To mintMB_udt_Max
+                    StubDB.Insert(mcnnMate, "IDOTZM", LineValues(mudtMB(i)), dicKey)
+                Next
+                StubDB.Execute(mcnnMate, "commit")
+            Catch ex As Exception
+                Try
+                    StubDB.Execute(mcnnMate, "rollback")
+                Catch exRollback As Exception
+                End Try
+                If mobjcommDB IsNot Nothing Then mobjcommDB.psbログ出力ERR("FncIdotz_Insert_Syori", "IDOTZ", ex)
+                Return False
+            End Try
+            mudtKey.intDENP = intDENP
+            Return True
+        End Function
+
+        ' 文字列が Nothing の項目は空文字で書く
+        Private Function LineValues(ByVal udt As Data_M) As Dictionary(Of String, Object)
+            Dim dic As New Dictionary(Of String, Object)(StubDB.ValuesOf(udt))
+            For Each strCol As String In dic.Keys.ToList()
+                If dic(strCol) Is Nothing Then dic(strCol) = ""
+            Next
+            Return dic
         End Function
     End Class
 End Namespace

@@ -1,4 +1,7 @@
 create table if not exists IDOTZM (
+    KAISYA integer not null default 0,
+    TENPO integer not null default 0,
+    DENP integer not null default 0,
     DKEI numeric(15,3) not null default 0,
     DKEIS numeric(15,3) not null default 0,
     DKIN numeric(15,3) not null default 0,
@@ -48,5 +51,6 @@ create table if not exists IDOTZM (
     KISETUNM varchar(200) not null default '',
     MEMO varchar(200) not null default '',
     NAME varchar(200) not null default '',
-    SIZENAME varchar(200) not null default ''
+    SIZENAME varchar(200) not null default '',
+    primary key (KAISYA, TENPO, DENP, LINE, BGYO)
 );
