@@ -87,10 +87,10 @@ Namespace clsIDOT
                 Dim dicKey As New Dictionary(Of String, Object) From {{"KAISYA", mudtKey.intKAISYA}, {"TENPO", mudtKey.intTENPO}, {"DENP", intDENP}}
                 StubDB.Insert(mcnnMate, "IDOTZT", mudtKey, New Dictionary(Of String, Object)(dicKey) From {{"TANTO", mlngTANTO}, {"TNMTNO", mintTNMTNO}, {"PGMID", mstrPGMID}})
                 For i As Integer = 1 To mintM_udt_Max
-                    StubDB.Insert(mcnnMate, "IDOTZM", LineValues(mudtM(i)), dicKey)
+                    StubDB.Insert(mcnnMate, "IDOTZM", mudtM(i), dicKey)
                 Next
                 For i As Integer = 1 To mintMB_udt_Max
-                    StubDB.Insert(mcnnMate, "IDOTZM", LineValues(mudtMB(i)), dicKey)
+                    StubDB.Insert(mcnnMate, "IDOTZM", mudtMB(i), dicKey)
                 Next
                 StubDB.Execute(mcnnMate, "commit")
             Catch ex As Exception
@@ -103,15 +103,6 @@ Namespace clsIDOT
             End Try
             mudtKey.intDENP = intDENP
             Return True
-        End Function
-
-        ' 文字列が Nothing の項目は空文字で書く
-        Private Function LineValues(ByVal udt As Data_M) As Dictionary(Of String, Object)
-            Dim dic As New Dictionary(Of String, Object)(StubDB.ValuesOf(udt))
-            For Each strCol As String In dic.Keys.ToList()
-                If dic(strCol) Is Nothing Then dic(strCol) = ""
-            Next
-            Return dic
         End Function
     End Class
 End Namespace
