@@ -690,7 +690,7 @@ fncExit:
         Dim row As DataRow
         For Each row In gobjRegMF.mDBTable.Rows
             If CInt(row("OPEN_SW")) = 0 And row("TANMATU").ToString.Trim.ToUpper = "MATE" Then
-                BaseDir = GetRegDir(row, mudtXmlIni.XmlFtpRoot) & "BackUp\"
+                BaseDir = GetRegDir(row, mudtXmlIni.XmlFtpRoot) & "BackUP\"
                 If Not Directory.Exists(BaseDir) Then
                     Continue For
                 End If
@@ -723,8 +723,7 @@ fncExit:
         Dim strRecvImport As String
         Dim strBackFileName As String
         Dim strInByte As String
-        ' This is the same folder that DeleteBackUpFile opens as "BackUp", since Windows paths
-        ' ignore case.
+        ' DeleteBackUpFile clears this same folder.
         strBackDir = strRecvDir & "BackUP\"
         '送信済みフォルダがない場合は作成
         If Not Directory.Exists(strBackDir) Then
