@@ -1,4 +1,4 @@
-' スタブ：メーカーの clsHACF ライブラリの代わり（列は PostgreSQL の表）
+' スタブ：メーカーの clsHACF ライブラリ（発注ファイル HACF）の代わり。発注行は mudtM(1..mintM_udt_Max) を１行ずつ HACF へ書く
 Namespace clsHACF
 
     Public Class mclsHACF
@@ -40,8 +40,17 @@ Namespace clsHACF
             Public strPGMID As String
             Public strSIIRENM As String
         End Structure
+        ' 書けなければ False（呼び出し側が書き直す）
         Public Function FncHACFL_Insert_Syori() As Boolean
-            Throw New NotImplementedException()
+            Try
+                For i As Integer = 1 To mintM_udt_Max
+                    StubDB.Insert(mcnnMate, "HACF", mudtM(i))
+                Next
+            Catch ex As Exception
+                If mobjcommDB IsNot Nothing Then mobjcommDB.psbログ出力ERR("FncHACFL_Insert_Syori", ex.Message, ex)
+                Return False
+            End Try
+            Return True
         End Function
     End Class
 End Namespace
