@@ -91,26 +91,25 @@ Public Class HacfTests
         gstrIniLOG_PATH = strLog : glstBoxLog = New System.Windows.Forms.ListBox
         gintPC処理日 = 20250410 : gint書込失敗件数 = 0
         gintDataKeta = 86
-        Dim call1 = Function(intRec As Integer, lngJAN As Long, intKosu As Integer, strSiire As String, ByRef strErr As String) As Integer
+        Dim call1 = Function(lngJAN As Long, intKosu As Integer, strSiire As String, ByRef strErr As String) As Integer
                         Dim f() As String = {"20", "0001", "001", "00250415", lngJAN.ToString("0000000000000"), intKosu.ToString("00000"), "250410", "101500", "00007", strSiire, "00000", "0000000", "0000000", "0"}
                         gobjSYOHN.mudtSYOHN = New clsSYOHN.mclsSYOHN.Data(0) {}
                         gobjSYOHN.mudtSYOHN(0).mintKAISYA = 1 : gobjSYOHN.mudtSYOHN(0).mintTENPO = 1 : gobjSYOHN.mudtSYOHN(0).mlngCD = lngJAN
                         Assert.True(gobjSYOHN.fnc商品_get())
-                        glngNowRecNum = intRec
                         strErr = ""
                         Return fnc発注処理(f, gobjSYOHN.mudtSYOHN(0), strErr)
                     End Function
         Try
             Dim strErr As String = ""
             ' 1：レコードの仕入先 502（発注外）が商品の 999 より先
-            Assert.Equal(0, call1(1, 4900000000035, 4, "00502", strErr))
+            Assert.Equal(0, call1(4900000000035, 4, "00502", strErr))
             Assert.Equal("　／発注外仕入先", strErr)
             ' 2：発注商品マスターの発注日相違
-            Assert.Equal(0, call1(2, 4900000000028, 6, "00000", strErr))
+            Assert.Equal(0, call1(4900000000028, 6, "00000", strErr))
             Assert.Equal("　／発注日相違", strErr)
             Assert.Equal({"502,1,4", "501,1,6"}, Db.Rows("select SIIRE, ERFLAG, KOSU from HACF order by KOSU").Rows.Cast(Of DataRow).Select(Function(r) r(0) & "," & r(1) & "," & CInt(r(2))).ToArray())
             ' 3：数量 0 は書かない
-            Assert.Equal(0, call1(3, 4900000000011, 0, "00000", strErr))
+            Assert.Equal(0, call1(4900000000011, 0, "00000", strErr))
             Assert.Equal(2L, CLng(Db.Scalar("select count(*) from HACF")))
             ' 4：表が無い間は書けず、戻ったあとの書き直しで１行
             Db.Exec("alter table HACF rename to HACF_X")
@@ -118,7 +117,9 @@ Public Class HacfTests
                                                                           Threading.Thread.Sleep(2000)
                                                                           Db.Exec("alter table HACF_X rename to HACF")
                                                                       End Sub)
-            Assert.Equal(0, call1(4, 4900000000011, 9, "00000", strErr))
+            Dim sw As Stopwatch = Stopwatch.StartNew()
+            Assert.Equal(0, call1(4900000000011, 9, "00000", strErr))
+            Assert.InRange(sw.Elapsed.TotalSeconds, 4.5, 9)
             t.Wait()
             Assert.Equal(1L, CLng(Db.Scalar("select count(*) from HACF where KOSU = 9 and ERFLAG = 0")))
             Assert.Equal(0, gint書込失敗件数)
