@@ -22,9 +22,9 @@ create table if not exists HACF (
     TNMTNO integer not null default 0,
     JAN bigint not null default 0,
     TANTO bigint not null default 0,
-    JANNM varchar(200) default '',
-    MEMO1 varchar(200) default '',
-    MEMO2 varchar(200) default '',
-    PGMID varchar(200) default '',
-    SIIRENM varchar(200) default ''
+    JANNM varchar(200) not null default '',
+    MEMO1 varchar(200) not null default '',
+    MEMO2 varchar(200) not null default '',
+    PGMID varchar(200) not null default '',
+    SIIRENM varchar(200) not null default ''
 );
