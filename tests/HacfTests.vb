@@ -3,11 +3,11 @@ Imports System.Text
 
 Public Class HacfTests
 
-    ' 77 桁のレコード（区分2 店番4 号機3 汎用8 JAN13 数量5 日付6 時刻6 担当5 仕入先5 帳合先5 原価7 売価7 部門FLG1）
+    ' 86 桁のレコード（区分2 店番4 号機3 汎用8 JAN13 数量5 日付6 時刻6 担当6 仕入先5 帳合先5 原価11 売価11 部門FLG1）
     Private Shared Function Rec(ByVal strKbn As String, ByVal lngJAN As Long, ByVal intKosu As Integer, _
                                 Optional ByVal intGenka As Integer = 0, Optional ByVal intBaika As Integer = 0) As String
         Return strKbn & "0001" & "001" & "00250415" & lngJAN.ToString("0000000000000") & intKosu.ToString("00000") & _
-               "250410" & "101500" & "00007" & "00000" & "00000" & intGenka.ToString("0000000") & intBaika.ToString("0000000") & "0"
+               "250410" & "101500" & "000007" & "00000" & "00000" & intGenka.ToString("00000000000") & intBaika.ToString("00000000000") & "0"
     End Function
 
     Private Shared Sub Seed()

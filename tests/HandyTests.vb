@@ -7,11 +7,11 @@ Public Class HandyTests
     Private Const JAN_A As Long = 4900000000011
     Private Const JAN_SET As Long = 4900000000028
 
-    ' 区分2 店番4 号機3 汎用8 JAN13 数量5 日付6 時刻6 担当5 仕入先5 帳合先5 原価7 売価7 部門FLG1
+    ' 区分2 店番4 号機3 汎用8 JAN13 数量5 日付6 時刻6 担当6 仕入先5 帳合先5 原価11 売価11 部門FLG1
     Private Shared Function Rec(ByVal strKbn As String, ByVal intTenpo As Integer, ByVal lngJan As Long, ByVal intKosu As Integer, _
                                 Optional ByVal intBaika As Integer = 0, Optional ByVal intHtno As Integer = 1) As String
         Return strKbn & intTenpo.ToString("0000") & intHtno.ToString("000") & "00000001" & lngJan.ToString("0000000000000") & intKosu.ToString("00000") & _
-               Today.ToString("yyMMdd") & "093000" & "00007" & Space(5) & Space(5) & "0000000" & intBaika.ToString("0000000") & "0"
+               Today.ToString("yyMMdd") & "093000" & "000007" & Space(5) & Space(5) & "00000000000" & intBaika.ToString("00000000000") & "0"
     End Function
 
     ' 店舗 1、部門 10（税 10%）、単品 A と、構成 2 品のセット品

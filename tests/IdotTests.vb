@@ -3,10 +3,10 @@ Public Class IdotTests
 
     Private Const IP As String = "192.168.0.21"
 
-    ' ハンディの１レコード（区分2 店番4 号機3 汎用8 JAN13 数量5 日付6 時刻6 担当5 仕入先5 帳合先5 原価7 売価7 部門FLG1）
+    ' ハンディの１レコード（区分2 店番4 号機3 汎用8 JAN13 数量5 日付6 時刻6 担当6 仕入先5 帳合先5 原価11 売価11 部門FLG1）
     Private Shared Function Rec(ByVal strKbn As String, ByVal intTen As Integer, ByVal strHanyo As String, ByVal lngJan As Long, ByVal intKosu As Integer) As String
         Return strKbn & intTen.ToString("0000") & "001" & strHanyo & lngJan.ToString("0000000000000") & intKosu.ToString("00000") & _
-               "250310" & "120000" & "00007" & "00000" & "00000" & "0000000" & "0000000" & "0"
+               "250310" & "120000" & "000007" & "00000" & "00000" & "00000000000" & "00000000000" & "0"
     End Function
 
     Private Shared Sub SeedMasters()

@@ -6,11 +6,11 @@ Public Class PurchaseTests
     Private Const JAN3 As Long = 4900000000035L   ' 税区分 9 → 部門 30（未登録）
     Private Const JANS As Long = 4900000000042L   ' セット品（構成 2 品）
 
-    ' 区分2 店番4 号機3 汎用（伝票）8 JAN13 数量5 日付6 時刻6 担当5 仕入先5 帳合先5 原価7 売価7 部門FLG1
+    ' 区分2 店番4 号機3 汎用（伝票）8 JAN13 数量5 日付6 時刻6 担当6 仕入先5 帳合先5 原価11 売価11 部門FLG1
     Private Shared Function Rec(ByVal strKbn As String, ByVal intDenp As Integer, ByVal lngJan As Long, ByVal intKosu As Integer, _
                                 ByVal intSiire As Integer, Optional ByVal intGenka As Integer = 0, Optional ByVal intBaika As Integer = 0) As String
         Return strKbn & "0001" & "001" & intDenp.ToString("D8") & lngJan.ToString("D13") & intKosu.ToString("D5") & Today.ToString("yyMMdd") & _
-               "120000" & "00007" & intSiire.ToString("D5") & intSiire.ToString("D5") & intGenka.ToString("D7") & intBaika.ToString("D7") & "0"
+               "120000" & "000007" & intSiire.ToString("D5") & intSiire.ToString("D5") & intGenka.ToString("D11") & intBaika.ToString("D11") & "0"
     End Function
 
     ' 店舗 1、仕入先 100（消費税計算 1）、部門 10（外税）・20（内税）、税率 10％、商品 JAN1・JAN2・JAN3
@@ -69,7 +69,7 @@ Public Class PurchaseTests
 
     ' レコードを Handy_B.xml の桁で項目に分ける（subToArrayHtFormat と同じ）
     Private Shared Function Fields(ByVal strRec As String) As String()
-        Dim w() As Integer = {2, 4, 3, 8, 13, 5, 6, 6, 5, 5, 5, 7, 7, 1}
+        Dim w() As Integer = {2, 4, 3, 8, 13, 5, 6, 6, 6, 5, 5, 11, 11, 1}
         Dim f(13) As String
         Dim x As Integer = 0
         For i As Integer = 0 To 13
