@@ -98,6 +98,27 @@ Friend Module StubDB
         End SyncLock
     End Function
 
+    ' 伝票の書込み work を１トランザクションで行う。失敗したら戻してログに書き False
+    Friend Function InTransaction(ByVal cnn As OracleConnection, ByVal objcommDB As clsCommDB.mclsCommDB, ByVal strName As String, ByVal work As Action) As Boolean
+        Try
+            Execute(cnn, "begin")
+            work()
+            Execute(cnn, "commit")
+            Return True
+        Catch ex As Exception
+            Execute(cnn, "rollback")
+            If objcommDB IsNot Nothing Then objcommDB.psbログ出力ERR(strName, ex.Message, ex)
+            Return False
+        End Try
+    End Function
+
+    ' 配列の要素 1～intMax を表へ（要素 0 は呼出し元が使わない）
+    Friend Sub InsertRows(Of T)(ByVal cnn As OracleConnection, ByVal strTable As String, ByVal udt() As T, ByVal intMax As Integer, ByVal dicExtra As Dictionary(Of String, Object))
+        For i As Integer = 1 To intMax
+            Insert(cnn, strTable, udt(i), dicExtra)
+        Next
+    End Sub
+
     ' 表の列のうち、値（構造体と追加分）のあるものだけを INSERT する
     Friend Function Insert(ByVal cnn As OracleConnection, ByVal strTable As String, ByVal objValues As Object, Optional ByVal dicExtra As Dictionary(Of String, Object) = Nothing) As Integer
         Dim dic As New Dictionary(Of String, Object)(ValuesOf(objValues))

@@ -79,28 +79,16 @@ Namespace clsIDOT
             ' 伝票NO が 0 なら会社・店舗の最大＋1 を採り、書けたら mudtKey.intDENP へ返す。明細が無ければ何も書かない
             If mintM_udt_Max < 1 Then Return True
             Dim intDENP As Integer = mudtKey.intDENP
-            Try
-                StubDB.Execute(mcnnMate, "begin")
-                If intDENP = 0 Then
-                    intDENP = CInt(StubDB.Fill(mcnnMate, "select coalesce(max(DENP), 0) + 1 from IDOTZT where KAISYA = :KAISYA and TENPO = :TENPO", mudtKey).Rows(0)(0))
-                End If
-                Dim dicKey As New Dictionary(Of String, Object) From {{"KAISYA", mudtKey.intKAISYA}, {"TENPO", mudtKey.intTENPO}, {"DENP", intDENP}}
-                StubDB.Insert(mcnnMate, "IDOTZT", mudtKey, New Dictionary(Of String, Object)(dicKey) From {{"TANTO", mlngTANTO}, {"TNMTNO", mintTNMTNO}, {"PGMID", mstrPGMID}})
-                For i As Integer = 1 To mintM_udt_Max
-                    StubDB.Insert(mcnnMate, "IDOTZM", mudtM(i), dicKey)
-                Next
-                For i As Integer = 1 To mintMB_udt_Max
-                    StubDB.Insert(mcnnMate, "IDOTZM", mudtMB(i), dicKey)
-                Next
-                StubDB.Execute(mcnnMate, "commit")
-            Catch ex As Exception
-                Try
-                    StubDB.Execute(mcnnMate, "rollback")
-                Catch exRollback As Exception
-                End Try
-                If mobjcommDB IsNot Nothing Then mobjcommDB.psbログ出力ERR("FncIdotz_Insert_Syori", "IDOTZ", ex)
-                Return False
-            End Try
+            If Not StubDB.InTransaction(mcnnMate, mobjcommDB, "FncIdotz_Insert_Syori", _
+                Sub()
+                    If intDENP = 0 Then
+                        intDENP = CInt(StubDB.Fill(mcnnMate, "select coalesce(max(DENP), 0) + 1 from IDOTZT where KAISYA = :KAISYA and TENPO = :TENPO", mudtKey).Rows(0)(0))
+                    End If
+                    Dim dicKey As New Dictionary(Of String, Object) From {{"KAISYA", mudtKey.intKAISYA}, {"TENPO", mudtKey.intTENPO}, {"DENP", intDENP}}
+                    StubDB.Insert(mcnnMate, "IDOTZT", mudtKey, New Dictionary(Of String, Object)(dicKey) From {{"TANTO", mlngTANTO}, {"TNMTNO", mintTNMTNO}, {"PGMID", mstrPGMID}})
+                    StubDB.InsertRows(mcnnMate, "IDOTZM", mudtM, mintM_udt_Max, dicKey)
+                    StubDB.InsertRows(mcnnMate, "IDOTZM", mudtMB, mintMB_udt_Max, dicKey)
+                End Sub) Then Return False
             mudtKey.intDENP = intDENP
             Return True
         End Function

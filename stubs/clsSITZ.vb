@@ -132,50 +132,44 @@ Namespace clsSITZ
         ' 外税対象額の割合で分ける。伝票番号が 0 かそのキーで使用済みなら同じキーの最大＋1。
         ' 発注から起こした明細（HDENP あり）の数量は発注明細 HACYM の仕入済数 SIKOSU に足す。
         Public Function FncSITZ_Insert_Syori() As Boolean
-            Try
-                StubDB.Execute(mcnnMate, "begin")
-                Dim dicSys As New Dictionary(Of String, Object) From {{"KAISYA", mintKaisya}}
-                Dim dtbSys As DataTable = StubDB.Fill(mcnnMate, "select SIDENGYO from SYSTM where KAISYA = :KAISYA", dicSys)
-                Dim intGyoMax As Integer = If(dtbSys.Rows.Count > 0, CInt(dtbSys.Rows(0)(0)), 0)
-                If intGyoMax <= 0 Then intGyoMax = Math.Max(mintM_udt_Max, 1)
-                Dim intFrom As Integer = 1
-                Do
-                    Dim intTo As Integer = Math.Min(intFrom + intGyoMax - 1, mintM_udt_Max)
-                    Dim udtT As Data_T = mudtT
-                    If mintM_udt_Max > intGyoMax Then subSumT(udtT, intFrom, intTo)
-                    Dim dicKey As Dictionary(Of String, Object) = StubDB.ValuesOf(mudtKey)
-                    dicKey("KAISYA") = mintKaisya
-                    If intFrom > 1 OrElse mudtKey.intDENP = 0 OrElse StubDB.Exists(mcnnMate, "select 1 from SITZT where KAISYA = :KAISYA and S_DATE = :S_DATE and TENPO = :TENPO and KUBN = :KUBN and SIIRE = :SIIRE and DENP = :DENP", dicKey) Then
-                        dicKey("DENP") = CInt(StubDB.Fill(mcnnMate, "select coalesce(max(DENP), 0) + 1 from SITZT where KAISYA = :KAISYA and S_DATE = :S_DATE and TENPO = :TENPO and KUBN = :KUBN and SIIRE = :SIIRE", dicKey).Rows(0)(0))
-                    End If
-                    Dim dicT As New Dictionary(Of String, Object)(dicKey)
-                    dicT("GYO") = intTo - intFrom + 1
-                    dicT("TANTO") = mlngTANTO
-                    dicT("TNMTNO") = mintTNMTNO
-                    dicT("PGMID") = mstrPGMID
-                    StubDB.Insert(mcnnMate, "SITZT", udtT, dicT)
-                    For i As Integer = intFrom To intTo
-                        Dim dicM As New Dictionary(Of String, Object)(dicKey)
-                        dicM("GYO") = i - intFrom + 1
-                        StubDB.Insert(mcnnMate, "SITZM", mudtM(i), dicM)
-                        For j As Integer = 1 To mintMB_udt_Max
-                            If mudtMB(j).intLine = mudtM(i).intLine Then StubDB.Insert(mcnnMate, "SITZM", mudtMB(j), dicM)
-                        Next
-                        If mudtM(i).intHDenp <> 0 Then
-                            Dim dicH As Dictionary(Of String, Object) = StubDB.ValuesOf(mudtM(i))
-                            dicH("KAISYA") = mintKaisya
-                            StubDB.Execute(mcnnMate, "update HACYM set SIKOSU = SIKOSU + :HSIKOSU where KAISYA = :KAISYA and S_DATE = :HSDATE and TENPO = :HTENPO and SIIRE = :HSIIRE and DENP = :HDENP and GYO = :HGYO", dicH)
+            Return StubDB.InTransaction(mcnnMate, mobjcommDB, "FncSITZ_Insert_Syori", _
+                Sub()
+                    Dim dicSys As New Dictionary(Of String, Object) From {{"KAISYA", mintKaisya}}
+                    Dim dtbSys As DataTable = StubDB.Fill(mcnnMate, "select SIDENGYO from SYSTM where KAISYA = :KAISYA", dicSys)
+                    Dim intGyoMax As Integer = If(dtbSys.Rows.Count > 0, CInt(dtbSys.Rows(0)(0)), 0)
+                    If intGyoMax <= 0 Then intGyoMax = Math.Max(mintM_udt_Max, 1)
+                    Dim intFrom As Integer = 1
+                    Do
+                        Dim intTo As Integer = Math.Min(intFrom + intGyoMax - 1, mintM_udt_Max)
+                        Dim udtT As Data_T = mudtT
+                        If mintM_udt_Max > intGyoMax Then subSumT(udtT, intFrom, intTo)
+                        Dim dicKey As Dictionary(Of String, Object) = StubDB.ValuesOf(mudtKey)
+                        dicKey("KAISYA") = mintKaisya
+                        If intFrom > 1 OrElse mudtKey.intDENP = 0 OrElse StubDB.Exists(mcnnMate, "select 1 from SITZT where KAISYA = :KAISYA and S_DATE = :S_DATE and TENPO = :TENPO and KUBN = :KUBN and SIIRE = :SIIRE and DENP = :DENP", dicKey) Then
+                            dicKey("DENP") = CInt(StubDB.Fill(mcnnMate, "select coalesce(max(DENP), 0) + 1 from SITZT where KAISYA = :KAISYA and S_DATE = :S_DATE and TENPO = :TENPO and KUBN = :KUBN and SIIRE = :SIIRE", dicKey).Rows(0)(0))
                         End If
-                    Next
-                    intFrom = intTo + 1
-                Loop While intFrom <= mintM_udt_Max
-                StubDB.Execute(mcnnMate, "commit")
-                Return True
-            Catch ex As Exception
-                StubDB.Execute(mcnnMate, "rollback")
-                If mobjcommDB IsNot Nothing Then mobjcommDB.psbログ出力ERR(mstrPGMID, "FncSITZ_Insert_Syori", ex)
-                Return False
-            End Try
+                        Dim dicT As New Dictionary(Of String, Object)(dicKey)
+                        dicT("GYO") = intTo - intFrom + 1
+                        dicT("TANTO") = mlngTANTO
+                        dicT("TNMTNO") = mintTNMTNO
+                        dicT("PGMID") = mstrPGMID
+                        StubDB.Insert(mcnnMate, "SITZT", udtT, dicT)
+                        For i As Integer = intFrom To intTo
+                            Dim dicM As New Dictionary(Of String, Object)(dicKey)
+                            dicM("GYO") = i - intFrom + 1
+                            StubDB.Insert(mcnnMate, "SITZM", mudtM(i), dicM)
+                            For j As Integer = 1 To mintMB_udt_Max
+                                If mudtMB(j).intLine = mudtM(i).intLine Then StubDB.Insert(mcnnMate, "SITZM", mudtMB(j), dicM)
+                            Next
+                            If mudtM(i).intHDenp <> 0 Then
+                                Dim dicH As Dictionary(Of String, Object) = StubDB.ValuesOf(mudtM(i))
+                                dicH("KAISYA") = mintKaisya
+                                StubDB.Execute(mcnnMate, "update HACYM set SIKOSU = SIKOSU + :HSIKOSU where KAISYA = :KAISYA and S_DATE = :HSDATE and TENPO = :HTENPO and SIIRE = :HSIIRE and DENP = :HDENP and GYO = :HGYO", dicH)
+                            End If
+                        Next
+                        intFrom = intTo + 1
+                    Loop While intFrom <= mintM_udt_Max
+                End Sub)
         End Function
 
         ' 分けた伝票の合計を明細 intFrom～intTo（ERR 0）から。消費税は外税対象額の累計の割合で分ける（計は元の消費税）

@@ -71,25 +71,16 @@ Namespace clsTNAT
         ' 棚卸伝票を書く：見出し TNATZT（mudtKey、伝票番号 0 なら同じキーの最大＋1）と明細 TNATZM
         '（mudtM(1～mintM_udt_Max) とセット構成 mudtMB(1～mintMB_udt_Max)、どちらも同じ伝票キー）
         Public Function FncTNATZ_Insert_Syori() As Boolean
-            Try
-                StubDB.Execute(mcnnMate, "begin")
-                If mudtKey.intDENP = 0 Then
-                    mudtKey.intDENP = CInt(StubDB.Fill(mcnnMate, "select coalesce(max(DENP), 0) + 1 from TNATZT where KAISYA = :KAISYA and TENPO = :TENPO and HTNO = :HTNO and KUBN = :KUBN", mudtKey).Rows(0)(0))
-                End If
-                Dim dicKey As Dictionary(Of String, Object) = StubDB.ValuesOf(mudtKey)
-                StubDB.Insert(mcnnMate, "TNATZT", mudtKey, New Dictionary(Of String, Object) From {{"TNMTNO", mintTNMTNO}, {"TANTO", mlngTANTO}, {"PGMID", mstrPGMID}})
-                For i As Integer = 1 To mintM_udt_Max
-                    StubDB.Insert(mcnnMate, "TNATZM", mudtM(i), dicKey)
-                Next
-                For i As Integer = 1 To mintMB_udt_Max
-                    StubDB.Insert(mcnnMate, "TNATZM", mudtMB(i), dicKey)
-                Next
-                StubDB.Execute(mcnnMate, "commit")
-                Return True
-            Catch ex As Exception
-                StubDB.Execute(mcnnMate, "rollback")
-                Return False
-            End Try
+            Return StubDB.InTransaction(mcnnMate, mobjcommDB, "FncTNATZ_Insert_Syori", _
+                Sub()
+                    If mudtKey.intDENP = 0 Then
+                        mudtKey.intDENP = CInt(StubDB.Fill(mcnnMate, "select coalesce(max(DENP), 0) + 1 from TNATZT where KAISYA = :KAISYA and TENPO = :TENPO and HTNO = :HTNO and KUBN = :KUBN", mudtKey).Rows(0)(0))
+                    End If
+                    Dim dicKey As Dictionary(Of String, Object) = StubDB.ValuesOf(mudtKey)
+                    StubDB.Insert(mcnnMate, "TNATZT", mudtKey, New Dictionary(Of String, Object) From {{"TNMTNO", mintTNMTNO}, {"TANTO", mlngTANTO}, {"PGMID", mstrPGMID}})
+                    StubDB.InsertRows(mcnnMate, "TNATZM", mudtM, mintM_udt_Max, dicKey)
+                    StubDB.InsertRows(mcnnMate, "TNATZM", mudtMB, mintMB_udt_Max, dicKey)
+                End Sub)
         End Function
     End Class
 End Namespace

@@ -134,24 +134,12 @@ Namespace clsTRTZ
             dic("KOSTIME") = CInt(Now.ToString("HHmmss"))
             dic("TNMTNO") = mintTNMTNO
             dic("PGMID") = mstrPGMID
-            Try
-                StubDB.Execute(mcnnMate, "begin")
-                For i As Integer = 1 To mintT_udt_Max
-                    StubDB.Insert(mcnnMate, "TRTZT", mudtT(i), dic)
-                Next
-                For i As Integer = 1 To mintM_udt_Max
-                    StubDB.Insert(mcnnMate, "TRTZM", mudtM(i), dic)
-                Next
-                For i As Integer = 1 To mintMB_udt_Max
-                    StubDB.Insert(mcnnMate, "TRTZM", mudtMB(i), dic)
-                Next
-                StubDB.Execute(mcnnMate, "commit")
-                Return True
-            Catch ex As Exception
-                StubDB.Execute(mcnnMate, "rollback")
-                mobjcommDB.psbログ出力ERR("FncTRTZ_Insert_Syori", "", ex)
-                Return False
-            End Try
+            Return StubDB.InTransaction(mcnnMate, mobjcommDB, "FncTRTZ_Insert_Syori", _
+                Sub()
+                    StubDB.InsertRows(mcnnMate, "TRTZT", mudtT, mintT_udt_Max, dic)
+                    StubDB.InsertRows(mcnnMate, "TRTZM", mudtM, mintM_udt_Max, dic)
+                    StubDB.InsertRows(mcnnMate, "TRTZM", mudtMB, mintMB_udt_Max, dic)
+                End Sub)
         End Function
     End Class
 End Namespace
