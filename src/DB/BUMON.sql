@@ -1,4 +1,3 @@
--- keep
 create table if not exists BUMON (
     GENKARITU numeric(15,3) not null default 0,
     CD integer not null default 0,

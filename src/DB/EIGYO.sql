@@ -1,4 +1,3 @@
--- keep
 create table if not exists EIGYO (
     KAISYA integer not null default 0,
     TENPO integer not null default 0,

@@ -1,4 +1,3 @@
--- keep
 create table if not exists KMF (
     KAISYA integer not null default 0,
     MARR integer not null default 0,

@@ -1,4 +1,4 @@
--- keep: the column order is the index of mbln有効
+-- 列の順番は clsREGMF の mbln有効 の添字
 create table if not exists REGMF (
     KAISYA integer not null default 0,
     TENPO integer not null default 0,

@@ -1,4 +1,3 @@
--- keep
 create table if not exists SETMF (
     DKIN numeric(15,3) not null default 0,
     DKINS numeric(15,3) not null default 0,

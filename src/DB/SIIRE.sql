@@ -1,4 +1,3 @@
--- keep
 create table if not exists SIIRE (
     CD integer not null default 0,
     HAHOU integer not null default 0,

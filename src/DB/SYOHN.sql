@@ -1,4 +1,3 @@
--- keep
 create table if not exists SYOHN (
     DELDATE integer not null default 0,
     KINKYU integer not null default 0,

@@ -1,4 +1,3 @@
--- keep
 create table if not exists TAXMF (
     ZDATE integer not null default 0,
     KAISYA integer not null default 0,

@@ -1,4 +1,3 @@
--- keep
 create table if not exists TRTZM (
     KAISYA integer not null default 0,
     S_DATE integer not null default 0,

@@ -1,4 +1,3 @@
--- keep
 create table if not exists TRTZT (
     KAISYA integer not null default 0,
     DDATE integer not null default 0,

@@ -1,4 +1,3 @@
--- keep
 -- 売上伝票の明細（行 LINE）とセットの構成（親の LINE、構成の行 BGYO）
 create table if not exists URTZM (
     KAISYA integer not null default 0,

@@ -1,4 +1,3 @@
--- keep
 -- 売上伝票の合計（伝票ごとに合計行 GYO の数だけ）
 create table if not exists URTZT (
     KAISYA integer not null default 0,
