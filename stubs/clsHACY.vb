@@ -1,4 +1,4 @@
-' スタブ：メーカーの clsHACY ライブラリの代わり（列は PostgreSQL の表）
+' スタブ：メーカーの clsHACY ライブラリ（発注伝票：見出し HACYT、明細 HACYM）の代わり
 Namespace clsHACY
 
     Public Class ClsHACY

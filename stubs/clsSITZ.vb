@@ -1,4 +1,4 @@
-' スタブ：メーカーの clsSITZ ライブラリの代わり（列は PostgreSQL の表）
+' スタブ：メーカーの clsSITZ ライブラリ（仕入・返品伝票：見出し SITZT、明細 SITZM）の代わり
 Namespace clsSITZ
 
     Public Class ClsSITZ

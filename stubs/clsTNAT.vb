@@ -1,4 +1,4 @@
-' スタブ：メーカーの clsTNAT ライブラリの代わり（列は PostgreSQL の表）
+' スタブ：メーカーの clsTNAT ライブラリ（棚卸伝票：見出し TNATZT、明細 TNATZM）の代わり
 Namespace clsTNAT
 
     Public Class ClsTNAT

@@ -1,4 +1,4 @@
-' スタブ：メーカーの cls共通 ライブラリの代わり（列は PostgreSQL の表）
+' スタブ：メーカーの cls共通 ライブラリ（税計算・端数処理・JAN 管理）の代わり
 Namespace cls共通
 
     Public Class mclsTAX
