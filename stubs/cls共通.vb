@@ -42,8 +42,16 @@ Namespace cls共通
     Public Class mClsＪＡＮ管理
         Public mlngInJAN As Long
         Public mlngOutJAN As Long
+        ' 12 桁の mlngInJAN にチェックデジット（モジュラス 10 ウェイト 3-1）を付けて 13 桁の mlngOutJAN へ
         Public Function fncＪＡＮ_Chk_Add() As Boolean
-            Throw New NotImplementedException()
+            If mlngInJAN < 0 OrElse mlngInJAN > 999999999999 Then Return False
+            Dim strJAN As String = mlngInJAN.ToString("000000000000")
+            Dim intSum As Integer = 0
+            For i As Integer = 0 To 11
+                intSum += CInt(strJAN.Substring(i, 1)) * If(i Mod 2 = 0, 1, 3)
+            Next
+            mlngOutJAN = mlngInJAN * 10 + (10 - intSum Mod 10) Mod 10
+            Return True
         End Function
     End Class
 End Namespace
