@@ -23,10 +23,14 @@ Public Class frmErrMsg
         Me.Controls.Add(btnOK)
     End Sub
 
-    Private Sub frmErrMsg_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
+    ''' <summary>
+    ''' 呼出し元が最後に設定したフォルダー・ファイルを表示する（表示中でも書き換える）
+    ''' </summary>
+    Public Shadows Sub Show()
         lblMsg.Text = "取込めないデータがありました。" & vbCrLf & _
                       "フォルダー：" & gstrDir & vbCrLf & _
                       "ファイル　：" & gstrFile
+        MyBase.Show()
     End Sub
 
     Private Sub btnOK_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnOK.Click

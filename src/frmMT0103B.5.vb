@@ -89,6 +89,12 @@ Partial Public Class frmMT0103B
 			End If
 		End If
 
+        ' A transfer's store pair (field 3) is its slip's key: a new pair writes the pending slip.
+        If 0 < mint移動出行番号 AndAlso (strKbn = "40" Or strKbn = "41") AndAlso strRowData(3) <> mstr前回移動 Then
+            blnRet = fnc移動_1伝票_Insert()
+            mint移動出行番号 = 0
+        End If
+
         ' Stocktake, transfer and disposal slips are split by line count, not by slip number.
         ' Disposal uses the same limit as transfers.
         If gintMax棚卸行番号 <= mint棚卸行番号 Then
@@ -108,6 +114,7 @@ Partial Public Class frmMT0103B
     End Sub
 
     Private mstr前回Key As String = ""
+    Private mstr前回移動 As String = ""
 
     ''' <summary>
     ''' 店番・号機（伝票のキー）が前のレコードと変わったら True（最初のレコードは False）
@@ -485,6 +492,7 @@ Partial Public Class frmMT0103B
                 ' Transfer and disposal numbers are incremented before the add, so they start at
                 ' 1.
                 mint移動出行番号 += 1
+                mstr前回移動 = strRowData(3)
                 intRet = fncAdd移動明細(strRowData, gobjSYOHN.mudtSYOHN(0), mint移動出行番号, intHacyErrStatus)
                 If intRet = -1 Then
                     '----------------------------------
@@ -594,7 +602,7 @@ Partial Public Class frmMT0103B
             Using sr As New System.IO.StreamReader( _
                                             System.IO.File.Open(strSocFile, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.None) _
                                            , System.Text.Encoding.Default)
-                Using sw As New System.IO.StreamWriter(strAppendFileName, True, If(System.Text.Encoding.Default.GetPreamble().Length = 0, System.Text.Encoding.Default, New System.Text.UTF8Encoding(False))) With {.NewLine = vbCrLf}
+                Using sw As New System.IO.StreamWriter(strAppendFileName, True, System.Text.Encoding.Default) With {.NewLine = vbCrLf}
                     While sr.EndOfStream = False
                         str1Line = sr.ReadLine()
                         If str1Line.Length > 0 Then

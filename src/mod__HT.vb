@@ -50,7 +50,7 @@ Module mod売上HT
         Try
             'ファイルを開く
             Dim fs As IO.Stream = New IO.FileStream(strFileName, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.None)
-            Using sr As New IO.StreamReader(fs, System.Text.Encoding.GetEncoding("Shift_JIS"))
+            Using sr As New IO.StreamReader(fs, System.Text.Encoding.Default)
                 Do While sr.Peek() <> -1
                     str1Line = sr.ReadLine                                 '1行読込み
                     ' The length check counts Shift_JIS bytes, not characters, so a double-byte

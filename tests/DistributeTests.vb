@@ -5,7 +5,7 @@ Public Class DistributeTests
 
     Private Shared Function CsvLines(ByVal strDir As String, ByVal strName As String) As String()
         Dim f As String = Path.Combine(strDir, strName)
-        Return If(File.Exists(f), File.ReadAllLines(f), New String() {})
+        Return If(File.Exists(f), File.ReadAllLines(f, ProgramRun.Sjis), New String() {})
     End Function
 
     ' HSEND.CSV の商品行（区分 1）の商品コード
@@ -24,7 +24,7 @@ Public Class DistributeTests
             ' 部門 10 は変換表（その他名 75）で 5 になり、外税コード 9 は部門の消費税区分 3 になる
             Db.Exec("insert into BUMON (KAISYA, CD, URITAX, NM) values (1, 10, 3, 'B10')")
             Db.Exec("insert into SNAME (KAISYA, MAIN, SUB, VALUE1) values (1, 75, 10, 5)")
-            Db.Exec("insert into SSYOHN (KAISYA, TENPO, CD, BUMON, URITAX, UKIN, NM) values (1, 1, 4901234567890, 10, 9, 198.75, 'A'), (1, 1, 4901234567891, 20, 2, 300, 'B')")
+            Db.Exec("insert into SSYOHN (KAISYA, TENPO, CD, BUMON, URITAX, UKIN, NM) values (1, 1, 4901234567890, 10, 9, 198.75, '緑茶'), (1, 1, 4901234567891, 20, 2, 300, 'B')")
             Db.Exec("insert into SBUMON (KAISYA, CD, URITAX, NM) values (1, 10, 1, 'B10')")
             Db.Exec("insert into SFSCKEY (KAISYA, TENPO, PATTERN, PAGE, KEY_NO, KEY_CD, BACKCOLOR) values (1, 1, 1, 1, 1, 11, 'RED'), (1, 1, 1, 1, 2, 12, 'BLUE'), (1, 1, 2, 1, 1, 21, '')")
             run.Start()
@@ -35,6 +35,7 @@ Public Class DistributeTests
                 Dim hsend() As String = CsvLines(d, "HSEND.CSV")
                 Assert.Equal(3, hsend.Length)
                 Assert.StartsWith("1,0,4901234567890,0,5,0,0,0,0,3,0,0,198,", hsend(0))
+                Assert.Contains(",緑茶,", hsend(0))
                 Assert.StartsWith("1,0,4901234567891,0,20,0,0,0,0,2,0,0,300,", hsend(1))
                 Assert.StartsWith("2,0,5,0,", hsend(2))
                 Dim psend() As String = CsvLines(d, "PSEND.CSV")

@@ -1,14 +1,5 @@
 ' 仕事 2（発注 20）：ハンディーの発注レコードが fnc発注処理 → clsHACF で発注ファイル HACF の行になる
-Imports System.Text
-
 Public Class HacfTests
-
-    ' 86 桁のレコード（区分2 店番4 号機3 汎用8 JAN13 数量5 日付6 時刻6 担当6 仕入先5 帳合先5 原価11 売価11 部門FLG1）
-    Private Shared Function Rec(ByVal strKbn As String, ByVal lngJAN As Long, ByVal intKosu As Integer, _
-                                Optional ByVal intGenka As Integer = 0, Optional ByVal intBaika As Integer = 0) As String
-        Return strKbn & "0001" & "001" & "00250415" & lngJAN.ToString("0000000000000") & intKosu.ToString("00000") & _
-               "250410" & "101500" & "000007" & "00000" & "00000" & intGenka.ToString("00000000000") & intBaika.ToString("00000000000") & "0"
-    End Function
 
     Private Shared Sub Seed()
         Db.Exec("insert into TENPO (KAISYA, CD, NM) values (1, 1, '本店')")
@@ -23,7 +14,7 @@ Public Class HacfTests
 
     Private Shared Function HtErr(ByVal run As ProgramRun) As String
         Dim f As String = Path.Combine(run.HandyDir, "HtErr.dat")
-        Return If(File.Exists(f), File.ReadAllText(f, Encoding.UTF8), "")
+        Return If(File.Exists(f), File.ReadAllText(f, ProgramRun.Sjis), "")
     End Function
 
     <Fact>
@@ -32,7 +23,7 @@ Public Class HacfTests
             Seed()
             run.Start()
             Assert.True(run.WaitFor(Function() Directory.Exists(Path.Combine(run.HandyDir, "Data_Bak"))), run.Log)
-            run.PutHandyFile("192.168.0.11", "001HT.dat", Rec("20", 4900000000011, 12), Rec("20", 4900000000028, 5, 150, 298), Rec("20", 4900000000035, 3))
+            run.PutHandyFile("192.168.0.11", "001HT.dat", HtRec("20", 1, 1, "00250415", 4900000000011, 12), HtRec("20", 1, 1, "00250415", 4900000000028, 5, 0, 150, 298), HtRec("20", 1, 1, "00250415", 4900000000035, 3))
             Assert.True(run.WaitFor(Function() Db.Scalar("select count(*) from HACF") = 3 AndAlso HtErr(run).Contains("／仕入先未登録")), run.Log & HtErr(run))
 
             Dim dt As DataTable = Db.Rows("select * from HACF where ERFLAG = 0 order by JAN")
@@ -42,7 +33,7 @@ Public Class HacfTests
                 Assert.Equal(501, CInt(r("SIIRE")))
                 Assert.Equal("山田商事", r("SIIRENM"))
                 Assert.Equal(20250415, CInt(r("NDATE")))
-                Assert.Equal(20250410, CInt(r("HDATE")))
+                Assert.Equal(CInt(Today.ToString("yyyyMMdd")), CInt(r("HDATE")))
                 Assert.Equal(1, CInt(r("TENPO")))
                 Assert.Equal(7L, CLng(r("TANTO")))
                 Assert.Equal(2, CInt(r("HAHOU")))
@@ -56,7 +47,7 @@ Public Class HacfTests
             ' 記録のフラグは C（控えの HtALL.dat）
             Dim strBak As String = Path.Combine(run.HandyDir, "Data_Bak", "HtALL.dat")
             Assert.True(run.WaitFor(Function() File.Exists(strBak)), run.Log)
-            Assert.Equal({"C", "C", "C"}, File.ReadAllLines(strBak).Select(Function(l) l.Substring(0, 1)).ToArray())
+            Assert.Equal("CCC", run.Flags())
         End Using
     End Sub
 
@@ -67,11 +58,11 @@ Public Class HacfTests
             run.Mate = "2"
             run.Start()
             Assert.True(run.WaitFor(Function() Directory.Exists(Path.Combine(run.HandyDir, "Data_Bak"))), run.Log)
-            run.PutHandyFile("192.168.0.11", "001HT.dat", Rec("20", 4900000000011, 12))
+            run.PutHandyFile("192.168.0.11", "001HT.dat", HtRec("20", 1, 1, "00250415", 4900000000011, 12))
             Dim strBak As String = Path.Combine(run.HandyDir, "Data_Bak", "HtALL.dat")
             Assert.True(run.WaitFor(Function() File.Exists(strBak) AndAlso HtErr(run).Contains("／発注データ")), run.Log & HtErr(run))
             Assert.Equal(0L, CLng(Db.Scalar("select count(*) from HACF")))
-            Assert.StartsWith("E", File.ReadAllText(strBak))
+            Assert.Equal("E", run.Flags())
         End Using
     End Sub
 

@@ -1,18 +1,9 @@
 ' 仕事 2：ハンディの *HT.dat（棚卸 10/11、売価変更 30、不正レコード、フラグ B/C/E、結果表示）
-Imports System.Text
-
 Public Class HandyTests
 
     Private Const IP As String = "192.168.1.10"
     Private Const JAN_A As Long = 4900000000011
     Private Const JAN_SET As Long = 4900000000028
-
-    ' 区分2 店番4 号機3 汎用8 JAN13 数量5 日付6 時刻6 担当6 仕入先5 帳合先5 原価11 売価11 部門FLG1
-    Private Shared Function Rec(ByVal strKbn As String, ByVal intTenpo As Integer, ByVal lngJan As Long, ByVal intKosu As Integer, _
-                                Optional ByVal intBaika As Integer = 0, Optional ByVal intHtno As Integer = 1) As String
-        Return strKbn & intTenpo.ToString("0000") & intHtno.ToString("000") & "00000001" & lngJan.ToString("0000000000000") & intKosu.ToString("00000") & _
-               Today.ToString("yyMMdd") & "093000" & "000007" & Space(5) & Space(5) & "00000000000" & intBaika.ToString("00000000000") & "0"
-    End Function
 
     ' 店舗 1、部門 10（税 10%）、単品 A と、構成 2 品のセット品
     Private Shared Sub SeedMasters()
@@ -26,19 +17,12 @@ Public Class HandyTests
                 "(1, 1, @p0, 1, 4900000000035, 2, 50, 80), (1, 1, @p0, 2, 4900000000042, 1, 70, 90)", JAN_SET)
     End Sub
 
-    Private Shared Function Flags(ByVal run As ProgramRun) As String
-        Dim f As String = Path.Combine(run.HandyDir, "Data_Bak", "HtALL.dat")
-        If Not File.Exists(f) Then Return ""
-        Dim s As String = File.ReadAllText(f, Encoding.ASCII)
-        Return String.Concat(s.Split(New String() {vbCrLf}, StringSplitOptions.RemoveEmptyEntries).Select(Function(l) l.Substring(0, 1)))
-    End Function
-
     <Fact>
     Public Sub HtDat_StocktakeAndPriceChange_BecomeSlipBaihenAndFlags()
         Using run As New ProgramRun()
             SeedMasters()
             run.Start()
-            run.PutHandyFile(IP, "0001HT.dat", Rec("10", 1, JAN_A, 5, 250), Rec("10", 1, JAN_SET, 3), Rec("30", 1, JAN_A, 0, 180))
+            run.PutHandyFile(IP, "0001HT.dat", HtRec("10", 1, 1, "00000001", JAN_A, 5, intBaika:=250), HtRec("10", 1, 1, "00000001", JAN_SET, 3), HtRec("30", 1, 1, "00000001", JAN_A, 0, intBaika:=180))
             Assert.True(run.WaitFor(Function() run.Log.Contains("送信処理 終了")), run.Log)
             Assert.True(run.Log.Contains("対象件数=3    不正件数=0    書込失敗件数=0"), run.Log)
 
@@ -55,9 +39,9 @@ Public Class HandyTests
             Assert.Equal(6D, CDec(dtbM.Rows(2)("kosu")))          ' 構成１：2 × 3
             Assert.Equal(CInt(dtbM.Rows(1)("gyo")), CInt(dtbM.Rows(3)("gyo")))
 
-            ' 売価変更は１行、固定長のまま（BOM なし、CR LF）
-            Assert.Equal(Rec("30", 1, JAN_A, 0, 180) & vbCrLf, File.ReadAllText(Path.Combine(run.HandyDir, "HtBaihen.dat"), Encoding.ASCII))
-            Assert.Equal("CCC", Flags(run))
+            ' 売価変更は１行、固定長のまま（先頭から記録で BOM なし、CR LF）
+            Assert.Equal(ProgramRun.Sjis.GetBytes(HtRec("30", 1, 1, "00000001", JAN_A, 0, intBaika:=180) & vbCrLf), File.ReadAllBytes(Path.Combine(run.HandyDir, "HtBaihen.dat")))
+            Assert.Equal("CCC", run.Flags())
             Assert.False(File.Exists(Path.Combine(run.HandyDir, "HtErr.dat")))
             Assert.True(File.Exists(Path.Combine(run.HandyDir, IP, "Data_Bak", "0001HT.dat")))
         End Using
@@ -71,14 +55,14 @@ Public Class HandyTests
         Using run As New ProgramRun() With {.ErrOK = strErrOK}
             SeedMasters()
             run.Start()
-            Dim strBadQty As String = Rec("10", 1, JAN_A, 5).Remove(30, 5).Insert(30, "00A05")
-            run.PutHandyFile(IP, "0002HT.dat", Rec("30", 1, 4900000000998, 0, 100), Rec("30", 9, JAN_A, 0, 100), _
-                             Rec("99", 1, JAN_A, 1), strBadQty, Rec("10", 1, 4900000000998, 4))
+            Dim strBadQty As String = HtRec("10", 1, 1, "00000001", JAN_A, 5).Remove(30, 5).Insert(30, "00A05")
+            run.PutHandyFile(IP, "0002HT.dat", HtRec("30", 1, 1, "00000001", 4900000000998, 0, intBaika:=100), HtRec("30", 9, 1, "00000001", JAN_A, 0, intBaika:=100), _
+                             HtRec("99", 1, 1, "00000001", JAN_A, 1), strBadQty, HtRec("10", 1, 1, "00000001", 4900000000998, 4))
             Assert.True(run.WaitFor(Function() run.Log.Contains("送信処理 終了")), run.Log)
             Assert.True(run.Log.Contains("対象件数=5    不正件数=5    書込失敗件数=0"), run.Log)
-            Assert.Equal(strFlags, Flags(run))
+            Assert.Equal(strFlags, run.Flags())
 
-            Dim strErr As String() = File.ReadAllLines(Path.Combine(run.HandyDir, "HtErr.dat"), Encoding.UTF8)
+            Dim strErr As String() = File.ReadAllLines(Path.Combine(run.HandyDir, "HtErr.dat"), ProgramRun.Sjis)
             Assert.Equal(5, strErr.Length)
             Assert.Contains("　／商品未登録,本店", strErr(0))
             Assert.StartsWith("30,0009,", strErr(1))
@@ -100,12 +84,12 @@ Public Class HandyTests
             SeedMasters()
             Db.Exec("update SYSTM set TADENGYO = 2")
             run.Start()
-            run.PutHandyFile(IP, "0003HT.dat", Rec("10", 1, JAN_A, 1), Rec("11", 1, JAN_A, 2), Rec("10", 1, JAN_A, 3), Rec("10", 1, JAN_A, 4, 0, 2))
+            run.PutHandyFile(IP, "0003HT.dat", HtRec("10", 1, 1, "00000001", JAN_A, 1), HtRec("11", 1, 1, "00000001", JAN_A, 2), HtRec("10", 1, 1, "00000001", JAN_A, 3), HtRec("10", 1, 2, "00000001", JAN_A, 4))
             Assert.True(run.WaitFor(Function() run.Log.Contains("送信処理 終了")), run.Log)
             Dim dtb As DataTable = Db.Rows("select t.HTNO, t.DENP, string_agg(m.KOSU::int::text, ',' order by m.GYO) as k " & _
                                            "from TNATZT t join TNATZM m using (KAISYA, TENPO, HTNO, DENP, KUBN) group by t.HTNO, t.DENP order by 1, 2")
             Assert.Equal({"1/1:1,2", "1/2:3", "2/1:4"}, dtb.Rows.Cast(Of DataRow).Select(Function(r) r("htno").ToString & "/" & r("denp").ToString & ":" & r("k").ToString).ToArray())
-            Assert.Equal("CCCC", Flags(run))
+            Assert.Equal("CCCC", run.Flags())
         End Using
     End Sub
 

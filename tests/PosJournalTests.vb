@@ -15,7 +15,7 @@ Public Class PosJournalTests
 
     Private Shared Sub PutJanal(ByVal strDir As String, ByVal ParamArray strLines() As String)
         Dim f As String = Path.Combine(strDir, "261215.part")
-        File.WriteAllText(f, String.Join(vbCrLf, strLines) & vbCrLf)
+        File.WriteAllText(f, String.Join(vbCrLf, strLines) & vbCrLf, ProgramRun.Sjis)
         File.Move(f, Path.Combine(strDir, "261215-JANAL.TXT"))
     End Sub
 
@@ -31,15 +31,15 @@ Public Class PosJournalTests
             Assert.True(run.WaitFor(Function() Directory.GetFiles(d).Length = 0 AndAlso CInt(Db.Scalar("select EOD_CNT from REGMF")) = 1), run.Log)
             Assert.Equal(3, File.ReadAllLines(jnl).Length)
 
-            ' 同じジャーナルに 1 行足して再送：既にある 3 行は足さない
-            PutJanal(d, lines.Concat({JanalLine(4, "CASH    300")}).ToArray())
+            ' 同じジャーナルに 1 行（Shift_JIS の半角カナ）足して再送：既にある 3 行は足さない
+            PutJanal(d, lines.Concat({JanalLine(4, "ｾｯｹﾝ    110")}).ToArray())
             Assert.True(run.WaitFor(Function() Directory.GetFiles(d).Length = 0), run.Log)
             Dim jnlLines() As String = File.ReadAllLines(jnl)
             Assert.Equal(4, jnlLines.Length)
             Assert.Equal(("26121501" & vbTab & "00001" & vbTab & "001" & vbTab & "09300000" & vbTab & "001" & vbTab & "01" & vbTab & "ITEM A  100").PadRight(75), jnlLines(0))
-            Assert.StartsWith("26121501" & vbTab & "00001" & vbTab & "001" & vbTab & "09300000" & vbTab & "004", jnlLines(3))
-            ' 1 行 75 バイト + CR LF（MakeIndex が件数を 77 バイトで割って求める）、先頭は UTF-8 の BOM
-            Assert.Equal(3L + 4 * 77, New FileInfo(jnl).Length)
+            Assert.StartsWith("26121501" & vbTab & "00001" & vbTab & "001" & vbTab & "09300000" & vbTab & "004" & vbTab & "01" & vbTab & "ｾｯｹﾝ    110", jnlLines(3))
+            ' 1 行 Shift_JIS で 75 バイト + CR LF（MakeIndex が件数を 77 バイトで割って求める）、書くのは UTF-8（BOM と半角カナ 1 字 3 バイト）
+            Assert.Equal(3L + 4 * 77 + 4 * 2, New FileInfo(jnl).Length)
             Assert.True(File.GetAttributes(jnl).HasFlag(FileAttributes.ReadOnly))
             Dim r As DataRow = Db.Rows("select EOD, EOD_CNT, EODDATE from REGMF").Rows(0)
             Assert.Equal({0, 1, CInt(Today.ToString("yyyyMMdd"))}, {CInt(r("EOD")), CInt(r("EOD_CNT")), CInt(r("EODDATE"))})

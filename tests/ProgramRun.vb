@@ -9,6 +9,8 @@ Public Class ProgramRun
     Implements IDisposable
 
     Public Shared ReadOnly Root As String = FindRoot()
+    ' プログラムの既定の文字コード（LC_ALL=ja_JP.SJIS で Shift_JIS、日本語 Windows の ANSI と同じ）
+    Public Shared ReadOnly Sjis As Encoding = Encoding.GetEncoding("Shift_JIS")
     Public ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "mt0103b-" & Guid.NewGuid().ToString("N").Substring(0, 8))
     Public ReadOnly FtpRoot As String = Path.Combine(Dir, "FtpRoot")
     Public ReadOnly LogDir As String = Path.Combine(Dir, "Log")
@@ -48,13 +50,12 @@ Public Class ProgramRun
     End Sub
 
     Public Sub WriteSettings()
-        Dim sjis As Encoding = Encoding.GetEncoding("Shift_JIS")
         Dim ini As String = Path.Combine(Dir, "INI")
         File.WriteAllText(Path.Combine(ini, "MT0103_集配信.xml"), _
             "<?xml version=""1.0"" encoding=""Shift_JIS""?><XmlData><XmlRadioHandy>" & RadioHandy & "</XmlRadioHandy><XmlPos>" & Pos & _
-            "</XmlPos><XmlFtpRoot>" & FtpRoot & "</XmlFtpRoot><XmlKaisya>1</XmlKaisya><XmlShow>1</XmlShow><XmlTenpoTitle>店舗</XmlTenpoTitle></XmlData>", sjis)
-        Dim strHandy As String = File.ReadAllText(Path.Combine(ini, "Handy_B.xml"), sjis)
-        File.WriteAllText(Path.Combine(ini, "Handy_B.xml"), System.Text.RegularExpressions.Regex.Replace(strHandy, "<XmlErrOK>.*?</XmlErrOK>", "<XmlErrOK>" & ErrOK & "</XmlErrOK>"), sjis)
+            "</XmlPos><XmlFtpRoot>" & FtpRoot & "</XmlFtpRoot><XmlKaisya>1</XmlKaisya><XmlShow>1</XmlShow><XmlTenpoTitle>店舗</XmlTenpoTitle></XmlData>", Sjis)
+        Dim strHandy As String = File.ReadAllText(Path.Combine(ini, "Handy_B.xml"), Sjis)
+        File.WriteAllText(Path.Combine(ini, "Handy_B.xml"), System.Text.RegularExpressions.Regex.Replace(strHandy, "<XmlErrOK>.*?</XmlErrOK>", "<XmlErrOK>" & ErrOK & "</XmlErrOK>"), Sjis)
         File.WriteAllText(Path.Combine(ini, "共通設定.xml"), _
             "<?xml version=""1.0"" encoding=""utf-8""?><XmlIni><Xml会社>1</Xml会社><Xml店舗>1</Xml店舗><Xml端末>1</Xml端末>" & _
             "<Xmlオラクル>" & Db.ConnectionString & "</Xmlオラクル><XmlLOG_PATH>" & LogDir & "</XmlLOG_PATH><XmlLOG>1</XmlLOG><XmlMATE>" & Mate & "</XmlMATE></XmlIni>")
@@ -65,6 +66,7 @@ Public Class ProgramRun
         WriteSettings()
         Dim psi As New ProcessStartInfo("mono", "MT0103B.exe " & strArgs) With {.WorkingDirectory = Dir, .UseShellExecute = False}
         psi.EnvironmentVariables("MONO_IOMAP") = "all"
+        psi.EnvironmentVariables("LC_ALL") = "ja_JP.SJIS"
         Process = Process.Start(psi)
     End Sub
 
@@ -85,15 +87,22 @@ Public Class ProgramRun
     Public ReadOnly Property Log As String
         Get
             Dim f As String = Path.Combine(LogDir, Today.ToString("yyyyMMdd_") & "MT0103B.LOG")
-            Return If(File.Exists(f), File.ReadAllText(f), "")
+            Return If(File.Exists(f), File.ReadAllText(f, Sjis), "")
         End Get
     End Property
+
+    ' 処理の済んだ HtALL.dat（Handy\Data_Bak）の各レコードのフラグ
+    Public Function Flags() As String
+        Dim f As String = Path.Combine(HandyDir, "Data_Bak", "HtALL.dat")
+        If Not File.Exists(f) Then Return ""
+        Return String.Concat(File.ReadAllText(f, Sjis).Split(New String() {vbCrLf}, StringSplitOptions.RemoveEmptyEntries).Select(Function(l) l.Substring(0, 1)))
+    End Function
 
     ' 端末のファイルを Handy\<IP>\ に置く（CR LF、Shift_JIS）
     Public Sub PutHandyFile(ByVal strIP As String, ByVal strName As String, ByVal ParamArray strLines() As String)
         Dim d As String = Path.Combine(HandyDir, strIP)
         Directory.CreateDirectory(d)
-        File.WriteAllText(Path.Combine(d, strName & ".tmp"), String.Join(vbCrLf, strLines) & vbCrLf, Encoding.GetEncoding("Shift_JIS"))
+        File.WriteAllText(Path.Combine(d, strName & ".tmp"), String.Join(vbCrLf, strLines) & vbCrLf, Sjis)
         File.Move(Path.Combine(d, strName & ".tmp"), Path.Combine(d, strName))
     End Sub
 
@@ -110,6 +119,16 @@ Public Class ProgramRun
 End Class
 
 ' テスト用 DB への直接の読み書き（値は @p0, @p1 …）
+' ハンディの１レコード：Handy_B.xml の 86 桁（区分2 店番4 号機3 汎用8 JAN13 数量5 日付6 時刻6 担当6 仕入先5 帳合先5 原価11 売価11 部門FLG1）、
+' 日付は今日、担当 7、仕入先は帳合先にも
+Public Module Handy
+    Public Function HtRec(ByVal strKbn As String, ByVal intTenpo As Integer, ByVal intHtno As Integer, ByVal strHanyo As String, ByVal lngJan As Long, ByVal intKosu As Integer, _
+                          Optional ByVal intSiire As Integer = 0, Optional ByVal intGenka As Integer = 0, Optional ByVal intBaika As Integer = 0) As String
+        Return strKbn & intTenpo.ToString("D4") & intHtno.ToString("D3") & strHanyo & lngJan.ToString("D13") & intKosu.ToString("D5") & Today.ToString("yyMMdd") & _
+               "120000" & "000007" & intSiire.ToString("D5") & intSiire.ToString("D5") & intGenka.ToString("D11") & intBaika.ToString("D11") & "0"
+    End Function
+End Module
+
 Public Module Db
     Public ReadOnly Name As String = If(Environment.GetEnvironmentVariable("MT0103B_TEST_DB"), "mt0103b_test")
     Public ReadOnly ConnectionString As String = "Host=127.0.0.1;Port=5432;Username=mate;Password=mate;Database=" & Name

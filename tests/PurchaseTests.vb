@@ -4,14 +4,6 @@ Public Class PurchaseTests
     Private Const JAN1 As Long = 4900000000011L   ' 外税の商品（部門 10）
     Private Const JAN2 As Long = 4900000000028L   ' 税区分 9 → 部門 20 の内税
     Private Const JAN3 As Long = 4900000000035L   ' 税区分 9 → 部門 30（未登録）
-    Private Const JANS As Long = 4900000000042L   ' セット品（構成 2 品）
-
-    ' 区分2 店番4 号機3 汎用（伝票）8 JAN13 数量5 日付6 時刻6 担当6 仕入先5 帳合先5 原価11 売価11 部門FLG1
-    Private Shared Function Rec(ByVal strKbn As String, ByVal intDenp As Integer, ByVal lngJan As Long, ByVal intKosu As Integer, _
-                                ByVal intSiire As Integer, Optional ByVal intGenka As Integer = 0, Optional ByVal intBaika As Integer = 0) As String
-        Return strKbn & "0001" & "001" & intDenp.ToString("D8") & lngJan.ToString("D13") & intKosu.ToString("D5") & Today.ToString("yyMMdd") & _
-               "120000" & "000007" & intSiire.ToString("D5") & intSiire.ToString("D5") & intGenka.ToString("D11") & intBaika.ToString("D11") & "0"
-    End Function
 
     ' 店舗 1、仕入先 100（消費税計算 1）、部門 10（外税）・20（内税）、税率 10％、商品 JAN1・JAN2・JAN3
     Private Shared Sub Seed()
@@ -33,13 +25,6 @@ Public Class PurchaseTests
         Return Db.Rows("select * from SITZM where KUBN = @p0 and DENP = @p1 order by GYO, BGYO", intKubn, intDenp)
     End Function
 
-    ' 処理の済んだ HtALL.dat（Data_Bak）の各レコードのフラグ
-    Private Shared Function Flags(ByVal run As ProgramRun) As String
-        Dim f As String = Path.Combine(run.HandyDir, "Data_Bak", "HtALL.dat")
-        If Not File.Exists(f) Then Return ""
-        Return String.Concat(File.ReadAllText(f).Split(New String() {vbCrLf}, StringSplitOptions.RemoveEmptyEntries).Select(Function(l) l.Substring(0, 1)))
-    End Function
-
     Private Shared Sub RunFile(ByVal run As ProgramRun, ByVal ParamArray strLines() As String)
         run.Start()
         run.PutHandyFile("192.168.1.10", "0001HT.dat", strLines)
@@ -50,7 +35,7 @@ Public Class PurchaseTests
     Public Sub Mate1_PurchaseOfTwoLinesAndReturn_BecomeTwoSlipsWithTax()
         Using run As New ProgramRun()
             Seed()
-            RunFile(run, Rec("21", 101, JAN1, 3, 100), Rec("21", 101, JAN2, 2, 100, 220, 330), Rec("50", 201, JAN1, 1, 100))
+            RunFile(run, HtRec("21", 1, 1, "00000101", JAN1, 3, 100), HtRec("21", 1, 1, "00000101", JAN2, 2, 100, 220, 330), HtRec("50", 1, 1, "00000201", JAN1, 1, 100))
             Dim t As DataTable = Slips()
             ' 仕入：外税 3×100 と 内税 2×220（税抜 200）。消費税は外税対象 300 の 10％
             Assert.Equal({1, 101, 1, 100, 5D, 700D, 740D, 300D, 400D, 30D, 2}, _
@@ -63,54 +48,7 @@ Public Class PurchaseTests
             ' 返品：区分 2
             Assert.Equal({2, 201, 1D, 100D, 10D}, {t.Rows(1)("KUBN"), t.Rows(1)("DENP"), t.Rows(1)("TKOSU"), t.Rows(1)("TDKEI"), t.Rows(1)("TAXKIN")})
             Assert.Equal(1, Lines(2, 201).Rows.Count)
-            Assert.Equal("CCC", Flags(run))
-        End Using
-    End Sub
-
-    ' レコードを Handy_B.xml の桁で項目に分ける（subToArrayHtFormat と同じ）
-    Private Shared Function Fields(ByVal strRec As String) As String()
-        Dim w() As Integer = {2, 4, 3, 8, 13, 5, 6, 6, 6, 5, 5, 11, 11, 1}
-        Dim f(13) As String
-        Dim x As Integer = 0
-        For i As Integer = 0 To 13
-            f(i) = strRec.Substring(x, w(i))
-            x += w(i)
-        Next
-        Return f
-    End Function
-
-    <Fact>
-    Public Sub Mate1_SlipOverSystemLineLimit_IsSplitWithItsSetComponentsAndTaxShare()
-        Using run As New ProgramRun()
-            Seed()
-            Dim intToday As Integer = CInt(Today.ToString("yyyyMMdd"))
-            Db.Exec("update SYSTM set SIDENGYO = 2")
-            Db.Exec("insert into SYOHN (KAISYA, TENPO, CD, NM, BUMON, SIRTAX, DKIN, UKIN, SETKUB) values (1, 1, @p0, 'セット', 10, 0, 300, 500, 1)", JANS)
-            Db.Exec("insert into SETMF (KAISYA, TENPO, CD, GYO, JAN, KOSU, DKIN, UKIN) values (1, 1, @p0, 1, 4900000000059, 2, 50, 80), (1, 1, @p0, 2, 4900000000066, 1, 200, 340)", JANS)
-            ' 同じキーに伝票 101 がもうあるので 102、分けた残りは 103
-            Db.Exec("insert into SITZT (KAISYA, S_DATE, TENPO, KUBN, SIIRE, DENP) values (1, @p0, 1, 1, 100, 101)", intToday)
-            gintIni会社 = 1 : gintNowKaisya = 1 : gintPC処理日 = intToday
-            gobjCommDB.Xml初期設定.Xmlオラクル = Db.ConnectionString
-            Assert.Equal("", fncInitDB())
-            glstBoxLog = New Windows.Forms.ListBox
-            For Each r As String In {Rec("21", 101, JAN1, 3, 100), Rec("21", 101, JAN2, 2, 100, 220, 330), Rec("21", 101, JANS, 1, 100)}
-                Dim f() As String = Fields(r)
-                gobjSYOHN.sub商品_Clear_All()
-                gobjSYOHN.mudtSYOHN(0).mintKAISYA = 1
-                gobjSYOHN.mudtSYOHN(0).mintTENPO = 1
-                gobjSYOHN.mudtSYOHN(0).mlngCD = CLng(f(4))
-                Assert.True(gobjSYOHN.fnc商品_get())
-                Assert.Equal(0, fncAdd仕入明細(f, gobjSYOHN.mudtSYOHN(0), 0))
-            Next
-            Assert.True(fnc仕入_1伝票_Insert())
-            ' 消費税 60（外税 600 の 10％）は外税対象 300 ずつで 30 と 30
-            Dim t As DataTable = Db.Rows("select DENP, GYO, TDKEI, SZEI_TAISYO_D, UZEI_TAISYO_D, TAXKIN from SITZT where DENP > 101 order by DENP")
-            Assert.Equal({102, 2, 700D, 300D, 400D, 30D}, t.Rows(0).ItemArray)
-            Assert.Equal({103, 1, 300D, 300D, 0D, 30D}, t.Rows(1).ItemArray)
-            Assert.Equal({JAN1, JAN2}, Lines(1, 102).Rows.Cast(Of DataRow)().Select(Function(m) m("JAN")).ToArray())
-            Dim s As DataTable = Lines(1, 103)
-            Assert.Equal({JANS, 4900000000059L, 4900000000066L}, s.Rows.Cast(Of DataRow)().Select(Function(m) m("JAN")).ToArray())
-            Assert.Equal({1, 1, 1, 0, 1, 2, 2D, 100D}, {s.Rows(0)("GYO"), s.Rows(1)("GYO"), s.Rows(2)("GYO"), s.Rows(0)("BGYO"), s.Rows(1)("BGYO"), s.Rows(2)("BGYO"), s.Rows(1)("KOSU"), s.Rows(1)("DKEI")})
+            Assert.Equal("CCC", run.Flags())
         End Using
     End Sub
 
@@ -118,13 +56,13 @@ Public Class PurchaseTests
     Public Sub Refused_UnknownSupplierOrDepartment_GoToHtErrWithReason()
         Using run As New ProgramRun()
             Seed()
-            RunFile(run, Rec("21", 101, JAN1, 1, 999), Rec("21", 102, JAN3, 1, 100), Rec("50", 201, JAN1, 1, 998))
-            Dim err() As String = File.ReadAllLines(Path.Combine(run.HandyDir, "HtErr.dat"))
+            RunFile(run, HtRec("21", 1, 1, "00000101", JAN1, 1, 999), HtRec("21", 1, 1, "00000102", JAN3, 1, 100), HtRec("50", 1, 1, "00000201", JAN1, 1, 998))
+            Dim err() As String = File.ReadAllLines(Path.Combine(run.HandyDir, "HtErr.dat"), ProgramRun.Sjis)
             Assert.Equal(3, err.Length)
             Assert.Contains("／仕入先未登録", err(0))
             Assert.Contains("／部門未登録", err(1))
             Assert.Contains("／返品先未登録", err(2))
-            Assert.Equal("EEE", Flags(run))
+            Assert.Equal("EEE", run.Flags())
             Assert.Equal(0L, Db.Scalar("select count(*) from SITZT"))
         End Using
     End Sub
@@ -139,9 +77,9 @@ Public Class PurchaseTests
                     "values (1, 20240101, 1, 1, 100, 554, 1, @p0, 5, 5, 10, 0, 80, 88, 150, 165, 20240103), " & _
                     "(1, 20240105, 1, 1, 100, 555, 1, @p0, 10, 4, 10, 0, 90, 99, 150, 165, 20240110)", JAN1)
             run.Mate = "2"
-            RunFile(run, Rec("21", 301, JAN1, 6, 100), Rec("21", 301, JAN2, 1, 100), Rec("50", 302, JAN1, 1, 100))
-            Assert.Contains("／発注未登録 又は 仕入完了", File.ReadAllText(Path.Combine(run.HandyDir, "HtErr.dat")))
-            Assert.Equal("CEC", Flags(run))
+            RunFile(run, HtRec("21", 1, 1, "00000301", JAN1, 6, 100), HtRec("21", 1, 1, "00000301", JAN2, 1, 100), HtRec("50", 1, 1, "00000302", JAN1, 1, 100))
+            Assert.Contains("／発注未登録 又は 仕入完了", File.ReadAllText(Path.Combine(run.HandyDir, "HtErr.dat"), ProgramRun.Sjis))
+            Assert.Equal("CEC", run.Flags())
             Dim m As DataRow = Lines(1, 301).Rows(0)
             Assert.Equal({555, 1, 20240105, 6, CInt(Today.ToString("yyyyMMdd")), 540D, 20240110}, _
                          {m("HDENP"), m("HGYO"), m("HSDATE"), m("HSIKOSU"), m("HSIENDDATE"), m("DKEI"), m("NDATE")})
@@ -158,7 +96,7 @@ Public Class PurchaseTests
             Seed()
             Db.Exec("insert into SNAME (KAISYA, MAIN, SUB, VALUE1) values (1, 999, 95, 1)")
             run.Mate = "2"
-            RunFile(run, Rec("21", 401, JAN1, 2, 100), Rec("22", 401, JAN2, 1, 100, 220, 330), Rec("23", 402, JAN1, 1, 100))
+            RunFile(run, HtRec("21", 1, 1, "00000401", JAN1, 2, 100), HtRec("22", 1, 1, "00000401", JAN2, 1, 100, 220, 330), HtRec("23", 1, 1, "00000402", JAN1, 1, 100))
             Assert.Equal({1, 401, 2, 11, 402, 1}, {Slips().Rows(0)("KUBN"), Slips().Rows(0)("DENP"), Slips().Rows(0)("GYO"), _
                                                    Slips().Rows(1)("KUBN"), Slips().Rows(1)("DENP"), Slips().Rows(1)("GYO")})
             Dim m As DataRow = Lines(1, 401).Rows(0)

@@ -79,10 +79,13 @@ Public Class WindowTests
     Public Sub SinglePass_WithArgument_RunsOnePassAndCloses()
         Using run As New ProgramRun()
             run.Pos = "0"
-            run.PutHandyFile("10.0.0.1", "01HT.dat", "1000010010000000049010000000100001261215120000000010000000000000000000000")
+            Db.Exec("insert into TENPO (KAISYA, CD, NM) values (1, 1, '本店')")
+            Db.Exec("insert into SYOHN (KAISYA, TENPO, CD, NM) values (1, 1, 4900000000011, '単品')")
+            run.PutHandyFile("10.0.0.1", "01HT.dat", HtRec("10", 1, 1, "00000001", 4900000000011, 4))
             run.Start("store1")
             Assert.True(run.Process.WaitForExit(30000), run.Log)
             Assert.True(File.Exists(Path.Combine(run.HandyDir, "10.0.0.1", "Data_Bak", "01HT.dat")), run.Log)
+            Assert.Equal(4D, CDec(Db.Scalar("select KOSU from TNATZM where JAN = 4900000000011")))
             Assert.DoesNotContain("AppStart", run.Log)
         End Using
     End Sub
