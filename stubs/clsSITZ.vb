@@ -127,79 +127,33 @@ Namespace clsSITZ
             Public strMEMO As String
         End Structure
         ' 仕入・返品伝票を書く：見出し SITZT（mudtKey・mudtT）と明細 SITZM（mudtM(1～mintM_udt_Max) を行番号 GYO、
-        ' セット構成 mudtMB(1～mintMB_udt_Max) は親の行番号 GYO と構成行 BGYO）。明細がシステムマスターの
-        ' 仕入伝票行数（SYSTM.SIDENGYO）を超えると伝票を分け、分けた伝票の合計はその明細（ERR 0）から、消費税は
-        ' 外税対象額の割合で分ける。伝票番号が 0 かそのキーで使用済みなら同じキーの最大＋1。
-        ' 発注から起こした明細（HDENP あり）の数量は発注明細 HACYM の仕入済数 SIKOSU に足す。
+        ' セット構成 mudtMB(1～mintMB_udt_Max) は親の行番号 GYO と構成行 BGYO）。同じキーの伝票があれば主キーで失敗する。
+        ' 発注から起こした明細（HDENP あり）の数量は発注明細 HACYM の仕入済数 SIKOSU に足す（発注は FncFindJAN が区分 1 で見つけたもの）。
         Public Function FncSITZ_Insert_Syori() As Boolean
             Return StubDB.InTransaction(mcnnMate, mobjcommDB, "FncSITZ_Insert_Syori", _
                 Sub()
-                    Dim dicSys As New Dictionary(Of String, Object) From {{"KAISYA", mintKaisya}}
-                    Dim dtbSys As DataTable = StubDB.Fill(mcnnMate, "select SIDENGYO from SYSTM where KAISYA = :KAISYA", dicSys)
-                    Dim intGyoMax As Integer = If(dtbSys.Rows.Count > 0, CInt(dtbSys.Rows(0)(0)), 0)
-                    If intGyoMax <= 0 Then intGyoMax = Math.Max(mintM_udt_Max, 1)
-                    Dim intFrom As Integer = 1
-                    Do
-                        Dim intTo As Integer = Math.Min(intFrom + intGyoMax - 1, mintM_udt_Max)
-                        Dim udtT As Data_T = mudtT
-                        If mintM_udt_Max > intGyoMax Then subSumT(udtT, intFrom, intTo)
-                        Dim dicKey As Dictionary(Of String, Object) = StubDB.ValuesOf(mudtKey)
-                        dicKey("KAISYA") = mintKaisya
-                        If intFrom > 1 OrElse mudtKey.intDENP = 0 OrElse StubDB.Exists(mcnnMate, "select 1 from SITZT where KAISYA = :KAISYA and S_DATE = :S_DATE and TENPO = :TENPO and KUBN = :KUBN and SIIRE = :SIIRE and DENP = :DENP", dicKey) Then
-                            dicKey("DENP") = CInt(StubDB.Fill(mcnnMate, "select coalesce(max(DENP), 0) + 1 from SITZT where KAISYA = :KAISYA and S_DATE = :S_DATE and TENPO = :TENPO and KUBN = :KUBN and SIIRE = :SIIRE", dicKey).Rows(0)(0))
-                        End If
-                        Dim dicT As New Dictionary(Of String, Object)(dicKey)
-                        dicT("GYO") = intTo - intFrom + 1
-                        dicT("TANTO") = mlngTANTO
-                        dicT("TNMTNO") = mintTNMTNO
-                        dicT("PGMID") = mstrPGMID
-                        StubDB.Insert(mcnnMate, "SITZT", udtT, dicT)
-                        For i As Integer = intFrom To intTo
-                            Dim dicM As New Dictionary(Of String, Object)(dicKey)
-                            dicM("GYO") = i - intFrom + 1
-                            StubDB.Insert(mcnnMate, "SITZM", mudtM(i), dicM)
-                            For j As Integer = 1 To mintMB_udt_Max
-                                If mudtMB(j).intLine = mudtM(i).intLine Then StubDB.Insert(mcnnMate, "SITZM", mudtMB(j), dicM)
-                            Next
-                            If mudtM(i).intHDenp <> 0 Then
-                                Dim dicH As Dictionary(Of String, Object) = StubDB.ValuesOf(mudtM(i))
-                                dicH("KAISYA") = mintKaisya
-                                StubDB.Execute(mcnnMate, "update HACYM set SIKOSU = SIKOSU + :HSIKOSU where KAISYA = :KAISYA and S_DATE = :HSDATE and TENPO = :HTENPO and SIIRE = :HSIIRE and DENP = :HDENP and GYO = :HGYO", dicH)
-                            End If
+                    Dim dicKey As Dictionary(Of String, Object) = StubDB.ValuesOf(mudtKey)
+                    dicKey("KAISYA") = mintKaisya
+                    Dim dicT As New Dictionary(Of String, Object)(dicKey)
+                    dicT("GYO") = mintM_udt_Max
+                    dicT("TANTO") = mlngTANTO
+                    dicT("TNMTNO") = mintTNMTNO
+                    dicT("PGMID") = mstrPGMID
+                    StubDB.Insert(mcnnMate, "SITZT", mudtT, dicT)
+                    For i As Integer = 1 To mintM_udt_Max
+                        Dim dicM As New Dictionary(Of String, Object)(dicKey)
+                        dicM("GYO") = i
+                        StubDB.Insert(mcnnMate, "SITZM", mudtM(i), dicM)
+                        For j As Integer = 1 To mintMB_udt_Max
+                            If mudtMB(j).intLine = mudtM(i).intLine Then StubDB.Insert(mcnnMate, "SITZM", mudtMB(j), dicM)
                         Next
-                        intFrom = intTo + 1
-                    Loop While intFrom <= mintM_udt_Max
+                        If mudtM(i).intHDenp <> 0 Then
+                            Dim dicH As Dictionary(Of String, Object) = StubDB.ValuesOf(mudtM(i))
+                            dicH("KAISYA") = mintKaisya
+                            StubDB.Execute(mcnnMate, "update HACYM set SIKOSU = SIKOSU + :HSIKOSU where KAISYA = :KAISYA and S_DATE = :HSDATE and TENPO = :HTENPO and KUBN = 1 and SIIRE = :HSIIRE and DENP = :HDENP and GYO = :HGYO", dicH)
+                        End If
+                    Next
                 End Sub)
         End Function
-
-        ' 分けた伝票の合計を明細 intFrom～intTo（ERR 0）から。消費税は外税対象額の累計の割合で分ける（計は元の消費税）
-        Private Sub subSumT(ByRef udtT As Data_T, ByVal intFrom As Integer, ByVal intTo As Integer)
-            Dim decSZEI(mintM_udt_Max) As Decimal
-            For i As Integer = 1 To mintM_udt_Max
-                decSZEI(i) = decSZEI(i - 1) + If(mudtM(i).intERR = 0 AndAlso mudtM(i).intTAXKUBN = 0, mudtM(i).decDKEI, 0D)
-            Next
-            udtT.decTKOSU = 0 : udtT.decTDKEI = 0 : udtT.decTDKEIS = 0 : udtT.decTDKEIN = 0
-            udtT.decTUKEI = 0 : udtT.decTUKEIS = 0 : udtT.decTUKEIN = 0
-            udtT.decSZEI_TAISYO_D = 0 : udtT.decSZEI_TAISYO_U = 0 : udtT.decUZEI_TAISYO_D = 0
-            udtT.decUZEI_TAISYO_U = 0 : udtT.decHZEI_TAISYO_D = 0 : udtT.decHZEI_TAISYO_U = 0
-            For i As Integer = intFrom To intTo
-                Dim m As Data_M = mudtM(i)
-                If m.intERR <> 0 Then Continue For
-                udtT.decTKOSU += m.decKOSU : udtT.decTDKEI += m.decDKEI : udtT.decTDKEIS += m.decDKEIS : udtT.decTDKEIN += m.decDKEIN
-                udtT.decTUKEI += m.decUKEI : udtT.decTUKEIS += m.decUKEIS : udtT.decTUKEIN += m.decUKEIN
-                Select Case m.intTAXKUBN
-                    Case 0 : udtT.decSZEI_TAISYO_D += m.decDKEI : udtT.decSZEI_TAISYO_U += m.decUKEI
-                    Case 1 : udtT.decUZEI_TAISYO_D += m.decDKEI : udtT.decUZEI_TAISYO_U += m.decUKEI
-                    Case 2 : udtT.decHZEI_TAISYO_D += m.decDKEI : udtT.decHZEI_TAISYO_U += m.decUKEI
-                End Select
-            Next
-            Dim decAll As Decimal = decSZEI(mintM_udt_Max)
-            If decAll = 0 Then
-                udtT.decTAXKIN = If(intTo = mintM_udt_Max, mudtT.decTAXKIN, 0D)
-            Else
-                udtT.decTAXKIN = Math.Round(mudtT.decTAXKIN * decSZEI(intTo) / decAll, 0, MidpointRounding.AwayFromZero) _
-                               - Math.Round(mudtT.decTAXKIN * decSZEI(intFrom - 1) / decAll, 0, MidpointRounding.AwayFromZero)
-            End If
-        End Sub
     End Class
 End Namespace

@@ -4,7 +4,6 @@ Public Class PurchaseTests
     Private Const JAN1 As Long = 4900000000011L   ' 外税の商品（部門 10）
     Private Const JAN2 As Long = 4900000000028L   ' 税区分 9 → 部門 20 の内税
     Private Const JAN3 As Long = 4900000000035L   ' 税区分 9 → 部門 30（未登録）
-    Private Const JANS As Long = 4900000000042L   ' セット品（構成 2 品）
 
     ' 区分2 店番4 号機3 汎用（伝票）8 JAN13 数量5 日付6 時刻6 担当6 仕入先5 帳合先5 原価11 売価11 部門FLG1
     Private Shared Function Rec(ByVal strKbn As String, ByVal intDenp As Integer, ByVal lngJan As Long, ByVal intKosu As Integer, _
@@ -64,53 +63,6 @@ Public Class PurchaseTests
             Assert.Equal({2, 201, 1D, 100D, 10D}, {t.Rows(1)("KUBN"), t.Rows(1)("DENP"), t.Rows(1)("TKOSU"), t.Rows(1)("TDKEI"), t.Rows(1)("TAXKIN")})
             Assert.Equal(1, Lines(2, 201).Rows.Count)
             Assert.Equal("CCC", Flags(run))
-        End Using
-    End Sub
-
-    ' レコードを Handy_B.xml の桁で項目に分ける（subToArrayHtFormat と同じ）
-    Private Shared Function Fields(ByVal strRec As String) As String()
-        Dim w() As Integer = {2, 4, 3, 8, 13, 5, 6, 6, 6, 5, 5, 11, 11, 1}
-        Dim f(13) As String
-        Dim x As Integer = 0
-        For i As Integer = 0 To 13
-            f(i) = strRec.Substring(x, w(i))
-            x += w(i)
-        Next
-        Return f
-    End Function
-
-    <Fact>
-    Public Sub Mate1_SlipOverSystemLineLimit_IsSplitWithItsSetComponentsAndTaxShare()
-        Using run As New ProgramRun()
-            Seed()
-            Dim intToday As Integer = CInt(Today.ToString("yyyyMMdd"))
-            Db.Exec("update SYSTM set SIDENGYO = 2")
-            Db.Exec("insert into SYOHN (KAISYA, TENPO, CD, NM, BUMON, SIRTAX, DKIN, UKIN, SETKUB) values (1, 1, @p0, 'セット', 10, 0, 300, 500, 1)", JANS)
-            Db.Exec("insert into SETMF (KAISYA, TENPO, CD, GYO, JAN, KOSU, DKIN, UKIN) values (1, 1, @p0, 1, 4900000000059, 2, 50, 80), (1, 1, @p0, 2, 4900000000066, 1, 200, 340)", JANS)
-            ' 同じキーに伝票 101 がもうあるので 102、分けた残りは 103
-            Db.Exec("insert into SITZT (KAISYA, S_DATE, TENPO, KUBN, SIIRE, DENP) values (1, @p0, 1, 1, 100, 101)", intToday)
-            gintIni会社 = 1 : gintNowKaisya = 1 : gintPC処理日 = intToday
-            gobjCommDB.Xml初期設定.Xmlオラクル = Db.ConnectionString
-            Assert.Equal("", fncInitDB())
-            glstBoxLog = New Windows.Forms.ListBox
-            For Each r As String In {Rec("21", 101, JAN1, 3, 100), Rec("21", 101, JAN2, 2, 100, 220, 330), Rec("21", 101, JANS, 1, 100)}
-                Dim f() As String = Fields(r)
-                gobjSYOHN.sub商品_Clear_All()
-                gobjSYOHN.mudtSYOHN(0).mintKAISYA = 1
-                gobjSYOHN.mudtSYOHN(0).mintTENPO = 1
-                gobjSYOHN.mudtSYOHN(0).mlngCD = CLng(f(4))
-                Assert.True(gobjSYOHN.fnc商品_get())
-                Assert.Equal(0, fncAdd仕入明細(f, gobjSYOHN.mudtSYOHN(0), 0))
-            Next
-            Assert.True(fnc仕入_1伝票_Insert())
-            ' 消費税 60（外税 600 の 10％）は外税対象 300 ずつで 30 と 30
-            Dim t As DataTable = Db.Rows("select DENP, GYO, TDKEI, SZEI_TAISYO_D, UZEI_TAISYO_D, TAXKIN from SITZT where DENP > 101 order by DENP")
-            Assert.Equal({102, 2, 700D, 300D, 400D, 30D}, t.Rows(0).ItemArray)
-            Assert.Equal({103, 1, 300D, 300D, 0D, 30D}, t.Rows(1).ItemArray)
-            Assert.Equal({JAN1, JAN2}, Lines(1, 102).Rows.Cast(Of DataRow)().Select(Function(m) m("JAN")).ToArray())
-            Dim s As DataTable = Lines(1, 103)
-            Assert.Equal({JANS, 4900000000059L, 4900000000066L}, s.Rows.Cast(Of DataRow)().Select(Function(m) m("JAN")).ToArray())
-            Assert.Equal({1, 1, 1, 0, 1, 2, 2D, 100D}, {s.Rows(0)("GYO"), s.Rows(1)("GYO"), s.Rows(2)("GYO"), s.Rows(0)("BGYO"), s.Rows(1)("BGYO"), s.Rows(2)("BGYO"), s.Rows(1)("KOSU"), s.Rows(1)("DKEI")})
         End Using
     End Sub
 
