@@ -46,7 +46,7 @@ Namespace clsKMF
             Return StubDB.GetRow(mcnnMate, "select * from KMF where KAISYA = :KAISYA and CCD = :CCD order by CD", mudtKMF(0))
         End Function
 
-        ' 要素 0 の顧客を登録し、レジへの送信待ちに積む
+        ' 要素 0 の顧客を登録する
         Public Function fnc顧客_新規() As Boolean
             Try
                 StubDB.Insert(mcnnMate, "KMF", mudtKMF(0))
@@ -54,7 +54,7 @@ Namespace clsKMF
                 mobjcommDB.psbログ出力ERR("fnc顧客_新規", ex.Message, ex)
                 Return False
             End Try
-            Return Fnc送信顧客ファイル処理(1)
+            Return True
         End Function
 
         Public Sub sub顧客_Clear_All()

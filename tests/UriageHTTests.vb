@@ -64,11 +64,10 @@ Public Class UriageHTTests
             Assert.Equal({1, 3, 20250110}, {CInt(dtb.Rows(1)("TENPO")), CInt(dtb.Rows(1)("REGNO")), CInt(dtb.Rows(1)("S_DATE"))})
             Assert.Equal(0L, CLng(dtb.Rows(1)("KYAKU")))
 
-            ' 伝票 2：知らないカードは仮の顧客になり、知らない商品は部門から作られ、どちらもレジへの送信待ちに
+            ' 伝票 2：知らないカードは仮の顧客になり、知らない商品は部門から作られてレジへの送信待ちに
             Assert.Equal(2L, Count("select count(*) from URTZM where DENP = 2"))
             Assert.Equal(1234L, CLng(Db.Scalar("select KYAKU from URTZT where DENP = 2 and GYO = 0")))
             Assert.Equal("？？？？？？？？？？", Db.Scalar("select NM from KMF where KAISYA = 1 and CD = 1234 and CCD = 1234"))
-            Assert.Equal(1L, Count("select count(*) from SKMF where CD = 1234"))
             Assert.Equal("食品", Db.Scalar("select NM from SYOHN where TENPO = 1 and CD = @p0", JAN_NEW))
             Assert.Equal(1L, Count("select count(*) from SSYOHN where TENPO = 1 and CD = @p0", JAN_NEW))
             Assert.Equal(2, Split(run.Log, "○売上 書込成功。").Length - 1)
