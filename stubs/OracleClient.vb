@@ -6,19 +6,11 @@ Imports Npgsql
 Namespace System.Data.OracleClient
 
     Public Class OracleConnection
-        Implements IDisposable
-
         Friend ReadOnly Inner As NpgsqlConnection
 
         Public Sub New(ByVal connectionString As String)
             Inner = New NpgsqlConnection(connectionString)
         End Sub
-
-        Public ReadOnly Property State As ConnectionState
-            Get
-                Return Inner.State
-            End Get
-        End Property
 
         Public Sub Open()
             Inner.Open()
@@ -26,10 +18,6 @@ Namespace System.Data.OracleClient
 
         Public Sub Close()
             Inner.Close()
-        End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            Inner.Dispose()
         End Sub
     End Class
 
@@ -60,7 +48,7 @@ Namespace System.Data.OracleClient
         End Sub
 
         ' 文字列の外の :NAME を @NAME にする（:: の型変換はそのまま）
-        Private Shared ReadOnly mrgxParam As New Regex("('[^']*')|(?<![:\w]):(\w+)")
+        Friend Shared ReadOnly mrgxParam As New Regex("('[^']*')|(?<![:\w]):(\w+)")
 
         Friend Function ToNpgsql() As NpgsqlCommand
             Dim sql As String = mrgxParam.Replace(CommandText, Function(m) If(m.Groups(1).Success, m.Value, "@" & m.Groups(2).Value))
@@ -74,12 +62,6 @@ Namespace System.Data.OracleClient
         Public Function ExecuteNonQuery() As Integer
             Using cmd As NpgsqlCommand = ToNpgsql()
                 Return cmd.ExecuteNonQuery()
-            End Using
-        End Function
-
-        Public Function ExecuteScalar() As Object
-            Using cmd As NpgsqlCommand = ToNpgsql()
-                Return cmd.ExecuteScalar()
             End Using
         End Function
 
@@ -110,18 +92,6 @@ Namespace System.Data.OracleClient
             OracleNumber.Normalize(mdtb)
         End Sub
 
-        Public ReadOnly Property HasRows As Boolean
-            Get
-                Return mdtb.Rows.Count > 0
-            End Get
-        End Property
-
-        Public ReadOnly Property FieldCount As Integer
-            Get
-                Return mdtb.Columns.Count
-            End Get
-        End Property
-
         Public Function Read() As Boolean
             mintRow += 1
             Return mintRow < mdtb.Rows.Count
@@ -132,20 +102,6 @@ Namespace System.Data.OracleClient
                 Return mdtb.Rows(mintRow)(index)
             End Get
         End Property
-
-        Default Public ReadOnly Property Item(ByVal name As String) As Object
-            Get
-                Return mdtb.Rows(mintRow)(name.ToUpperInvariant())
-            End Get
-        End Property
-
-        Public Function GetName(ByVal index As Integer) As String
-            Return mdtb.Columns(index).ColumnName
-        End Function
-
-        Public Function IsDBNull(ByVal index As Integer) As Boolean
-            Return Convert.IsDBNull(Item(index))
-        End Function
 
         Public Sub Close()
         End Sub

@@ -7,7 +7,6 @@ Imports System.Text.RegularExpressions
 Friend Module StubDB
 
     Private ReadOnly mstrPrefix() As String = {"mint", "mlng", "mdec", "mstr", "mbln", "mdtm", "int", "lng", "dec", "Dec", "str", "bln", "dtm"}
-    Private ReadOnly mrgxParam As New Regex("(?<![:\w]):(\w+)")
     Private ReadOnly mdicColumns As New Dictionary(Of String, List(Of String))
 
     Friend Function ColumnOf(ByVal strField As String) As String
@@ -36,9 +35,9 @@ Friend Module StubDB
         Dim cmd As New OracleCommand(strSQL, cnn)
         Dim dic As Dictionary(Of String, Object) = ValuesOf(objValues)
         Dim lstDone As New List(Of String)
-        For Each m As Match In mrgxParam.Matches(strSQL)
-            Dim strName As String = m.Groups(1).Value.ToUpperInvariant()
-            If Not lstDone.Contains(strName) Then
+        For Each m As Match In OracleCommand.mrgxParam.Matches(strSQL)
+            Dim strName As String = m.Groups(2).Value.ToUpperInvariant()
+            If m.Groups(2).Success AndAlso Not lstDone.Contains(strName) Then
                 lstDone.Add(strName)
                 cmd.Parameters.AddWithValue(strName, If(dic.ContainsKey(strName), dic(strName), Nothing))
             End If
@@ -86,16 +85,14 @@ Friend Module StubDB
     End Function
 
     Friend Function ColumnsOf(ByVal cnn As OracleConnection, ByVal strTable As String) As List(Of String)
-        SyncLock mdicColumns
-            If Not mdicColumns.ContainsKey(strTable) Then
-                Dim lst As New List(Of String)
-                For Each row As DataRow In Fill(cnn, "select upper(column_name) from information_schema.columns where table_schema = current_schema() and upper(table_name) = :TNAME order by ordinal_position", New Dictionary(Of String, Object) From {{"TNAME", strTable}}).Rows
-                    lst.Add(row(0).ToString())
-                Next
-                mdicColumns(strTable) = lst
-            End If
-            Return mdicColumns(strTable)
-        End SyncLock
+        If Not mdicColumns.ContainsKey(strTable) Then
+            Dim lst As New List(Of String)
+            For Each row As DataRow In Fill(cnn, "select upper(column_name) from information_schema.columns where table_schema = current_schema() and upper(table_name) = :TNAME order by ordinal_position", New Dictionary(Of String, Object) From {{"TNAME", strTable}}).Rows
+                lst.Add(row(0).ToString())
+            Next
+            mdicColumns(strTable) = lst
+        End If
+        Return mdicColumns(strTable)
     End Function
 
     ' 伝票の書込み work を１トランザクションで行う。失敗したら戻してログに書き False

@@ -74,7 +74,7 @@ Namespace clsCommDB
                 mcnnMate = New OracleConnection(Xml初期設定.Xmlオラクル)
                 mcnnMate.Open()
             Catch ex As Exception
-                psbログ出力ERR("pfcDBOpen", ex.Message, ex)
+                psbログ出力ERR("pfcDBOpen", "", ex)
                 Return False
             End Try
             Return True

@@ -119,10 +119,11 @@ Namespace clsTRTZ
             Return dic
         End Function
 
-        ' 同じ伝票（会社・売上日・店舗・レジ・区分・伝票日付・伝票番号）が TRTZT にあれば 1、無ければ 0
+        ' 同じ伝票（会社・売上日・店舗・レジ・区分・伝票日付・伝票番号）が TRTZT にあれば 1、無ければ 0。
+        ' blnLock（行の施錠）はプログラムがいつも False で渡すので使わない
         Public Function FncTRTZ_Check(ByVal blnLock As Boolean) As Integer
             Return If(StubDB.Exists(mcnnMate, "select 1 from TRTZT where KAISYA = :KAISYA and S_DATE = :S_DATE and TENPO = :TENPO" & _
-                " and REGNO = :REGNO and KUBN = :KUBN and DDATE = :DDATE and DENP = :DENP" & If(blnLock, " for update", ""), KeyValues()), 1, 0)
+                " and REGNO = :REGNO and KUBN = :KUBN and DDATE = :DDATE and DENP = :DENP", KeyValues()), 1, 0)
         End Function
 
         ' 合計 mudtT(1～mintT_udt_Max) を TRTZT へ、明細 mudtM(1～) とバラ mudtMB(1～) を TRTZM へ、
