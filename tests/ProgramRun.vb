@@ -118,7 +118,6 @@ Public Class ProgramRun
     End Sub
 End Class
 
-' テスト用 DB への直接の読み書き（値は @p0, @p1 …）
 ' ハンディの１レコード：Handy_B.xml の 86 桁（区分2 店番4 号機3 汎用8 JAN13 数量5 日付6 時刻6 担当6 仕入先5 帳合先5 原価11 売価11 部門FLG1）、
 ' 日付は今日、担当 7、仕入先は帳合先にも
 Public Module Handy
@@ -129,6 +128,7 @@ Public Module Handy
     End Function
 End Module
 
+' テスト用 DB への直接の読み書き（値は @p0, @p1 …）
 Public Module Db
     Public ReadOnly Name As String = If(Environment.GetEnvironmentVariable("MT0103B_TEST_DB"), "mt0103b_test")
     Public ReadOnly ConnectionString As String = "Host=127.0.0.1;Port=5432;Username=mate;Password=mate;Database=" & Name
