@@ -267,6 +267,7 @@ Partial Public Class frmMT0103B
                 oProcess.Start()
                 ' Blocks the UI thread and the timer until the program exits.
                 oProcess.WaitForExit()
+                oProcess.Dispose()
 
                 sbResultLog_Write(strHohanFileResult)
 

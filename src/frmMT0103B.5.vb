@@ -634,8 +634,8 @@ Partial Public Class frmMT0103B
 
         Dim intCount As Integer
 
-        ' Holds at most 65 directories (indices 0-64).
-        Dim ast() As String = New String(64) {}
+        ' One slot for each subdirectory, sized once the folder has been listed.
+        Dim ast() As String
 
         Dim subDirArray As System.Collections.ObjectModel.ReadOnlyCollection(Of String)
         Dim strTargetDir As String = gstrAPL_PATH & "\Handy"
@@ -644,6 +644,7 @@ Partial Public Class frmMT0103B
 
         intCount = -1
         subDirArray = My.Computer.FileSystem.GetDirectories(strTargetDir)
+        ast = New String(subDirArray.Count - 1) {}
 
         '順次読込ループ
 

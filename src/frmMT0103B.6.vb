@@ -193,10 +193,10 @@ Partial Public Class frmMT0103B
                             File.SetAttributes(strPreFile, File.GetAttributes(strPreFile) Or FileAttributes.ReadOnly)
                         End If
 
-                        ' A non-zero result skips the rest of the source file.
+                        ' A non-zero result stops the source file, which is reported as failed.
                         If 0 <> MakeIndex(strFileName) Then
                             '排他中等々で開くことが出来ない場合
-                            GoTo fncExit
+                            Return False
                         End If
                         myFileStream = New FileStream(strFileName, FileMode.Append, FileAccess.Write, FileShare.Read)
                         sw = New StreamWriter(myFileStream, Encoding.UTF8)
@@ -222,7 +222,6 @@ Partial Public Class frmMT0103B
 fncExit:
             End Using
 #End Region
-            ' The source is reported as appended even when MakeIndex stopped the loop early.
             blnRtn = True
             Write_Log("AppendJanal", "○Append Success " & strSocFile & " 件数 = " & intFileCount.ToString)
 

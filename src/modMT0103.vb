@@ -625,7 +625,7 @@ Module modMT0103
     ''' </summary>
     Public Function fncExecuteRead(strSQL As String) As Integer
         Dim cmdExecute As New OracleCommand
-        Dim dtrRead As OracleDataReader
+        Dim dtrRead As OracleDataReader = Nothing
         Dim rtn As Integer = 0
         Try
             With cmdExecute
@@ -641,6 +641,7 @@ Module modMT0103
             End With
             dtrRead.Close()
         Catch ex As Exception
+            If dtrRead IsNot Nothing Then dtrRead.Close()
             rtn = (-1)
             Write_Log("ExecuteRead", "■SqlRead Failure  SQL = " & strSQL & "  " & ex.Message)
         End Try

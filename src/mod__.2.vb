@@ -199,10 +199,8 @@ Module mod前受
                     .mintMain = 8               ' 名称区分 8:カラー
                     .mlngSub = gobjSYOHN.mudtSYOHN(0).mintCOLONO  ' 名称コード
                 End With
-                blnFound = gobjSName.fncSname_Check()   ' 名称があるか 
-
                 ' 登録済の場合名称を set
-                If (blnFound = True) Then
+                If gobjSName.fncSname_Check() Then   ' 名称があるか 
                     udtM.strCOLONAME = "" & gobjSName.mstrSname_Name
                 End If
             End If
@@ -217,10 +215,8 @@ Module mod前受
                     .mintMain = 6               ' 名称区分 6:サイズ 
                     .mlngSub = gobjSYOHN.mudtSYOHN(0).mintSIZENO    ' 名称コード
                 End With
-                blnFound = gobjSName.fncSname_Check() ' 名称があるか 
-
                 ' 登録済の場合名称を set
-                If (blnFound = True) Then
+                If gobjSName.fncSname_Check() Then ' 名称があるか 
                     udtM.strSIZENAME = "" & gobjSName.mstrSname_Name
                 End If
             End If
@@ -230,8 +226,7 @@ Module mod前受
         ' add in list
         lstM.Add(udtM)
 
-        ' blnFound holds the result of the last lookup made, which can be a name lookup rather
-        ' than the product lookup.
+        ' blnFound holds the product lookup, or the department lookup when there is no product code.
         Return blnFound
     End Function
     ''********************************************************************************
@@ -267,7 +262,7 @@ Module mod前受
             .mintTenpo = intTenpo
             .mlngCd = udtM.lngJAN
 
-            ' With the store lock on, the set master is read under store 0.
+            ' With the store lock on, the set master and its components are read under store 0.
             If (gintSyohnTenpoLock = 1) Then        'ADD 2019/02/18 ここから
                 .mintTenpo = 0
             End If                                  'ADD 2019/02/18 ここまで
@@ -285,7 +280,7 @@ Module mod前受
             gobjSYOHN.sub商品_Clear_All()
             With gobjSYOHN
                 .mudtSYOHN(0).mintKAISYA = gintNowKaisya
-                .mudtSYOHN(0).mintTENPO = intTenpo
+                .mudtSYOHN(0).mintTENPO = If(gintSyohnTenpoLock = 1, 0, intTenpo)
                 .mudtSYOHN(0).mlngCD = gobjSETMF.mudtSETMF(intLoop).mlngJAN
                 blnFound = gobjSYOHN.fnc商品_get()
 

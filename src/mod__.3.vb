@@ -4,8 +4,8 @@ Module mod取置
 
     ''' <summary>
     ''' Builds one detail line from a register record and appends it to lstM. The line is added even
-    ''' when a lookup fails. The return value is reassigned by each lookup, so it ends as the result
-    ''' of the last one made.
+    ''' when a lookup fails. It returns the product lookup, or the department lookup when there is
+    ''' no product code.
     ''' </summary>
     Public Function fncSetMeisaiData_TR(ByVal strFields() As String, ByVal lstM As List(Of clsTRTZ.ClsTRTZ.Data_M)) As Boolean
 
@@ -161,8 +161,7 @@ Module mod取置
                         .mlngSub = gobjSYOHN.mudtSYOHN(0).mintCOLONO
 
                     End With
-                    fncSetMeisaiData_TR = gobjSName.fncSname_Check
-                    If fncSetMeisaiData_TR Then
+                    If gobjSName.fncSname_Check Then
                         .strCOLONAME = gobjSName.mstrSname_Name
                     End If
                 End If
@@ -176,8 +175,7 @@ Module mod取置
                         .mintMain = 6
                         .mlngSub = gobjSYOHN.mudtSYOHN(0).mintSIZENO
                     End With
-                    fncSetMeisaiData_TR = gobjSName.fncSname_Check
-                    If fncSetMeisaiData_TR Then
+                    If gobjSName.fncSname_Check Then
                         .strSIZENAME = gobjSName.mstrSname_Name
                     End If
                 End If
@@ -204,7 +202,7 @@ Module mod取置
             .mintKaisya = gintNowKaisya
             .mintTenpo = intTenpo
             .mlngCd = udtM.lngJAN
-            ' With the store lock set, the set definition is read for store 0.
+            ' With the store lock set, the set definition and its components are read for store 0.
             If gintSyohnTenpoLock = 1 Then
                 .mintTenpo = 0
             End If
@@ -222,7 +220,7 @@ Module mod取置
                     .sub商品_Clear_All()
                     With .mudtSYOHN(0)
                         .mintKAISYA = gintNowKaisya
-                        .mintTENPO = intTenpo
+                        .mintTENPO = If(gintSyohnTenpoLock = 1, 0, intTenpo)
                         .mlngCD = gobjSETMF.mudtSETMF(intCntR).mlngJAN
                     End With
                     If gobjSYOHN.fnc商品_get() Then

@@ -342,7 +342,7 @@ Module mod売上HT
             Dim recM As clsURTZ.ClsURTZ.Data_M = mlstM(intIdx)
             If intIdx < (mlstM.Count - 1) Then
                 '値引額（金額）：小計値引額を明細売上額で按分した額
-                dec小計値引額LastTemp = Int(((dec小計値引額 * recM.decURKES) / dec小計値引前_合計額))
+                dec小計値引額LastTemp = If(dec小計値引前_合計額 = 0, 0, Int(((dec小計値引額 * recM.decURKES) / dec小計値引前_合計額)))
                 dec小計値引額Last = dec小計値引額Last + dec小計値引額LastTemp
             Else
                 '最終明細は残額

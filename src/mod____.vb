@@ -10,8 +10,8 @@ Module mod売上共通
     ''' Builds one detail row from a split slip record and appends it to lstM. Fields used here
     ''' include 2 store, 8 line, 9 clerk, 10 department, 12 product code, 16 quantity, and 17 and 18
     ''' price without and with tax. All master-derived values come from whatever gobjSYOHN holds
-    ''' after the lookup or creation. The returned blnFind holds the last lookup run, so when colour
-    ''' or size names are looked up it reflects that lookup.
+    ''' after the lookup or creation. The returned blnFind holds the product lookup, or the
+    ''' department lookup when there is no product code.
     ''' </summary>
     Public Function fncSetMeisaiData(ByVal strFields() As String, ByVal lstM As List(Of clsURTZ.ClsURTZ.Data_M)) As Boolean
         Dim blnFind As Boolean
@@ -217,8 +217,7 @@ Module mod売上共通
                     .mintMain = 8
                     .mlngSub = gobjSYOHN.mudtSYOHN(0).mintCOLONO
                 End With
-                blnFind = gobjSName.fncSname_Check()
-                If blnFind = True Then
+                If gobjSName.fncSname_Check() Then
                     udtM.strCOLONAME = "" & gobjSName.mstrSname_Name
                 End If
             End If
@@ -235,8 +234,7 @@ Module mod売上共通
                     .mintMain = 6
                     .mlngSub = gobjSYOHN.mudtSYOHN(0).mintSIZENO
                 End With
-                blnFind = gobjSName.fncSname_Check()
-                If blnFind = True Then
+                If gobjSName.fncSname_Check() Then
                     udtM.strSIZENAME = "" & gobjSName.mstrSname_Name
                 End If
             End If
@@ -300,8 +298,8 @@ Module mod売上共通
             .mintKaisya = gintNowKaisya
             .mintTenpo = intTenpo
             .mlngCd = udtM.lngJAN
-            ' Under the store lock the set master is read from store 0. The component products
-            ' below are still read with intTenpo.
+            ' Under the store lock the set master, and the component products below, are read from
+            ' store 0.
             If gintSyohnTenpoLock = 1 Then
                 .mintTenpo = 0
             End If
@@ -316,7 +314,7 @@ Module mod売上共通
             Call gobjSYOHN.sub商品_Clear_All()
             With gobjSYOHN
                 .mudtSYOHN(0).mintKAISYA = gintNowKaisya
-                .mudtSYOHN(0).mintTENPO = intTenpo
+                .mudtSYOHN(0).mintTENPO = If(gintSyohnTenpoLock = 1, 0, intTenpo)
                 .mudtSYOHN(0).mlngCD = gobjSETMF.mudtSETMF(intS).mlngJAN
                 blnFind = gobjSYOHN.fnc商品_get()
             End With
@@ -466,13 +464,15 @@ Module mod売上共通
                 Exit For
             End If
         Next intS
+        ' With no component row added by this call there is nothing to correct.
+        If lstBara.Count = intCnt Then Return intE
         '--------------------------------------------------
         '明細．値引額＜＞中項目値引額の場合するの補正
         '--------------------------------------------------
         decKOMENEBKS = decNEBKSA - udtM.decURKEN
         decKOMENEBKSS = decNEBKSAS - udtM.decURKES
         decSAIDAI = 0
-        intSAIDAI1 = 0
+        intSAIDAI1 = intCnt
         decKOMENKIN = 0
         decKOMENKINS = 0
 
@@ -501,8 +501,9 @@ Module mod売上共通
             '一番金額が多い部分を記録する
             lstBara(intSAIDAI) = udtBara
             ' This records the row with the largest tax-included amount after its share is taken.
-            ' Strict less-than keeps the first row on a tie. That row takes the remainder for both
-            ' the tax-excluded and the tax-included side.
+            ' Strict less-than keeps the first row on a tie, and the first row added by this call
+            ' stays when none is positive. That row takes the remainder for both the tax-excluded
+            ' and the tax-included side.
             If decSAIDAI < udtBara.decURKES Then
                 decSAIDAI = udtBara.decURKES
                 intSAIDAI1 = intSAIDAI
@@ -1105,7 +1106,7 @@ Module mod売上共通
 
         With gobjSYOHN
             .mudtSYOHN(0).mintKAISYA = gintNowKaisya
-            .mudtSYOHN(0).mintTENPO = strFields(2)
+            .mudtSYOHN(0).mintTENPO = If(gintSyohnTenpoLock = 1, 0, CInt(strFields(2)))
             .mudtSYOHN(0).mlngCD = strFields(12)
             .mudtSYOHN(0).mintTNMTNO = gintIni端末
             .mudtSYOHN(0).mstrPGMID = gstrPGMID

@@ -93,4 +93,18 @@ Public Class HandyTests
         End Using
     End Sub
 
+    ' 端末のフォルダーが 65 を超えても順に読む（どのフォルダーの番でも同じ棚卸ファイル）
+    <Fact>
+    Public Sub HtDat_MoreThan65TerminalFolders_AreStillRead()
+        Using run As New ProgramRun()
+            SeedMasters()
+            For i As Integer = 1 To 66
+                run.PutHandyFile("10.0.0." & i, "0004HT.dat", HtRec("10", 1, 1, "00000001", JAN_A, 1))
+            Next
+            run.Start()
+            Assert.True(run.WaitFor(Function() run.Log.Contains("送信処理 終了")), run.Log)
+            Assert.NotEqual(0L, CLng(Db.Scalar("select count(*) from TNATZM")))
+        End Using
+    End Sub
+
 End Class

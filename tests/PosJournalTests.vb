@@ -9,8 +9,8 @@ Public Class PosJournalTests
     End Function
 
     ' ジャーナル 1 行：日付6 + 2桁 + 店5 + レジ3 + 時刻・連番11 + 2桁 + 本文
-    Private Shared Function JanalLine(ByVal intNo As Integer, ByVal strText As String) As String
-        Return "261215" & "01" & "00001" & "001" & "093000" & intNo.ToString("00000") & "01" & strText
+    Private Shared Function JanalLine(ByVal intNo As Integer, ByVal strText As String, Optional ByVal strReg As String = "001") As String
+        Return "261215" & "01" & "00001" & strReg & "093000" & intNo.ToString("00000") & "01" & strText
     End Function
 
     Private Shared Sub PutJanal(ByVal strDir As String, ByVal ParamArray strLines() As String)
@@ -43,6 +43,22 @@ Public Class PosJournalTests
             Assert.True(File.GetAttributes(jnl).HasFlag(FileAttributes.ReadOnly))
             Dim r As DataRow = Db.Rows("select EOD, EOD_CNT, EODDATE from REGMF").Rows(0)
             Assert.Equal({0, 1, CInt(Today.ToString("yyyyMMdd"))}, {CInt(r("EOD")), CInt(r("EOD_CNT")), CInt(r("EODDATE"))})
+        End Using
+    End Sub
+
+    ' 行き先の .JNL が読めないと、ジャーナルは消さずに ErrData へ（EOD 1）
+    <Fact>
+    Public Sub Janal_UnreadableTargetJnl_MovesTheJournalToErrData()
+        Using run As New ProgramRun()
+            Db.Exec("insert into REGMF (KAISYA, TENPO, CD, TANMATU) values (1, 1, 1, 'MATE')")
+            Dim d As String = RegDir(run, 1, 1)
+            Directory.CreateDirectory(run.JanalDir)
+            File.WriteAllText(Path.Combine(run.JanalDir, "261215-K1T00001R002.JNL"), "x" & vbCrLf)
+            PutJanal(d, JanalLine(1, "ITEM A  100"), JanalLine(1, "ITEM B  200", "002"))
+            run.Start()
+            Assert.True(run.WaitFor(Function() CInt(Db.Scalar("select EOD_CNT from REGMF")) = 1), run.Log)
+            Assert.Equal(1, CInt(Db.Scalar("select EOD from REGMF")))
+            Assert.True(File.Exists(Path.Combine(run.FtpRoot, "KAISYA1", "ErrData", "T00001R001-261215-REN-JANAL.TXT")), run.Log)
         End Using
     End Sub
 
