@@ -219,7 +219,6 @@ Partial Public Class frmMT0103B
 
                 Loop
 
-fncExit:
             End Using
 #End Region
             blnRtn = True
