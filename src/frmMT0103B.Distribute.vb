@@ -324,7 +324,7 @@ Partial Public Class frmMT0103B
         Dim strFileName As String = ""
         Dim strPath As String = ""
         Dim listDir As List(Of String) = New List(Of String)    '追記失敗ディレクトリを追加
-        Dim objResult As Boolean = True
+        Dim blnResult As Boolean = True
         Dim bln追加対象 As Boolean
 
         ' Only terminals with OPEN_SW and SEND_SW both 0 and a TANMATU of MATE, compared after
@@ -358,11 +358,11 @@ Partial Public Class frmMT0103B
             If Not AppendCSVPSEND(strRetryFile, dtbTemp, blnPattern) Then
                 ' Only a failure on the retry makes the result False. A first attempt that fails
                 ' and then succeeds counts as success.
-                objResult = False
+                blnResult = False
             End If
         Next
 
-        Return objResult
+        Return blnResult
     End Function
     ''' <summary>
     ''' Writes one block per pattern: a "0" header row, "1" data rows numbered from 1, then a "9"

@@ -721,7 +721,7 @@ Partial Public Class frmMT0103B
         Dim strBackDir As String
         Dim strRecvImport As String
         Dim strBackFileName As String
-        Dim strInByte As String
+        Dim strBackPath As String
         ' DeleteBackUpFile clears this same folder.
         strBackDir = strRecvDir & "BackUP\"
         '送信済みフォルダがない場合は作成
@@ -733,9 +733,9 @@ Partial Public Class frmMT0103B
             'BackUpフォルダへのAPENDに変更
             strBackFileName = strFileName.Substring(0, 6)
             strRecvImport = strRecvDir & strFileName
-            strInByte = strBackDir & strBackFileName & "-SEND.CSV"
+            strBackPath = strBackDir & strBackFileName & "-SEND.CSV"
             Using sr As StreamReader = New StreamReader(strRecvImport, System.Text.Encoding.Default)
-                Using sw As StreamWriter = New StreamWriter(strInByte, True, System.Text.Encoding.Default)
+                Using sw As StreamWriter = New StreamWriter(strBackPath, True, System.Text.Encoding.Default)
                     Do Until sr.EndOfStream = True
                         sw.WriteLine(sr.ReadLine)
                     Loop

@@ -201,9 +201,9 @@ Partial Public Class frmMT0103B
         Dim ldtmToday As Date = Today
         ' The cutoff is the date 30 days back as a yyyyMMdd integer, so a later date is a larger
         ' number.
-        Dim ldtmDays120 As Date = ldtmToday.AddDays(-30)
-        Dim lintDays120 As Integer = CInt(ldtmDays120.ToString("yyyyMMdd"))
-        DeleteOldyyyyMMddFile(pstrPath, pstrName, lintDays120)
+        Dim ldtmDays30 As Date = ldtmToday.AddDays(-30)
+        Dim lintDays30 As Integer = CInt(ldtmDays30.ToString("yyyyMMdd"))
+        DeleteOldyyyyMMddFile(pstrPath, pstrName, lintDays30)
     End Sub
 #End Region
     ''' <summary>

@@ -15,7 +15,7 @@ Module modMT0103MyTool
         ' Tax code 1 applies when intBumon is 0 or negative. Otherwise the department's own tax
         ' code replaces it.
         Dim intTAXNO As Integer = 1
-        Dim dec消費稅 As Decimal = 0
+        Dim dec消費税 As Decimal = 0
         Dim bOK As Boolean = True
         Dim rtn内容 As String = ""
         ' If the department lookup fails, bOK stays False and the tax master is never read. The
@@ -46,9 +46,9 @@ Module modMT0103MyTool
                     ' A change date of 0 or later than today selects mdecRITU1. From that date on,
                     ' mdecRITU2 applies.
                     If gobjTaxmf.mudtTAXMF(0).mintZDATE = 0 Or gobjTaxmf.mudtTAXMF(0).mintZDATE > gobjCommDB.mintSYSDATE Then
-                        dec消費稅 = .mdecRITU1
+                        dec消費税 = .mdecRITU1
                     Else
-                        dec消費稅 = .mdecRITU2
+                        dec消費税 = .mdecRITU2
                     End If
                 End If
             End With
@@ -68,7 +68,7 @@ Module modMT0103MyTool
             .mintInKeta = 0
             ' Convert.ToInt32 rounds to the nearest whole number, half to even, so a rate of 8.5
             ' is passed as 8.
-            .mintTAX = Convert.ToInt32(dec消費稅)
+            .mintTAX = Convert.ToInt32(dec消費税)
             .subTAXIN()
         End With
 
@@ -86,7 +86,7 @@ Module modMT0103MyTool
         ' Same rate lookup as fncGet税込額, but this one goes from tax-inclusive to tax-exclusive
         ' through subTAXOut.
         Dim intTAXNO As Integer = 1
-        Dim dec消費稅 As Decimal = 0
+        Dim dec消費税 As Decimal = 0
         Dim bOK As Boolean = True
         Dim rtn内容 As String = ""
         If 0 < intBumon Then
@@ -111,9 +111,9 @@ Module modMT0103MyTool
                     gobjCommDB.pfcGetSysdate()
 
                     If gobjTaxmf.mudtTAXMF(0).mintZDATE = 0 Or gobjTaxmf.mudtTAXMF(0).mintZDATE > gobjCommDB.mintSYSDATE Then
-                        dec消費稅 = .mdecRITU1
+                        dec消費税 = .mdecRITU1
                     Else
-                        dec消費稅 = .mdecRITU2
+                        dec消費税 = .mdecRITU2
                     End If
                 End If
             End With
@@ -128,7 +128,7 @@ Module modMT0103MyTool
             .mdecTAXInData = dec税込額
             .mintInType = int端数処理
             .mintInKeta = 0
-            .mintTAX = Convert.ToInt32(dec消費稅)
+            .mintTAX = Convert.ToInt32(dec消費税)
             .subTAXOut()
         End With
 

@@ -14,13 +14,13 @@ Module mod仕入Mate2
                                         , ByVal udtSYOHN As clsSYOHN.mclsSYOHN.Data _
                                         , ByVal intErrField As Integer) As Integer
 
-        Dim objStringBuilder As String = fncMake1Line(strRowData)
+        Dim str1Line As String = fncMake1Line(strRowData)
         Dim intCyouai As Integer
         Dim strSTR As String
         Dim udtM As clsSITZ.ClsSITZ.Data_M
         udtM = New clsSITZ.ClsSITZ.Data_M
 
-        Dim lngSIIRE As Integer
+        Dim intSIIRE As Integer
         Dim intSIIRE_KBN As Integer
         Dim intGyoCYO As Integer
         Dim intTaxComp As Integer
@@ -32,7 +32,7 @@ Module mod仕入Mate2
 
         Dim blnChk As Boolean
 
-        lngSIIRE = 0
+        intSIIRE = 0
         intSIIRE_KBN = 1
         intTaxComp = 0
         intTaxKubn = 0
@@ -47,11 +47,11 @@ Module mod仕入Mate2
             intSIIRE_KBN = 11
         End If
         intCyouai = CInt(strRowData(10))
-        lngSIIRE = CInt(strRowData(9))
+        intSIIRE = CInt(strRowData(9))
 
         ' When column 10 names a different supplier, it must be nonzero and on file. A matching or
         ' zero-equal pair skips this check.
-        If lngSIIRE <> intCyouai Then
+        If intSIIRE <> intCyouai Then
             If intCyouai = 0 Then
                 ' With gblnErrOK the row is kept and flagged; otherwise the row is rejected before
                 ' anything is buffered. Later checks set intErrFlg again, so only the last failure
@@ -81,7 +81,7 @@ Module mod仕入Mate2
         ' SOUGAKU and HAHOU used later therefore always come from the column 9 supplier.
         gobjSIIRE.mudtSIIRE = New clsSIIRE.mclsSIIRE.Data(0) {}
         gobjSIIRE.mudtSIIRE(0).mintKAISYA = gintIni会社
-        gobjSIIRE.mudtSIIRE(0).mintCD = lngSIIRE
+        gobjSIIRE.mudtSIIRE(0).mintCD = intSIIRE
         blnChk = gobjSIIRE.fnc仕入先_get
 
         If Not blnChk Then
@@ -121,7 +121,7 @@ Module mod仕入Mate2
         mudtKey.intS_DATE = gintPC処理日
         mudtKey.intTENPO = CInt(strRowData(1))
         mudtKey.intKUBN = intSIIRE_KBN
-        mudtKey.intSIIRE = lngSIIRE
+        mudtKey.intSIIRE = intSIIRE
         ' '20' is added in front of the field text before conversion.
         mudtKey.intDDATE = CInt("20" & strRowData(6))
         mudtKey.intDENP = CInt(strRowData(3))
@@ -352,11 +352,11 @@ Module mod仕入Mate2
                                         , ByVal objHACYU As clsHACY.ClsHACY _
                                         , ByVal intErrField As Integer) As Integer
 
-        Dim objStringBuilder As String = fncMake1Line(strRowData)
+        Dim str1Line As String = fncMake1Line(strRowData)
         Dim intCyouai As Integer
         Dim strSTR As String
 
-        Dim lngSIIRE As Integer
+        Dim intSIIRE As Integer
         Dim intSIIRE_KBN As Integer
         Dim intGyoCYO As Integer
         Dim intTaxComp As Integer
@@ -369,7 +369,7 @@ Module mod仕入Mate2
         Dim intErrFlg As Integer
         Dim blnChk As Boolean
 
-        lngSIIRE = 0
+        intSIIRE = 0
         intSIIRE_KBN = 1
         intTaxComp = 0
         intTaxKubn = 0
@@ -388,9 +388,9 @@ Module mod仕入Mate2
             intSIIRE_KBN = 11
         End If
         intCyouai = CInt(strRowData(10))
-        lngSIIRE = CInt(strRowData(9))
+        intSIIRE = CInt(strRowData(9))
 
-        If lngSIIRE <> intCyouai Then
+        If intSIIRE <> intCyouai Then
             If intCyouai = 0 Then
 
                 If gblnErrOK Then
@@ -419,7 +419,7 @@ Module mod仕入Mate2
 
         gobjSIIRE.mudtSIIRE = New clsSIIRE.mclsSIIRE.Data(0) {}
         gobjSIIRE.mudtSIIRE(0).mintKAISYA = gintIni会社
-        gobjSIIRE.mudtSIIRE(0).mintCD = lngSIIRE
+        gobjSIIRE.mudtSIIRE(0).mintCD = intSIIRE
         blnChk = gobjSIIRE.fnc仕入先_get
 
         If Not blnChk Then
@@ -438,7 +438,7 @@ Module mod仕入Mate2
         mudtKey.intS_DATE = gintPC処理日
         mudtKey.intTENPO = CInt(strRowData(1))
         mudtKey.intKUBN = intSIIRE_KBN
-        mudtKey.intSIIRE = lngSIIRE
+        mudtKey.intSIIRE = intSIIRE
         mudtKey.intDDATE = CInt("20" & strRowData(6))
         mudtKey.intDENP = CInt(strRowData(3))
         mudtKey.intCYOUAI = intCyouai

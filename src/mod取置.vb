@@ -418,7 +418,7 @@ Module mod取置
     Public Function fncCheckExistsInsert_TR(ByVal strFileForLog As String, ByVal lstM As List(Of clsTRTZ.ClsTRTZ.Data_M), ByVal lstBara As List(Of clsTRTZ.ClsTRTZ.Data_M), ByVal lstT As List(Of clsTRTZ.ClsTRTZ.Data_T)) As Integer
         Dim strLog1 As String = ""
         Dim strLog2 As String = ""
-        Dim blnError As Boolean = False
+        Dim blnSuccess As Boolean = False
         ' Returns -1 when the write fails, 0 when the slip already exists, and the number of
         ' detail lines on success.
         Dim intCount As Integer = -1
@@ -448,8 +448,8 @@ Module mod取置
         ' result is logged as already existing and returns 0.
         If gobjTRTZ.FncTRTZ_Check(False) = 0 Then
             ' True from the insert is treated as a successful write, matching the log text below.
-            blnError = gobjTRTZ.FncTRTZ_Insert_Syori(True)
-            If blnError Then
+            blnSuccess = gobjTRTZ.FncTRTZ_Insert_Syori(True)
+            If blnSuccess Then
                 intCount = lstM.Count
                 strLog2 = "○取置 書込成功。"
                 strLog1 = "    伝票番号=" & gobjTRTZ.mudtKey.intDENP.ToString & _

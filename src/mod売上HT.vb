@@ -33,7 +33,7 @@ Module mod売上HT
         Dim strFileNameFullPath As String
         Dim str_msg As String = ""
         Dim str小計値引区分 As String = "0"
-        Dim dec小計値引護_Last As Decimal = 0
+        Dim dec小計値引額_Last As Decimal = 0
         Dim str伝票区分 As String = ""             'データ区分
         Dim i As Integer = 0
 
@@ -177,13 +177,13 @@ Module mod売上HT
                                 ' record, then registers the slip.
                                 If str1Line.Substring(103, 1) = "1" Then
                                     '返金の時
-                                    dec小計値引護_Last = fncSetFieldGoukei_Last(str1Line, strFieldAry)
+                                    dec小計値引額_Last = fncSetFieldGoukei_Last(str1Line, strFieldAry)
                                     '合計配列データを格納
                                     subSetGoukeiData(strFieldAry, mlstT)
 
                                     ' The refund record is added only when the Last line carried a
                                     ' discount and the return class in column 77 is not '1'.
-                                    If dec小計値引護_Last <> 0 And str1Line.Substring(77, 1) <> "1" Then
+                                    If dec小計値引額_Last <> 0 And str1Line.Substring(77, 1) <> "1" Then
                                         subSetFieldGoukei_返金(str1Line, strFieldAry)
                                         '合計配列データを格納
                                         subSetGoukeiData(strFieldAry, mlstT)
@@ -248,12 +248,12 @@ Module mod売上HT
         Dim dec返品数 As Decimal = CDec(str1Line.Substring(78, 9))              '返品数
         Dim dec割数 As Decimal = CDec(str1Line.Substring(50, 5))                '割数
         Dim dec値引額 As Decimal = 0                                            '値引額
-        Dim int部門名 As Integer = CInt(str1Line.Substring(46, 4))              '部門コード
+        Dim int部門番号 As Integer = CInt(str1Line.Substring(46, 4))            '部門コード
 
         Dim dec税抜額 As Decimal = 0
 
         Dim dec売上計 As Decimal = 0
-        Dim decTEMP As Decimal
+        Dim dec単価 As Decimal
 
         If dec割数 <> 0 Then
             '割数が存在する時
@@ -272,7 +272,7 @@ Module mod売上HT
         '単品番号（一般商品の場合は0001以降 、O円プロパーは001 に設定)
         strFields(8) = str1Line.Substring(13, 4)
         strFields(9) = str1Line.Substring(72, 5)                                '部門コード
-        strFields(10) = int部門名.ToString                                      '部門番号
+        strFields(10) = int部門番号.ToString                                    '部門番号
         strFields(11) = "1"                                                     '取引区分（0=返品・1=売上）
         strFields(12) = str1Line.Substring(17, 13)                              'JANコード
         strFields(13) = str1Line.Substring(93, 3)                               'ラインコード
@@ -312,14 +312,14 @@ Module mod売上HT
         If strFields(15) = "1" Then             'プロパーの場合
             ' For proper price, fields 19 and 17 are replaced with the fncGet税抜額 result and that
             ' result divided by the divisor. Fields 18 and 20 keep the raw values.
-            dec売上計 = fncGet税抜額(CDec(str1Line.Substring(55, 9)) - CDec(str1Line.Substring(78, 9)), gint端数処理, int部門名)
+            dec売上計 = fncGet税抜額(CDec(str1Line.Substring(55, 9)) - CDec(str1Line.Substring(78, 9)), gint端数処理, int部門番号)
 
-            decTEMP = 0
+            dec単価 = 0
             If dec割数 <> 0 Then
-                decTEMP = Int(dec売上計 / dec割数)                     '割数で徐算　
+                dec単価 = Int(dec売上計 / dec割数)                     '割数で徐算　
             End If
             strFields(19) = dec売上計.ToString               '再セット　売上額
-            strFields(17) = decTEMP.ToString                        '再セット　単価（１点毎）
+            strFields(17) = dec単価.ToString                        '再セット　単価（１点毎）
         End If
 
         If strFields(15) = "2" Then     '棚替えの場合、
@@ -621,14 +621,14 @@ Module mod売上HT
     ''' <param name="lstM">out:Meisaiレコードワークリスト</param>
     ''' <remarks></remarks>
     Public Function fncGetTotalKosu(ByVal lstM As List(Of clsURTZ.ClsURTZ.Data_M)) As String
-        Dim dec値引額 As Decimal = 0
+        Dim dec購入数 As Decimal = 0
 
         For Each recM As clsURTZ.ClsURTZ.Data_M In lstM
-            dec値引額 = dec値引額 + recM.decKOSU
+            dec購入数 = dec購入数 + recM.decKOSU
         Next
 
         ' An empty list gives "0".
-        fncGetTotalKosu = dec値引額.ToString
+        fncGetTotalKosu = dec購入数.ToString
     End Function
 
     ''' <summary>

@@ -16,7 +16,7 @@ Module mod売上共通
     Public Function fncSetMeisaiData(ByVal strFields() As String, ByVal lstM As List(Of clsURTZ.ClsURTZ.Data_M)) As Boolean
         Dim blnFind As Boolean
         Dim udtM As New clsURTZ.ClsURTZ.Data_M
-        Dim decHypoGenka As Decimal
+        Dim decGenkaRitu As Decimal
 
         Dim Jan As Long = CLng(strFields(12))
         ReDim gobjBumon.mudtBUMON(0)
@@ -31,11 +31,11 @@ Module mod売上共通
             blnFind = gobjBumon.fnc部門_get()
 
             '仮登録する原価は粗利率。この場合は進捗累計テーブルの粗利率を使う
-            decHypoGenka = gobjBumon.mudtBUMON(0).mdecGENKARITU
+            decGenkaRitu = gobjBumon.mudtBUMON(0).mdecGENKARITU
             ' A department ratio of 0 is replaced by the recent cost ratio from Get原価率, but only
             ' when the department was found.
-            If decHypoGenka = 0 And blnFind = True Then
-                decHypoGenka = Get原価率(gobjBumon.mudtBUMON(0).mintCD, strFields(2))
+            If decGenkaRitu = 0 And blnFind = True Then
+                decGenkaRitu = Get原価率(gobjBumon.mudtBUMON(0).mintCD, strFields(2))
             End If
 
             With gobjSYOHN
@@ -46,7 +46,7 @@ Module mod売上共通
                 .mudtSYOHN(0).mintITAK = gobjBumon.mudtBUMON(0).mintIKUBN
                 ' Provisional cost is price times cost ratio in percent: 1000 at 60 gives 600,
                 ' which is then rounded to whole units with gint端数処理.
-                .mudtSYOHN(0).mdecDKIN = CDec(strFields(17)) * decHypoGenka / 100
+                .mudtSYOHN(0).mdecDKIN = CDec(strFields(17)) * decGenkaRitu / 100
                 .mudtSYOHN(0).mdecDKIN = fncRound(.mudtSYOHN(0).mdecDKIN, 0, gint端数処理)    '20130708　小数第２位四捨五入
                 .mudtSYOHN(0).mdecDKINS = fncGet税込額(.mudtSYOHN(0).mdecDKIN, gint端数処理, .mudtSYOHN(0).mintBUMON)
                 .mudtSYOHN(0).mdecUKIN = CDec(strFields(17))

@@ -65,7 +65,7 @@ Module mod移動
         Dim udtM As New Data_M
 
         Dim intFRKUBN As Integer = 0
-        Dim intDenpNum As Integer = 1
+        Dim intSKUBN As Integer = 1
         Dim intNDATE As Integer = 0
         Dim intZKOSIN As Integer = 0
         Dim intErrFlagKubun As Integer = 0
@@ -153,7 +153,7 @@ Module mod移動
         udtM.decUKEI = fncRound(udtM.decUKIN * udtM.decKOSU, 0, gintRound移動_売価)          '売上単価金額計     99999999999
         udtM.decUKEIS = fncRound(udtM.decUKINS * udtM.decKOSU, 0, gintRound移動_売価)        '売上単価金額計（税込）99999999999
         udtM.intFRKUBN = intFRKUBN         '付替区分 0:付替でない。1:付替
-        udtM.intSKUBN = intDenpNum         '摘要区分 1:通常 2平均 3差益
+        udtM.intSKUBN = intSKUBN         '摘要区分 1:通常 2平均 3差益
         udtM.strMEMO = ""       '摘要
         udtM.intZKOSIN = intZKOSIN         '在庫更新区分 1:在庫更新する 0:在庫更新しない
         udtM.intNDATE = intNDATE          '納品日    0：未納品，それ以外は納品年月日
