@@ -195,7 +195,7 @@ Partial Public Class frmMT0103B
         ' Rows whose NUM_06 is 9 take the sales tax class of the department found through NUM_01.
         ' When the department is not found, the 9 is kept. A null NUM_06 makes CInt throw.
         For Each dr As DataRow In dtbTemp.Rows
-            If 9 = CInt(dr.Item("NUM_06")) Then   '外税コードだったら
+            If Byte_SIRTAX.省略 = CInt(dr.Item("NUM_06")) Then   '外税コードだったら
                 gobjBumon.mudtBUMON(0).mintKAISYA = gintNowKaisya
                 gobjBumon.mudtBUMON(0).mintCD = dr.Item("NUM_01")
                 If gobjBumon.fnc部門_get = True Then

@@ -174,7 +174,7 @@ Partial Public Class frmMT0103B
         End If
 
         str店舗名称 = fncGetNM_MyTable(gdtbTENPO, intTenpoCD)
-        If str店舗名称 = "未登録" Then
+        If str店舗名称 = C_NM_NG Then
             If strKbn = "40" Or strKbn = "41" Then
                 strErrMsg &= "　／出庫店舗 未登録 " & strRowData(3).Substring(0, 4)
             Else
@@ -321,7 +321,7 @@ Partial Public Class frmMT0103B
         Else
             ' A purchase tax code of 9 is replaced by the department's code. If the department
             ' lookup fails, 9 stays.
-            If gobjSYOHN.mudtSYOHN(0).mintSIRTAX = 9 Then
+            If gobjSYOHN.mudtSYOHN(0).mintSIRTAX = Byte_SIRTAX.省略 Then
                 '発注しない商品(マスタ)の部門が9の場合
                 ReDim gobjBumon.mudtBUMON(0)
                 gobjBumon.mudtBUMON(0).mintKAISYA = gintIni会社
@@ -460,7 +460,7 @@ Partial Public Class frmMT0103B
                 ' The store name is replaced by the incoming store for the rest of this record's
                 ' log lines.
                 str店舗名称 = fncGetNM_MyTable(gdtbTENPO, CInt(strRowData(3).Substring(4, 4)))
-                If str店舗名称 = "未登録" Then
+                If str店舗名称 = C_NM_NG Then
                     If intHacyErrStatus = 0 Then
                         '----------------------------------
                         subAppendErrFile(strRowData, "　／入庫店舗 未登録 " & strRowData(3).Substring(4, 4), " ", " ")

@@ -482,7 +482,7 @@ Partial Public Class frmMT0103B
                         lstOtherKaisya.Add(gintNowKaisya)
 
                         'ロックされない場合
-                        If gintSyohnTenpoLock = 1 Then
+                        If gintSyohnTenpoLock = Byte_定数.gbyte有効 Then
                             fncMake_SSYOHN(rowReg, dtbRegMf)
                             fncMake_MIXMT_TOKBI(rowReg, dtbRegMf, 0)
                         End If
@@ -492,7 +492,7 @@ Partial Public Class frmMT0103B
                     If Not intKAISYA = gintNowKaisya Or Not intTENPO_ORIGIN = intTENPO Then
 
                         'ロックされない場合
-                        If Not gintSyohnTenpoLock = 1 Then
+                        If Not gintSyohnTenpoLock = Byte_定数.gbyte有効 Then
                             fncMake_SSYOHN(rowReg, dtbRegMf)
                             fncMake_MIXMT_TOKBI(rowReg, dtbRegMf, 0)
                         End If
@@ -565,7 +565,7 @@ Partial Public Class frmMT0103B
         ' With the store lock on, product rows are kept under TENPO 0 for the whole company.
         ' AppendAllRegDir then treats 0 as "every store", so one read reaches all registers of the
         ' company.
-        If gintSyohnTenpoLock = 1 Then intTenpoZero = 0
+        If gintSyohnTenpoLock = Byte_定数.gbyte有効 Then intTenpoZero = 0
 
         strSQL = ""
         ' Marking the rows with PGMID before reading them means the DELETE further down removes
@@ -655,7 +655,7 @@ Partial Public Class frmMT0103B
         astrTANMATU(1) = "STOKBI"
 
         ' Only SMIXMT (i = 0) follows the store lock. STOKBI (i = 1) is always read per store.
-        If gintSyohnTenpoLock = 1 And i = 0 Then intTenpoZero = 0
+        If gintSyohnTenpoLock = Byte_定数.gbyte有効 And i = 0 Then intTenpoZero = 0
 
         strSQL = ""
         strSQL &= "UPDATE " & astrTANMATU(i) & " SET PGMID = 'MT0103'"

@@ -14,11 +14,11 @@ Module modToDB
         Dim strNowRow As String
 
         '１行の文字列作成
-        strNowRow = strRowData(0) & strRowData(1) & strRowData(2) _
-                        & strRowData(3) & strRowData(4) & strRowData(5) _
-                        & strRowData(6) & strRowData(7) & strRowData(8) _
-                        & strRowData(9) & strRowData(10) & strRowData(11) _
-                        & strRowData(12) & strRowData(13) _
+        strNowRow = strRowData(HtFldNum.区分) & strRowData(HtFldNum.店番) & strRowData(HtFldNum.号機) _
+                        & strRowData(HtFldNum.汎用) & strRowData(HtFldNum.商品) & strRowData(HtFldNum.数量) _
+                        & strRowData(HtFldNum.日付) & strRowData(HtFldNum.時刻) & strRowData(HtFldNum.担当) _
+                        & strRowData(HtFldNum.仕入) & strRowData(HtFldNum.帳合) & strRowData(HtFldNum.原価) _
+                        & strRowData(HtFldNum.売価) & strRowData(HtFldNum.部門FLG) _
                         & vbCrLf
 
         Return strNowRow
@@ -36,30 +36,30 @@ Module modToDB
 
         ' Only the first failing field is reported, because each check runs only while strMoji is
         ' still "". All passing returns "".
-        If strMoji = "" AndAlso Not IsNumeric(strRowData(0)) Then strMoji = "区分コードが数値でない " & strRowData(0)
+        If strMoji = "" AndAlso Not IsNumeric(strRowData(HtFldNum.区分)) Then strMoji = "区分コードが数値でない " & strRowData(HtFldNum.区分)
 
-        If strMoji = "" AndAlso Not IsNumeric(strRowData(1)) Then strMoji = "店番コードが数値でない " & strRowData(1)
+        If strMoji = "" AndAlso Not IsNumeric(strRowData(HtFldNum.店番)) Then strMoji = "店番コードが数値でない " & strRowData(HtFldNum.店番)
 
-        If strMoji = "" AndAlso Not IsNumeric(strRowData(2)) Then strMoji = "号機番号が数値でない " & strRowData(2)
+        If strMoji = "" AndAlso Not IsNumeric(strRowData(HtFldNum.号機)) Then strMoji = "号機番号が数値でない " & strRowData(HtFldNum.号機)
 
-        If strMoji = "" AndAlso Not IsNumeric(strRowData(3)) Then strMoji = "汎用コードが数値でない " & strRowData(3)
+        If strMoji = "" AndAlso Not IsNumeric(strRowData(HtFldNum.汎用)) Then strMoji = "汎用コードが数値でない " & strRowData(HtFldNum.汎用)
 
-        If strMoji = "" AndAlso Not IsNumeric(strRowData(4)) Then strMoji = "商品コードが数値でない " & strRowData(4)
+        If strMoji = "" AndAlso Not IsNumeric(strRowData(HtFldNum.商品)) Then strMoji = "商品コードが数値でない " & strRowData(HtFldNum.商品)
 
-        If strMoji = "" AndAlso Not IsNumeric(strRowData(5)) Then strMoji = "数量が数値でない " & strRowData(5)
+        If strMoji = "" AndAlso Not IsNumeric(strRowData(HtFldNum.数量)) Then strMoji = "数量が数値でない " & strRowData(HtFldNum.数量)
 
         ' Field 6 is yyMMdd and becomes 20yy/MM/dd. Insert runs even after an earlier failure, so
         ' this field needs at least 4 characters or it throws.
-        Dim strWork As String = "20" & strRowData(6).Insert(2, "/").Insert(5, "/")
-        If strMoji = "" AndAlso Not IsDate(strWork) Then strMoji = "日付の値が不正 " & strRowData(6)
+        Dim strWork As String = "20" & strRowData(HtFldNum.日付).Insert(2, "/").Insert(5, "/")
+        If strMoji = "" AndAlso Not IsDate(strWork) Then strMoji = "日付の値が不正 " & strRowData(HtFldNum.日付)
 
-        If strMoji = "" AndAlso Not IsNumeric(strRowData(7)) Then strMoji = "時刻が数値でない " & strRowData(7)
+        If strMoji = "" AndAlso Not IsNumeric(strRowData(HtFldNum.時刻)) Then strMoji = "時刻が数値でない " & strRowData(HtFldNum.時刻)
 
-        If strMoji = "" AndAlso Not IsNumeric(strRowData(8)) Then strMoji = "担当者コードが数値でない " & strRowData(8)
+        If strMoji = "" AndAlso Not IsNumeric(strRowData(HtFldNum.担当)) Then strMoji = "担当者コードが数値でない " & strRowData(HtFldNum.担当)
 
         ' A supplier code of all spaces, or empty, counts as not given and is accepted.
-        If strMoji = "" AndAlso Not strRowData(9) = Space(strRowData(9).Length) Then
-            If Not IsNumeric(strRowData(9)) Then strMoji = "仕入先コードが数値でない " & strRowData(9)
+        If strMoji = "" AndAlso Not strRowData(HtFldNum.仕入) = Space(strRowData(HtFldNum.仕入).Length) Then
+            If Not IsNumeric(strRowData(HtFldNum.仕入)) Then strMoji = "仕入先コードが数値でない " & strRowData(HtFldNum.仕入)
         End If
 
         Return strMoji

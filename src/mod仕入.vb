@@ -50,7 +50,7 @@ Module mod仕入
         If i仕入先_仮 <> i相手先CD_仮 Then
             If i相手先CD_仮 = 0 Then
                 If gblnErrOK Then
-                    intRetCode = -14
+                    intRetCode = Integer_定数.gerr仕入先ＣＤエラー
                 Else
                     Return -4
                 End If
@@ -63,7 +63,7 @@ Module mod仕入
 
                 If blnRetCode = False Then
                     If gblnErrOK Then
-                        intRetCode = -14
+                        intRetCode = Integer_定数.gerr仕入先ＣＤエラー
                     Else
                         Return -4
                     End If
@@ -83,7 +83,7 @@ Module mod仕入
             If gblnErrOK Then
                 intRetCode = -12
             Else
-                Return -2
+                Return Integer_定数.gerr仕入先マスタ未登録
             End If
         Else
             i消費税転嫁 = gobjSIIRE.mudtSIIRE(0).mintTAXCOMP
@@ -92,7 +92,7 @@ Module mod仕入
 
         ' Class 9 takes the department's class. This runs before the check below so that it sees
         ' the resolved class.
-        If udtSYOHN.mintSIRTAX = 9 Then
+        If udtSYOHN.mintSIRTAX = Byte_SIRTAX.省略 Then
             gobjBumon.mudtBUMON = New clsBUMON.mclsBUMON.Data(0) {}
             gobjBumon.mudtBUMON(0).mintKAISYA = gintIni会社
             gobjBumon.mudtBUMON(0).mintCD = udtSYOHN.mintBUMON
@@ -103,15 +103,15 @@ Module mod仕入
                 If gblnErrOK Then
                     intRetCode = -13
                 Else
-                    Return -3
+                    Return Integer_定数.gerr部門マスタ未登録
                 End If
             End If
             udtSYOHN.mintSIRTAX = gobjBumon.mudtBUMON(0).mintSIRTAX
         End If
 
         ' Suppliers with mintSOUGAKU = 1 are forced to tax-inclusive, except for class 2.
-        If CBool(gobjSIIRE.mudtSIIRE(0).mintSOUGAKU = 1 And Not udtSYOHN.mintSIRTAX = 2) Then
-            udtSYOHN.mintSIRTAX = 1
+        If gobjSIIRE.mudtSIIRE(0).mintSOUGAKU = 1 And Not udtSYOHN.mintSIRTAX = Byte_SIRTAX.非課税 Then
+            udtSYOHN.mintSIRTAX = Byte_SIRTAX.内税
         End If
 
         mudtKey.intS_DATE = gintPC処理日
@@ -148,7 +148,7 @@ Module mod仕入
         ' Row prices override master prices only when they are above 0. Class 0 treats the row
         ' price as tax-exclusive and derives the inclusive price; class 1 does the reverse; class
         ' 2 uses one value for both. Any other class keeps the master prices.
-        If udtM.intTAXKUBN = 0 Then
+        If udtM.intTAXKUBN = Byte_SIRTAX.外税 Then
             If i原価 > 0 Then
                 udtM.decDKIN = i原価
                 udtM.decDKINS = fncGet税込額(udtM.decDKIN, gint端数処理, udtM.intBUMON)
@@ -157,7 +157,7 @@ Module mod仕入
                 udtM.decUKIN = i売価
                 udtM.decUKINS = fncGet税込額(udtM.decUKIN, gint端数処理, udtM.intBUMON)
             End If
-        ElseIf udtM.intTAXKUBN = 1 Then
+        ElseIf udtM.intTAXKUBN = Byte_SIRTAX.内税 Then
             If i原価 > 0 Then
                 udtM.decDKINS = i原価
                 udtM.decDKIN = fncGet税抜額(udtM.decDKINS, gint端数処理, udtM.intBUMON)
@@ -166,7 +166,7 @@ Module mod仕入
                 udtM.decUKINS = i売価
                 udtM.decUKIN = fncGet税抜額(udtM.decUKINS, gint端数処理, udtM.intBUMON)
             End If
-        ElseIf udtM.intTAXKUBN = 2 Then
+        ElseIf udtM.intTAXKUBN = Byte_SIRTAX.非課税 Then
             If i原価 > 0 Then
                 udtM.decDKINS = i原価
                 udtM.decDKIN = i原価
@@ -186,7 +186,7 @@ Module mod仕入
 
         udtM.intZKOSIN = 0
 
-        If udtM.intTAXKUBN = 1 Then
+        If udtM.intTAXKUBN = Byte_SIRTAX.内税 Then
             '税込額で出力する
             udtM.decDKINN = udtM.decDKINS
             udtM.decUKINN = udtM.decUKINS
@@ -200,26 +200,26 @@ Module mod仕入
             udtM.decUKEIN = udtM.decUKEI
         End If
 
-        udtM.intchkDelete = 0
+        udtM.intchkDelete = TRADING_ZUN._0_通常
         If intErrField = 0 And intRetCode = 0 Then
-            udtM.intERR = 0
+            udtM.intERR = TRADING_ERR._0_正常
         Else
-            udtM.intERR = 99999999
+            udtM.intERR = TRADING_ERR._999_項目誤り
         End If
 
         ' Only error-free rows with a nonzero quantity are split into parts.
-        If udtSYOHN.mintSETKUB = 1 AndAlso udtM.intERR = 0 AndAlso udtM.decKOSU <> 0 Then
+        If udtSYOHN.mintSETKUB = SET_KBN._1_SET品 AndAlso udtM.intERR = TRADING_ERR._0_正常 AndAlso udtM.decKOSU <> 0 Then
             intJ = fncAdd仕入バラ(udtM, udtSYOHN)
 
             If intJ < 0 Then
-                udtM.intERR = 99999999
+                udtM.intERR = TRADING_ERR._999_項目誤り
                 intRetCode = -11
             End If
 
             ' A result of 0 means no set master rows were found, so the line is stored as an
             ' ordinary item.
             If intJ = 0 Then
-                udtM.intMKUBN = 0
+                udtM.intMKUBN = SET_KBN._0_通常
             End If
         End If
 
@@ -231,7 +231,7 @@ Module mod仕入
             mlstRecNum.Add(glngNowRecNum)
         End If
 
-        If udtM.intERR = 0 And udtM.decKOSU <> 0 Then
+        If udtM.intERR = TRADING_ERR._0_正常 And udtM.decKOSU <> 0 Then
             subAdd仕入合計(udtM, udtSYOHN, i消費税転嫁, i産直取引)
         End If
 
@@ -256,7 +256,7 @@ Module mod仕入
             .mlngCd = udtSYOHN.mlngCD
             ' With the store lock on, set rows are read for store 0, but each part's product is
             ' still read for the parent's store.
-            If gintSyohnTenpoLock = 1 Then .mintTenpo = 0
+            If gintSyohnTenpoLock = Byte_定数.gbyte有効 Then .mintTenpo = 0
         End With
 
         intSetCnt = gobjSETMF.fncGetAll()
@@ -313,7 +313,7 @@ Module mod仕入
 
                 ' The choice of output amounts follows the parent's class, not the part's own
                 ' class.
-                If udtSYOHN.mintSIRTAX = 1 Then
+                If udtSYOHN.mintSIRTAX = Byte_SIRTAX.内税 Then
                     '税込額で出力する
                     udtMB.decDKINN = udtMB.decDKINS
                     udtMB.decUKINN = udtMB.decUKINS
@@ -327,11 +327,11 @@ Module mod仕入
                     udtMB.decUKEIN = udtMB.decUKEI
                 End If
 
-                udtMB.intchkDelete = 0
+                udtMB.intchkDelete = TRADING_ZUN._0_通常
 
                 ' Class 9 is resolved after the output amounts are chosen. If the lookup fails, it
                 ' stays 9.
-                If udtMB.intTAXKUBN = 9 Then
+                If udtMB.intTAXKUBN = Byte_SIRTAX.省略 Then
                     gobjBumon.mudtBUMON = New clsBUMON.mclsBUMON.Data(0) {}
                     gobjBumon.mudtBUMON(0).mintKAISYA = gintIni会社
                     gobjBumon.mudtBUMON(0).mintCD = udtMB.intBUMON
@@ -431,16 +431,16 @@ Module mod仕入
             ' falls into no bucket.
             Select Case udtSYOHN.mintSIRTAX
 
-                Case 0
+                Case Byte_SIRTAX.外税
                     .mudtT.decSZEI_TAISYO_D = .mudtT.decSZEI_TAISYO_D + udtM.decDKEI
                     .mudtT.decSZEI_TAISYO_U = .mudtT.decSZEI_TAISYO_U + udtM.decUKEI
 
-                Case 1
+                Case Byte_SIRTAX.内税
 
                     .mudtT.decUZEI_TAISYO_D = .mudtT.decUZEI_TAISYO_D + udtM.decDKEI
                     .mudtT.decUZEI_TAISYO_U = .mudtT.decUZEI_TAISYO_U + udtM.decUKEI
 
-                Case 2
+                Case Byte_SIRTAX.非課税
 
                     .mudtT.decHZEI_TAISYO_D = .mudtT.decHZEI_TAISYO_D + udtM.decDKEI
                     .mudtT.decHZEI_TAISYO_U = .mudtT.decHZEI_TAISYO_U + udtM.decUKEI

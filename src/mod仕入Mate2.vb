@@ -57,7 +57,7 @@ Module mod仕入Mate2
                 ' anything is buffered. Later checks set intErrFlg again, so only the last failure
                 ' code is returned.
                 If gblnErrOK Then
-                    intErrFlg = -14
+                    intErrFlg = Integer_定数.gerr仕入先ＣＤエラー
                 Else
                     Return -4
                 End If
@@ -69,7 +69,7 @@ Module mod仕入Mate2
 
                 If Not blnChk Then
                     If gblnErrOK Then
-                        intErrFlg = -14
+                        intErrFlg = Integer_定数.gerr仕入先ＣＤエラー
                     Else
                         Return -4
                     End If
@@ -88,7 +88,7 @@ Module mod仕入Mate2
             If gblnErrOK Then
                 intErrFlg = -12
             Else
-                Return -2
+                Return Integer_定数.gerr仕入先マスタ未登録
             End If
         Else
             intTaxComp = gobjSIIRE.mudtSIIRE(0).mintTAXCOMP
@@ -96,7 +96,7 @@ Module mod仕入Mate2
         End If
 
         ' Tax class 9 on the product means the class comes from the product's department.
-        If udtSYOHN.mintSIRTAX = 9 Then
+        If udtSYOHN.mintSIRTAX = Byte_SIRTAX.省略 Then
             gobjBumon.mudtBUMON = New clsBUMON.mclsBUMON.Data(0) {}
             gobjBumon.mudtBUMON(0).mintKAISYA = gintIni会社
             gobjBumon.mudtBUMON(0).mintCD = udtSYOHN.mintBUMON
@@ -106,7 +106,7 @@ Module mod仕入Mate2
                 If gblnErrOK Then
                     intErrFlg = -13
                 Else
-                    Return -3
+                    Return Integer_定数.gerr部門マスタ未登録
                 End If
             End If
             udtSYOHN.mintSIRTAX = gobjBumon.mudtBUMON(0).mintSIRTAX
@@ -114,8 +114,8 @@ Module mod仕入Mate2
 
         ' Suppliers with SOUGAKU = 1 force the tax-inclusive class (1) on every line except
         ' tax-exempt (2) ones.
-        If gobjSIIRE.mudtSIIRE(0).mintSOUGAKU = 1 And udtSYOHN.mintSIRTAX <> 2 Then
-            udtSYOHN.mintSIRTAX = 1
+        If gobjSIIRE.mudtSIIRE(0).mintSOUGAKU = 1 And udtSYOHN.mintSIRTAX <> Byte_SIRTAX.非課税 Then
+            udtSYOHN.mintSIRTAX = Byte_SIRTAX.内税
         End If
 
         mudtKey.intS_DATE = gintPC処理日
@@ -131,7 +131,7 @@ Module mod仕入Mate2
         ' Line numbers are 1-based and taken before adding. Zero-quantity rows are never added, so
         ' they do not use up a number.
         udtM.intLine = mlstM.Count + 1
-        udtM.intMKUBN = 0
+        udtM.intMKUBN = SET_KBN._0_通常
         udtM.intGYO = 0
         udtM.intBGYO = 0
         udtM.lngTANTO = gobjSITZ.mlngTANTO
@@ -150,7 +150,7 @@ Module mod仕入Mate2
         udtM.decUKIN = udtSYOHN.mdecUKIN
         udtM.decUKINS = udtSYOHN.mdecUKINS
         '原単価入れ直し
-        If udtM.intTAXKUBN = 0 Then     '外税
+        If udtM.intTAXKUBN = Byte_SIRTAX.外税 Then     '外税
             If decUANKA > 0 Then
                 udtM.decDKIN = decUANKA
                 udtM.decDKINS = fncGet税込額(udtM.decDKIN, gint端数処理, udtM.intBUMON)
@@ -161,7 +161,7 @@ Module mod仕入Mate2
                 udtM.decUKINS = fncGet税込額(udtM.decUKIN, gint端数処理, udtM.intBUMON)
             End If
 
-        ElseIf udtM.intTAXKUBN = 1 Then     '内税
+        ElseIf udtM.intTAXKUBN = Byte_SIRTAX.内税 Then     '内税
 
             If decUANKA > 0 Then
                 udtM.decDKINS = decUANKA
@@ -172,7 +172,7 @@ Module mod仕入Mate2
                 udtM.decUKINS = decBAIKA
                 udtM.decUKIN = fncGet税抜額(udtM.decUKINS, gint端数処理, udtM.intBUMON)
             End If
-        ElseIf udtM.intTAXKUBN = 2 Then      '非課税
+        ElseIf udtM.intTAXKUBN = Byte_SIRTAX.非課税 Then      '非課税
 
             If decUANKA > 0 Then
                 udtM.decDKINS = decUANKA
@@ -195,7 +195,7 @@ Module mod仕入Mate2
         udtM.intZKOSIN = 0
         ' The N fields carry the amount in the line's own tax basis: tax-inclusive for class 1,
         ' tax-exclusive for all others.
-        If udtM.intTAXKUBN = 1 Then
+        If udtM.intTAXKUBN = Byte_SIRTAX.内税 Then
             udtM.decDKINN = udtM.decDKINS
             udtM.decUKINN = udtM.decUKINS
 
@@ -209,14 +209,14 @@ Module mod仕入Mate2
             udtM.decUKEIN = udtM.decUKEI
         End If
 
-        udtM.intchkDelete = 0
+        udtM.intchkDelete = TRADING_ZUN._0_通常
 
         If intErrField = 0 And intErrFlg = 0 Then
-            udtM.intERR = 0
+            udtM.intERR = TRADING_ERR._0_正常
         Else
             ' 99999999 marks an error row. Such rows get no set expansion and are left out of slip
             ' totals.
-            udtM.intERR = 99999999
+            udtM.intERR = TRADING_ERR._999_項目誤り
         End If
 
         '品番
@@ -310,7 +310,7 @@ Module mod仕入Mate2
         udtM.decZUKEI_Old = 0
 
         ' Expansion only runs for set products on error-free rows with nonzero quantity.
-        If udtSYOHN.mintSETKUB = 1 AndAlso udtM.intERR = 0 _
+        If udtSYOHN.mintSETKUB = SET_KBN._1_SET品 AndAlso udtM.intERR = TRADING_ERR._0_正常 _
             AndAlso udtM.decKOSU <> 0 Then
 
             intBGyo = fncAdd仕入バラ2(udtM, udtSYOHN)
@@ -318,12 +318,12 @@ Module mod仕入Mate2
             ' A negative result makes the row an error (-11). The row is still buffered only when
             ' gblnErrOK is set.
             If intBGyo < 0 Then
-                udtM.intERR = 99999999
+                udtM.intERR = TRADING_ERR._999_項目誤り
                 intErrFlg = -11
             End If
 
             If intBGyo = 0 Then
-                udtM.intMKUBN = 0
+                udtM.intMKUBN = SET_KBN._0_通常
             End If
         End If
 
@@ -336,7 +336,7 @@ Module mod仕入Mate2
             mlstRecNum.Add(glngNowRecNum)
         End If
 
-        If udtM.intERR = 0 And udtM.decKOSU <> 0 Then
+        If udtM.intERR = TRADING_ERR._0_正常 And udtM.decKOSU <> 0 Then
             Call subAdd仕入合計Mate2(udtM, udtSYOHN.mintSIRTAX, intTaxComp, intTaxKubn)
         End If
 
@@ -394,7 +394,7 @@ Module mod仕入Mate2
             If intCyouai = 0 Then
 
                 If gblnErrOK Then
-                    intErrFlg = -14
+                    intErrFlg = Integer_定数.gerr仕入先ＣＤエラー
                 Else
                     Return -4
                 End If
@@ -408,7 +408,7 @@ Module mod仕入Mate2
                 If Not blnChk Then
 
                     If gblnErrOK Then
-                        intErrFlg = -14
+                        intErrFlg = Integer_定数.gerr仕入先ＣＤエラー
                     Else
                         Return -4
                     End If
@@ -427,7 +427,7 @@ Module mod仕入Mate2
             If gblnErrOK Then
                 intErrFlg = -12
             Else
-                Return -2
+                Return Integer_定数.gerr仕入先マスタ未登録
             End If
 
         Else
@@ -446,7 +446,7 @@ Module mod仕入Mate2
         gobjSITZ.mlngTANTO = CLng(strRowData(8))
 
         udtM.intLine = mlstM.Count + 1
-        udtM.intMKUBN = 0
+        udtM.intMKUBN = SET_KBN._0_通常
         udtM.intGYO = 0
         udtM.intBGYO = 0
         udtM.lngTANTO = gobjSITZ.mlngTANTO
@@ -466,7 +466,7 @@ Module mod仕入Mate2
         udtM.decUKINS = udtHACM.decUKINS
         '原単価入れ直し
 
-        If udtM.intTAXKUBN = 0 Then     '外税
+        If udtM.intTAXKUBN = Byte_SIRTAX.外税 Then     '外税
 
             If decUANKA > 0 Then
                 udtM.decDKIN = decUANKA
@@ -478,7 +478,7 @@ Module mod仕入Mate2
                 udtM.decUKINS = fncGet税込額(udtM.decUKIN, gint端数処理, udtM.intBUMON)
             End If
 
-        ElseIf udtM.intTAXKUBN = 1 Then     '内税
+        ElseIf udtM.intTAXKUBN = Byte_SIRTAX.内税 Then     '内税
 
             If decUANKA > 0 Then
                 udtM.decDKINS = decUANKA
@@ -489,7 +489,7 @@ Module mod仕入Mate2
                 udtM.decUKINS = decBAIKA
                 udtM.decUKIN = fncGet税抜額(udtM.decUKINS, gint端数処理, udtM.intBUMON)
             End If
-        ElseIf udtM.intTAXKUBN = 2 Then      '非課税
+        ElseIf udtM.intTAXKUBN = Byte_SIRTAX.非課税 Then      '非課税
 
             If decUANKA > 0 Then
                 udtM.decDKINS = decUANKA
@@ -508,7 +508,7 @@ Module mod仕入Mate2
         udtM.decUKEIS = fncRound(udtM.decUKINS * udtM.decKOSU, 0, gintRound仕入_売価)
 
         udtM.intZKOSIN = 0
-        If udtM.intTAXKUBN = 1 Then
+        If udtM.intTAXKUBN = Byte_SIRTAX.内税 Then
             udtM.decDKINN = udtM.decDKINS
             udtM.decUKINN = udtM.decUKINS
 
@@ -522,12 +522,12 @@ Module mod仕入Mate2
             udtM.decUKEIN = udtM.decUKEI
         End If
 
-        udtM.intchkDelete = 0
+        udtM.intchkDelete = TRADING_ZUN._0_通常
 
         If intErrField = 0 And intErrFlg = 0 Then
-            udtM.intERR = 0
+            udtM.intERR = TRADING_ERR._0_正常
         Else
-            udtM.intERR = 99999999
+            udtM.intERR = TRADING_ERR._999_項目誤り
         End If
 
         udtM.intHSDate = objHACYU.mudtKey.intS_DATE
@@ -658,7 +658,7 @@ Module mod仕入Mate2
             mlstRecNum.Add(glngNowRecNum)
         End If
 
-        If udtM.intERR = 0 And udtM.decKOSU <> 0 Then
+        If udtM.intERR = TRADING_ERR._0_正常 And udtM.decKOSU <> 0 Then
             Call subAdd仕入合計Mate2(udtM, udtHACM.intTAXKUBN, intTaxComp, intTaxKubn)
         End If
 
@@ -698,7 +698,7 @@ Module mod仕入Mate2
             .mlngCd = udtSYOHN.mlngCD
             ' With the store lock set to 1, the set definition is read with store 0 instead of the
             ' product's store.
-            If gintSyohnTenpoLock = 1 Then
+            If gintSyohnTenpoLock = Byte_定数.gbyte有効 Then
                 .mintTenpo = 0
             End If
         End With
@@ -747,7 +747,7 @@ Module mod仕入Mate2
                 udtM2.decUKEI = fncRound(udtM2.decUKIN * udtM2.decKOSU, 0, gintRound仕入_売価)
                 udtM2.decUKEIS = fncRound(udtM2.decUKINS * udtM2.decKOSU, 0, gintRound仕入_売価)
                 udtM2.intZKOSIN = 0
-                If udtSYOHN.mintSIRTAX = 1 Then
+                If udtSYOHN.mintSIRTAX = Byte_SIRTAX.内税 Then
                     udtM2.decDKINN = udtM2.decDKINS
                     udtM2.decUKINN = udtM2.decUKINS
                     udtM2.decDKEIN = udtM2.decDKEIS
@@ -758,11 +758,11 @@ Module mod仕入Mate2
                     udtM2.decDKEIN = udtM2.decDKEI
                     udtM2.decUKEIN = udtM2.decUKEI
                 End If
-                udtM2.intchkDelete = 0
+                udtM2.intchkDelete = TRADING_ZUN._0_通常
 
                 ' Class 9 resolves through the department only when the department is found;
                 ' otherwise 9 stays.
-                If udtM2.intTAXKUBN = 9 Then
+                If udtM2.intTAXKUBN = Byte_SIRTAX.省略 Then
                     gobjBumon.mudtBUMON = New clsBUMON.mclsBUMON.Data(0) {}
                     gobjBumon.mudtBUMON(0).mintKAISYA = gintIni会社
                     gobjBumon.mudtBUMON(0).mintCD = udtM2.intBUMON
@@ -950,13 +950,13 @@ Module mod仕入Mate2
             ' Only the tax-exclusive base (class 0) feeds the tax calculation. The inclusive and
             ' exempt bases are just accumulated.
             Select Case intSIRTAX
-                Case 0
+                Case Byte_SIRTAX.外税
                     .mudtT.decSZEI_TAISYO_D = .mudtT.decSZEI_TAISYO_D + udtM.decDKEI
                     .mudtT.decSZEI_TAISYO_U = .mudtT.decSZEI_TAISYO_U + udtM.decUKEI
-                Case 1
+                Case Byte_SIRTAX.内税
                     .mudtT.decUZEI_TAISYO_D = .mudtT.decUZEI_TAISYO_D + udtM.decDKEI
                     .mudtT.decUZEI_TAISYO_U = .mudtT.decUZEI_TAISYO_U + udtM.decUKEI
-                Case 2
+                Case Byte_SIRTAX.非課税
                     .mudtT.decHZEI_TAISYO_D = .mudtT.decHZEI_TAISYO_D + udtM.decDKEI
                     .mudtT.decHZEI_TAISYO_U = .mudtT.decHZEI_TAISYO_U + udtM.decUKEI
             End Select

@@ -59,7 +59,7 @@ Module mod前受
             gobjSYOHN.sub商品_Clear_All()
             ' With the store lock on, products are looked up under store 0, the shared master,
             ' instead of the record's store.
-            If (gintSyohnTenpoLock = 1) Then
+            If (gintSyohnTenpoLock = Byte_定数.gbyte有効) Then
                 gobjSYOHN.mudtSYOHN(0).mintTENPO = 0
             Else
                 gobjSYOHN.mudtSYOHN(0).mintTENPO = CInt(strFields(2))
@@ -263,7 +263,7 @@ Module mod前受
             .mlngCd = udtM.lngJAN
 
             ' With the store lock on, the set master and its components are read under store 0.
-            If (gintSyohnTenpoLock = 1) Then        'ADD 2019/02/18 ここから
+            If (gintSyohnTenpoLock = Byte_定数.gbyte有効) Then        'ADD 2019/02/18 ここから
                 .mintTenpo = 0
             End If                                  'ADD 2019/02/18 ここまで
         End With
@@ -280,7 +280,7 @@ Module mod前受
             gobjSYOHN.sub商品_Clear_All()
             With gobjSYOHN
                 .mudtSYOHN(0).mintKAISYA = gintNowKaisya
-                .mudtSYOHN(0).mintTENPO = If(gintSyohnTenpoLock = 1, 0, intTenpo)
+                .mudtSYOHN(0).mintTENPO = If(gintSyohnTenpoLock = Byte_定数.gbyte有効, 0, intTenpo)
                 .mudtSYOHN(0).mlngCD = gobjSETMF.mudtSETMF(intLoop).mlngJAN
                 blnFound = gobjSYOHN.fnc商品_get()
 
@@ -340,7 +340,7 @@ Module mod前受
                     ' The sale time is copied from the header so every component shares it.
                     udtBara.intUTIME = udtM.intUTIME
                     udtBara.intZKOSIN = 0
-                    udtBara.intchkDelete = 0
+                    udtBara.intchkDelete = TRADING_ZUN._0_通常
                     udtBara.strHINBAN = gobjSYOHN.mudtSYOHN(0).mstrHINBAN
                     udtBara.intCOLONO = gobjSYOHN.mudtSYOHN(0).mintCOLONO
                     udtBara.intSIZENO = gobjSYOHN.mudtSYOHN(0).mintSIZENO

@@ -45,7 +45,7 @@ Module mod取置
             gobjSYOHN.sub商品_Clear_All()
             ' With the store lock set, products are read from the store-0 master rather than the
             ' record's store.
-            If gintSyohnTenpoLock = 1 Then
+            If gintSyohnTenpoLock = Byte_定数.gbyte有効 Then
                 gobjSYOHN.mudtSYOHN(0).mintTENPO = 0
             Else
                 gobjSYOHN.mudtSYOHN(0).mintTENPO = CInt(strFields(2))
@@ -203,7 +203,7 @@ Module mod取置
             .mintTenpo = intTenpo
             .mlngCd = udtM.lngJAN
             ' With the store lock set, the set definition and its components are read for store 0.
-            If gintSyohnTenpoLock = 1 Then
+            If gintSyohnTenpoLock = Byte_定数.gbyte有効 Then
                 .mintTenpo = 0
             End If
         End With
@@ -220,7 +220,7 @@ Module mod取置
                     .sub商品_Clear_All()
                     With .mudtSYOHN(0)
                         .mintKAISYA = gintNowKaisya
-                        .mintTENPO = If(gintSyohnTenpoLock = 1, 0, intTenpo)
+                        .mintTENPO = If(gintSyohnTenpoLock = Byte_定数.gbyte有効, 0, intTenpo)
                         .mlngCD = gobjSETMF.mudtSETMF(intCntR).mlngJAN
                     End With
                     If gobjSYOHN.fnc商品_get() Then
@@ -267,7 +267,7 @@ Module mod取置
                             .intKYKSO1 = 0
                             .intUTIME = udtM.intUTIME
                             .intZKOSIN = 0
-                            .intchkDelete = 0
+                            .intchkDelete = TRADING_ZUN._0_通常
                             .strHINBAN = gobjSYOHN.mudtSYOHN(0).mstrHINBAN
                             .intCOLONO = gobjSYOHN.mudtSYOHN(0).mintCOLONO
                             .intSIZENO = gobjSYOHN.mudtSYOHN(0).mintSIZENO

@@ -87,7 +87,7 @@ Module mod売上HT
                         '-------------------------------------------
                         'データ区分チェック（1・2桁目が'60'のとき）
                         '伝票区分をチェックし、明細処理をおこなう
-                        If str伝票区分 = "60" Then
+                        If str伝票区分 = C_URIAGE_MEISAI Then
                             fncSetFieldMeisai(str1Line, strFieldAry)             '明細用 Field-Set
                             ' A detail line whose slip number differs from the open slip means the
                             ' previous slip never got its final total line. What was collected so
@@ -133,7 +133,7 @@ Module mod売上HT
 
                         '-------------------------------------------
                         'データ区分チェック（1・2桁目が'61'のとき）
-                        If str伝票区分 = "61" Then
+                        If str伝票区分 = C_URIAGE_GOUKEI Then
                             '合計部の処理
                             If b合計行存在 = False OrElse str1Line.Substring(9, 4) = str伝票番号ID Then      '合計部伝票番号と明細部伝票番号のチェック
                                 '何もしない

@@ -82,14 +82,14 @@ Module mod売上Pos
                     Select Case strBox
 
                         '売上明細データ
-                        Case "60"
+                        Case C_URIAGE_MEISAI
 
                             If mod売上共通.fncSetMeisaiData(strFieldData, mlstM) Then
 
                                 ' Split (bara) items are only expanded for sales details with
                                 ' MKUBN 1 that are not packs. A missing split item is logged, and
                                 ' the detail row is kept.
-                                If mlstM(mlstM.Count - 1).intMKUBN = 1 And mlstM(mlstM.Count - 1).intPACKFLAG = 0 Then
+                                If mlstM(mlstM.Count - 1).intMKUBN = SET_KBN._1_SET品 And mlstM(mlstM.Count - 1).intPACKFLAG = 0 Then
                                     If 0 > mod売上共通.fncAdd売上バラ(mlstM(mlstM.Count - 1), mlstBara, CInt(strFieldData(2))) Then
                                         Write_Log("ToDBfromPos", "■異常売上ﾃﾞｰﾀ。バラ商品情報 無し。    " & "JAN = " & strFieldData(12) & "    " & "部門番号=" & strFieldData(10) & "    " & "伝票番号=" & strFieldData(2) & "    " & "ﾌｧｲﾙ名=" & strFileName)
                                     End If
@@ -97,7 +97,7 @@ Module mod売上Pos
                             End If
 
                             '売上合計データ
-                        Case "61"
+                        Case C_URIAGE_GOUKEI
                             mod売上共通.subSetGoukeiData(strFieldData, mlstT)
 
                             '売上合計データ基本のみ受け入れ
@@ -161,19 +161,19 @@ Module mod売上Pos
                             End If
 
                         ' 取置対応
-                        Case "50"
+                        Case C_TORIOKI_MEISAI
                             If mod取置.fncSetMeisaiData_TR(strFieldData, mlstM_TR) Then
 
                                 ' Unlike sales, layaway details are expanded without checking the
                                 ' pack flag.
-                                If mlstM_TR(mlstM_TR.Count - 1).intMKUBN = 1 Then
+                                If mlstM_TR(mlstM_TR.Count - 1).intMKUBN = SET_KBN._1_SET品 Then
                                     If 0 > mod取置.fncAdd売上バラ_TR(mlstM_TR(mlstM_TR.Count - 1), mlstBara_TR, CInt(strFieldData(2))) Then
                                         Write_Log("ToDBfromPos", "■異常取置ﾃﾞｰﾀ。バラ商品情報 無し。    " & "JAN = " & strFieldData(12) & "    " & "部門番号=" & strFieldData(10) & "    " & "伝票番号=" & strFieldData(2) & "    " & "ﾌｧｲﾙ名=" & strFileName)
                                     End If
                                 End If
                             End If
 
-                        Case "51"
+                        Case C_TORIOKI_GOUKEI
                             mod取置.subSetGoukeiData_TR(strFieldData, mlstT_TR)
 
                             '売上合計データ基本のみ受け入れ
@@ -223,18 +223,18 @@ Module mod売上Pos
                             End If
 
                         ' 前受対応
-                        Case "80"
+                        Case C_MAEUKE_MEISAI
 
                             If mod前受.fncSetMeisaiData_MA(strFieldData, mlstM_MA) Then
 
-                                If mlstM_MA(mlstM_MA.Count - 1).intMKUBN = 1 Then
+                                If mlstM_MA(mlstM_MA.Count - 1).intMKUBN = SET_KBN._1_SET品 Then
                                     If 0 > mod前受.fncAddバラ_MA(mlstM_MA(mlstM_MA.Count - 1), mlstBara_MA, CInt(strFieldData(2))) Then
                                         Write_Log("ToDBfromPos", "■異常売上ﾃﾞｰﾀ。バラ商品情報 無し。    " & "JAN = " & strFieldData(12) & "    " & "部門番号=" & strFieldData(10) & "    " & "伝票番号=" & strFieldData(2) & "    " & "ﾌｧｲﾙ名=" & strFileName)
                                     End If
                                 End If
                             End If
 
-                        Case "81"
+                        Case C_MAEUKE_GOUKEI
                             mod前受.subSetGoukeiData_MA(strFieldData, mlstT_MA)
 
                             '売上合計データ基本のみ受け入れ

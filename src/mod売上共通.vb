@@ -56,7 +56,7 @@ Module mod売上共通
             '商品検索
             Call gobjSYOHN.sub商品_Clear_All()
             ' Under the store lock, products are looked up under store 0.
-            If gintSyohnTenpoLock = 1 Then
+            If gintSyohnTenpoLock = Byte_定数.gbyte有効 Then
                 gobjSYOHN.mudtSYOHN(0).mintTENPO = 0
             Else
                 gobjSYOHN.mudtSYOHN(0).mintTENPO = CInt(strFields(2))
@@ -300,7 +300,7 @@ Module mod売上共通
             .mlngCd = udtM.lngJAN
             ' Under the store lock the set master, and the component products below, are read from
             ' store 0.
-            If gintSyohnTenpoLock = 1 Then
+            If gintSyohnTenpoLock = Byte_定数.gbyte有効 Then
                 .mintTenpo = 0
             End If
             intE = gobjSETMF.fncGetAll()
@@ -314,7 +314,7 @@ Module mod売上共通
             Call gobjSYOHN.sub商品_Clear_All()
             With gobjSYOHN
                 .mudtSYOHN(0).mintKAISYA = gintNowKaisya
-                .mudtSYOHN(0).mintTENPO = If(gintSyohnTenpoLock = 1, 0, intTenpo)
+                .mudtSYOHN(0).mintTENPO = If(gintSyohnTenpoLock = Byte_定数.gbyte有効, 0, intTenpo)
                 .mudtSYOHN(0).mlngCD = gobjSETMF.mudtSETMF(intS).mlngJAN
                 blnFind = gobjSYOHN.fnc商品_get()
             End With
@@ -367,7 +367,7 @@ Module mod売上共通
                 udtBara.intKYKSO1 = 0
                 udtBara.intUTIME = udtM.intUTIME
                 udtBara.intZKOSIN = 0 '前回更新された
-                udtBara.intchkDelete = 0
+                udtBara.intchkDelete = TRADING_ZUN._0_通常
                 '-------------------------------------------------
                 '商品データからの設定
                 '-------------------------------------------------
@@ -877,7 +877,7 @@ Module mod売上共通
         Dim intPBAISU As Integer
 
         ' テンポのロックチェック
-        If gintSyohnTenpoLock = 1 Then
+        If gintSyohnTenpoLock = Byte_定数.gbyte有効 Then
             gobjSYOHN.mudtSYOHN(0).mintTENPO = 0
         Else
             gobjSYOHN.mudtSYOHN(0).mintTENPO = strFields(2)
@@ -1106,7 +1106,7 @@ Module mod売上共通
 
         With gobjSYOHN
             .mudtSYOHN(0).mintKAISYA = gintNowKaisya
-            .mudtSYOHN(0).mintTENPO = If(gintSyohnTenpoLock = 1, 0, CInt(strFields(2)))
+            .mudtSYOHN(0).mintTENPO = If(gintSyohnTenpoLock = Byte_定数.gbyte有効, 0, CInt(strFields(2)))
             .mudtSYOHN(0).mlngCD = strFields(12)
             .mudtSYOHN(0).mintTNMTNO = gintIni端末
             .mudtSYOHN(0).mstrPGMID = gstrPGMID

@@ -57,7 +57,7 @@ Module mod廃棄
         ' A row cost overrides the master only when it is above zero. With tax class 2 the
         ' tax-inclusive value equals the input. Otherwise tax is added.
         If 0 < decGENKA Then
-            If udtM.intTAXKUBN = 2 Then
+            If udtM.intTAXKUBN = Byte_SIRTAX.非課税 Then
                 udtM.decDKIN = decGENKA
                 udtM.decDKINS = decGENKA
             Else
@@ -66,7 +66,7 @@ Module mod廃棄
             End If
         End If
         If 0 < deckingaku Then
-            If udtM.intTAXKUBN = 2 Then
+            If udtM.intTAXKUBN = Byte_SIRTAX.非課税 Then
                 udtM.decUKIN = deckingaku
                 udtM.decUKINS = deckingaku
             Else
@@ -127,18 +127,18 @@ Module mod廃棄
         udtM.intJAN_In_Flag = 0
                                         ' ｴﾗｰ発生時は異常レコードにする。
         If intErrField = 0 And intErrCod = 0 Then
-            udtM.intERR = 0
+            udtM.intERR = TRADING_ERR._0_正常
         Else
             ' Error rows are marked 99999999 and are never expanded into components.
-            udtM.intERR = 99999999
+            udtM.intERR = TRADING_ERR._999_項目誤り
         End If
 
-        If udtSYOHN.mintSETKUB = 1 And udtM.intERR = 0 And udtM.decKOSU <> 0 Then
+        If udtSYOHN.mintSETKUB = SET_KBN._1_SET品 And udtM.intERR = TRADING_ERR._0_正常 And udtM.decKOSU <> 0 Then
             intRetCod = fncAdd廃棄バラ(udtM, udtSYOHN)
             ' A return of 0 means the set master has no components, so the line is written as a
             ' plain item. A positive count keeps the set flag.
             If intRetCod = 0 Then
-                udtM.intMKUBN = 0
+                udtM.intMKUBN = SET_KBN._0_通常
             End If
         End If
 
@@ -174,7 +174,7 @@ Module mod廃棄
             .mintTenpo = udtSYOHN.mintTENPO
             .mlngCd = udtSYOHN.mlngCD
             ' With the shop lock on, set masters are looked up under shop 0.
-            If gintSyohnTenpoLock = 1 Then .mintTenpo = 0               ' 商品マスタの店舗ロックの処理
+            If gintSyohnTenpoLock = Byte_定数.gbyte有効 Then .mintTenpo = 0               ' 商品マスタの店舗ロックの処理
         End With
         intRowMax = gobjSETMF.fncGetAll()
         If intRowMax <= 0 Then Return intRowMax
@@ -224,7 +224,7 @@ Module mod廃棄
                     udtMB.intNDATE = udtM.intNDATE
 
                     ' If the department lookup fails, tax class 9 is kept.
-                    If udtMB.intTAXKUBN = 9 Then
+                    If udtMB.intTAXKUBN = Byte_SIRTAX.省略 Then
                         ' u税区分に商品マスタ９（部門）を設定していた時はｾｯﾄ内部門になるので、
                         ' ３％対応部門or委託課金部門の時、８％へする為、部門マスタ内容で再上書
 

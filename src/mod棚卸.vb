@@ -82,7 +82,7 @@ Friend Module mod棚卸
             ' Same override rule as purchase orders: a positive handheld price replaces the master
             ' price, and tax class 2 means the price already includes tax.
             If decSINKA > 0 Then
-                If (udtSYOHN.mintSIRTAX = 2) Then
+                If (udtSYOHN.mintSIRTAX = Byte_SIRTAX.非課税) Then
                     .decDKIN = decSINKA         '仕入金額
                     .decDKINS = decSINKA        '仕入金額（税込）
                 Else
@@ -92,7 +92,7 @@ Friend Module mod棚卸
             End If
 
             If decSHNK > 0 Then
-                If (udtSYOHN.mintSIRTAX = 2) Then
+                If (udtSYOHN.mintSIRTAX = Byte_SIRTAX.非課税) Then
                     .decUKIN = decSHNK          '売上金額
                     .decUKINS = decSHNK            '売上金額（税込）
                 Else
@@ -145,11 +145,11 @@ Friend Module mod棚卸
         End With
 
         ' 明細データにバラデータを保持（在庫数しかないデータも対象）
-        If udtSYOHN.mintSETKUB = 1 AndAlso udtM.intTNAERR = 0 AndAlso udtM.decKOSU <> 0 Then
+        If udtSYOHN.mintSETKUB = SET_KBN._1_SET品 AndAlso udtM.intTNAERR = 0 AndAlso udtM.decKOSU <> 0 Then
             ret = fncAdd棚卸バラ(udtM, udtSYOHN)
             '1つ以上取り込めなかったら考慮しない
             If ret <= 0 Then
-                udtM.intMKUBN = 0
+                udtM.intMKUBN = SET_KBN._0_通常
                 ret = 0
             End If
         End If
@@ -189,7 +189,7 @@ Friend Module mod棚卸
             .mintTenpo = udtSYOHN.mintTENPO
             .mlngCd = udtSYOHN.mlngCD
             ' With a store lock the set master is read under store 0.
-            If gintSyohnTenpoLock = 1 Then
+            If gintSyohnTenpoLock = Byte_定数.gbyte有効 Then
                 .mintTenpo = 0
             End If
         End With
@@ -251,7 +251,7 @@ Friend Module mod棚卸
                     .intSKUBN = 1   'セット区分
                     .intTNAERR = 0
                     '部門マスタに課税区分が設定されている場合
-                    If .intTAXKUBN = 9 Then
+                    If .intTAXKUBN = Byte_SIRTAX.省略 Then
                         gobjBumon.mudtBUMON = New clsBUMON.mclsBUMON.Data(0) {}
                         gobjBumon.mudtBUMON(0).mintKAISYA = gintIni会社
                         gobjBumon.mudtBUMON(0).mintCD = .intBUMON

@@ -118,7 +118,7 @@ Friend Module mod発注
                 ' value as already tax-inclusive; other classes derive the inclusive price by
                 ' rounding mode and department.
                 If decSINKA > 0 Then
-                    If (.intTAXKUBN = 2) Then
+                    If (.intTAXKUBN = Byte_SIRTAX.非課税) Then
                         .decDKIN = decSINKA         '仕入金額
                         udtSYOHN.mdecDKINS = decSINKA '仕入金額（税込）
                     Else
@@ -128,7 +128,7 @@ Friend Module mod発注
                 End If
 
                 If decSHNK > 0 Then
-                    If (.intTAXKUBN = 2) Then
+                    If (.intTAXKUBN = Byte_SIRTAX.非課税) Then
                         .decUKIN = decSHNK          '売上金額
                         udtSYOHN.mdecUKINS = decSHNK  '売上金額（税込）
                     Else

@@ -123,7 +123,7 @@ Module mod移動
             ' Under tax class 2 the price already includes tax, so both fields get the same value.
             ' Any other class derives the including price with the configured rounding and the
             ' line's department.
-            If udtM.intTAXKUBN = 2 Then           '税込の時
+            If udtM.intTAXKUBN = Byte_SIRTAX.非課税 Then           '税込の時
                 udtM.decDKIN = decDKIN
                 udtM.decDKINS = decDKIN
 
@@ -135,7 +135,7 @@ Module mod移動
             End If
         End If
         If CDec(0) < decUKIN Then
-            If udtM.intTAXKUBN = 2 Then           '税込の時
+            If udtM.intTAXKUBN = Byte_SIRTAX.非課税 Then           '税込の時
                 udtM.decUKIN = decUKIN
                 udtM.decUKINS = decUKIN
             Else
@@ -222,17 +222,17 @@ Module mod移動
         '項目チェック（エラーフィールドNoによってエラーFlg設定）
         If intErrField = 0 And intErrFlagKubun = 0 Then
             ' Any error field marks the line with 99999999.
-            udtM.intERR = 0
+            udtM.intERR = TRADING_ERR._0_正常
         Else
-            udtM.intERR = 99999999
+            udtM.intERR = TRADING_ERR._999_項目誤り
         End If
 
         Dim intRtn As Integer = 0
         '伝票作成区分が1の場合のみバラ処理を行う
-        If udtSYOHN.mintSETKUB = 1 AndAlso udtM.intERR = 0 AndAlso udtM.decKOSU <> 0 Then
+        If udtSYOHN.mintSETKUB = SET_KBN._1_SET品 AndAlso udtM.intERR = TRADING_ERR._0_正常 AndAlso udtM.decKOSU <> 0 Then
             intRtn = fncAdd移動バラ(udtM, udtSYOHN)
             ' A set with no component rows is kept as an ordinary line.
-            If intRtn = 0 Then udtM.intMKUBN = 0
+            If intRtn = 0 Then udtM.intMKUBN = SET_KBN._0_通常
         End If
         ' A row with zero quantity adds no line, but its record number is still kept so its flag
         ' is rewritten after a successful save. Skipping it also keeps intLine sequential.
@@ -270,7 +270,7 @@ Module mod移動
             .mlngCd = udtSYOHN.mlngCD
             ' With the store lock on, the set master is read company-wide as store 0. Component
             ' products are still read for the parent's store.
-            If gintSyohnTenpoLock = 1 Then
+            If gintSyohnTenpoLock = Byte_定数.gbyte有効 Then
                 .mintTenpo = 0
             End If
         End With
@@ -325,7 +325,7 @@ Module mod移動
 
                         ' Tax class 9 is re-read from the department master. If that read fails,
                         ' the line stays at 9.
-                        If .intTAXKUBN = 9 Then
+                        If .intTAXKUBN = Byte_SIRTAX.省略 Then
                             gobjBumon.mudtBUMON = New clsBUMON.mclsBUMON.Data(0) {}
                             '消費税率を部門マスタから再取得する
                             gobjBumon.mudtBUMON(0).mintKAISYA = gintIni会社

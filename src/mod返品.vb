@@ -52,7 +52,7 @@ Module mod返品
             ' counts as missing.
             If mintCyouai = 0 Then
                 If gblnErrOK Then
-                    intBaraReturn = -14
+                    intBaraReturn = Integer_定数.gerr仕入先ＣＤエラー
                 Else
                     Return -4
                 End If
@@ -65,7 +65,7 @@ Module mod返品
                 blnResult = gobjSiire.fnc仕入先_get
                 If blnResult = False Then
                     If gblnErrOK Then
-                        intBaraReturn = -14
+                        intBaraReturn = Integer_定数.gerr仕入先ＣＤエラー
                     Else
                         Return -4
                     End If
@@ -87,7 +87,7 @@ Module mod返品
                 ' the earlier code.
                 intBaraReturn = -12
             Else
-                Return -2
+                Return Integer_定数.gerr仕入先マスタ未登録
             End If
         Else
             mintSiiireTaxComp = gobjSiire.mudtSIIRE(0).mintTAXCOMP
@@ -95,7 +95,7 @@ Module mod返品
         End If
 
         ' Tax class 9 means the department's purchase tax class applies.
-        If udtSYOHN.mintSIRTAX = 9 Then
+        If udtSYOHN.mintSIRTAX = Byte_SIRTAX.省略 Then
             '登録
             gobjBumon.mudtBUMON = _
                 New clsBUMON.mclsBUMON.Data(0) {}
@@ -107,15 +107,15 @@ Module mod返品
                 If gblnErrOK Then
                     intBaraReturn = -13
                 Else
-                    Return -3
+                    Return Integer_定数.gerr部門マスタ未登録
                 End If
             End If
             udtSYOHN.mintSIRTAX = gobjBumon.mudtBUMON(0).mintSIRTAX
         End If
         ' A supplier with SOUGAKU 1 forces the tax-included class, unless the product is class 2.
         If gobjSiire.mudtSIIRE(0).mintSOUGAKU = 1 _
-       And udtSYOHN.mintSIRTAX <> 2 Then
-            udtSYOHN.mintSIRTAX = 1
+       And udtSYOHN.mintSIRTAX <> Byte_SIRTAX.非課税 Then
+            udtSYOHN.mintSIRTAX = Byte_SIRTAX.内税
         End If
 
         '_____________データの設定_____________
@@ -152,7 +152,7 @@ Module mod返品
         udtM.decUKINS = udtSYOHN.mdecUKINS
         ' Only positive amounts from the row replace the master prices. Class 0 treats the amount
         ' as pre-tax, class 1 as tax-included, and class 2 uses it for both.
-        If udtM.intTAXKUBN = 0 Then
+        If udtM.intTAXKUBN = Byte_SIRTAX.外税 Then
             If 0 < munClaimKingaku Then
                 udtM.decDKIN = munClaimKingaku
                 udtM.decDKINS = modMT0103MyTool.fncGet税込額(udtM.decDKIN, gint端数処理, udtM.intBUMON)
@@ -161,7 +161,7 @@ Module mod返品
                 udtM.decUKIN = munUketoriKingaku
                 udtM.decUKINS = modMT0103MyTool.fncGet税込額(udtM.decUKIN, gint端数処理, udtM.intBUMON)
             End If
-        ElseIf udtM.intTAXKUBN = 1 Then
+        ElseIf udtM.intTAXKUBN = Byte_SIRTAX.内税 Then
             If 0 < munClaimKingaku Then
                 udtM.decDKINS = munClaimKingaku
                 udtM.decDKIN = modMT0103MyTool.fncGet税抜額(udtM.decDKINS, gint端数処理, udtM.intBUMON)
@@ -170,7 +170,7 @@ Module mod返品
                 udtM.decUKINS = munUketoriKingaku
                 udtM.decUKIN = modMT0103MyTool.fncGet税抜額(udtM.decUKINS, gint端数処理, udtM.intBUMON)
             End If
-        ElseIf udtM.intTAXKUBN = 2 Then
+        ElseIf udtM.intTAXKUBN = Byte_SIRTAX.非課税 Then
             If 0 < munClaimKingaku Then
                 udtM.decDKINS = munClaimKingaku
                 udtM.decDKIN = munClaimKingaku
@@ -195,7 +195,7 @@ Module mod返品
         udtM.intZKOSIN = 0
 
         ' Only class 1 takes the tax-included figures as the net values.
-        If udtM.intTAXKUBN = 1 Then
+        If udtM.intTAXKUBN = Byte_SIRTAX.内税 Then
             udtM.decDKINN = udtM.decDKINS
             udtM.decUKINN = udtM.decUKINS
             udtM.decDKEIN = udtM.decDKEIS
@@ -218,7 +218,7 @@ Module mod返品
 
         'セット区分　＜　数量がゼロの場合は、ヘッダー生成のみ
         If udtSYOHN.mintSETKUB = SET_KBN._1_SET品 _
-        AndAlso udtM.intERR = 0 _
+        AndAlso udtM.intERR = TRADING_ERR._0_正常 _
         AndAlso udtM.decKOSU <> 0 Then
             intRet = fncAdd返品バラ(udtM, udtSYOHN)
             If intRet < 0 Then
@@ -239,7 +239,7 @@ Module mod返品
             mlstRecNum.Add(glngNowRecNum)
         End If
 
-        If udtM.intERR = 0 _
+        If udtM.intERR = TRADING_ERR._0_正常 _
         And udtM.decKOSU <> 0 Then
             Call subAdd仕入合計(udtM, udtSYOHN, mintSiiireTaxComp, mintSiiireTaxKbn)
         End If
@@ -267,7 +267,7 @@ Module mod返品
             .mintTenpo = udtSYOHN.mintTENPO
             .mlngCd = udtSYOHN.mlngCD
             ' With the store lock on, set components are read with store 0.
-            If gintSyohnTenpoLock = 1 Then
+            If gintSyohnTenpoLock = Byte_定数.gbyte有効 Then
                 .mintTenpo = 0
             End If
         End With
@@ -321,7 +321,7 @@ Module mod返品
 
                 ' The net fields follow the set product's tax class, not the component's own class
                 ' resolved below.
-                If udtSYOHN.mintSIRTAX = 0 Then
+                If udtSYOHN.mintSIRTAX = Byte_SIRTAX.外税 Then
                     udtSetM.decDKINN = udtSetM.decDKIN
                     udtSetM.decUKINN = udtSetM.decUKIN
                     udtSetM.decDKEIN = udtSetM.decDKEI
@@ -335,7 +335,7 @@ Module mod返品
 
                 udtSetM.intchkDelete = TRADING_ZUN._0_通常
 
-                If udtSetM.intTAXKUBN = 9 Then
+                If udtSetM.intTAXKUBN = Byte_SIRTAX.省略 Then
                     '登録
                     gobjBumon.mudtBUMON = _
                         New clsBUMON.mclsBUMON.Data(0) {}

@@ -234,14 +234,14 @@ Module mod返品Mate2
         udtM.decUKEI = fncRound(udtM.decUKIN * udtM.decKOSU, 0, gintRound仕入_売価)     'Byte_decUKEI
         udtM.decUKEIS = fncRound(udtM.decUKINS * udtM.decKOSU, 0, gintRound仕入_売価)   'Byte_decUKEIS
         udtM.intZKOSIN = 0
-        udtM.intchkDelete = 0
+        udtM.intchkDelete = TRADING_ZUN._0_通常
 
         ' 99999999 marks the line as an error. Such a line is not broken into components and is
         ' not added to the purchase totals.
         If intErrField = 0 And intErrFlg = 0 Then
-            udtM.intERR = 0
+            udtM.intERR = TRADING_ERR._0_正常
         Else
-            udtM.intERR = 99999999
+            udtM.intERR = TRADING_ERR._999_項目誤り
         End If
 
 
@@ -280,15 +280,15 @@ Module mod返品Mate2
 
         'セット子はバラを作成（個数減のため）
         '＜セット子Ｍ作成処理＞
-        If udtSYOHN.mintSETKUB = 1 AndAlso udtM.intERR = 0 AndAlso udtM.decKOSU <> 0 Then
+        If udtSYOHN.mintSETKUB = SET_KBN._1_SET品 AndAlso udtM.intERR = TRADING_ERR._0_正常 AndAlso udtM.decKOSU <> 0 Then
             intHAKN = fncAdd返品バラ(udtM, udtSYOHN)
             If intHAKN < 0 Then
-                udtM.intERR = 99999999
+                udtM.intERR = TRADING_ERR._999_項目誤り
                 intErrFlg = -11
             End If
             ' A set with no component records is stored as an ordinary line.
             If intHAKN = 0 Then
-                udtM.intMKUBN = 0
+                udtM.intMKUBN = SET_KBN._0_通常
             End If
         End If
         ' When errors are tolerated, the line is kept even if its components failed, so the caller
@@ -303,7 +303,7 @@ Module mod返品Mate2
         End If
 
         '2007-09-29 Mod Mate1,2ともに仕入計合計に加算していない。⇒2007年9月下旬作業
-        If udtM.intERR = 0 And udtM.decKOSU <> 0 Then
+        If udtM.intERR = TRADING_ERR._0_正常 And udtM.decKOSU <> 0 Then
             Call subAdd仕入合計(udtM, udtSYOHN, intTAXCOMP, intTAXKUBN)
         End If
 
@@ -401,7 +401,7 @@ Module mod返品Mate2
                     udtMB.decDKEIN = udtMB.decDKEI
                     udtMB.decUKEIN = udtMB.decUKEI
                 End If
-                udtMB.intchkDelete = 0
+                udtMB.intchkDelete = TRADING_ZUN._0_通常
 
                 'Byte_TAXKUBN = 9 仕入先マスタ参照（部門マスタ）
                 If udtMB.intTAXKUBN = Byte_SIRTAX.省略 Then
