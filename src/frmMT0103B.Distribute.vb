@@ -344,8 +344,7 @@ Partial Public Class frmMT0103B
                 ' The file name is joined to the folder path directly, so GetRegDir must return a
                 ' path ending in a separator.
                 strFileName = strPath & C_FILE_PSEND
-                Dim bln追記失敗 As Boolean = Not AppendCSVPSEND(strFileName, dtbTemp, blnPattern)
-                If bln追記失敗 Then
+                If Not AppendCSVPSEND(strFileName, dtbTemp, blnPattern) Then
                     listDir.Add(strFileName)
                 End If
             End If

@@ -247,9 +247,4 @@ Partial Public Class frmMT0103B
         End If
     End Sub
 
-
-#Region "★★★part3★★★"
-
-#End Region
-
 End Class

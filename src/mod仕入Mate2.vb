@@ -735,7 +735,7 @@ Module mod仕入Mate2
                 udtM2.intITAK = gobjSYOHN.mudtSYOHN(0).mintITAK
                 udtM2.intTAXKUBN = gobjSYOHN.mudtSYOHN(0).mintSIRTAX
                 '明細行
-                udtM2.decKOSU = CDec(gobjSETMF.mudtSETMF(intLoop).mdecKOSU * udtM.decKOSU)
+                udtM2.decKOSU = gobjSETMF.mudtSETMF(intLoop).mdecKOSU * udtM.decKOSU
                 ' Component prices come from the set definition, not from the component's product
                 ' master.
                 udtM2.decDKIN = gobjSETMF.mudtSETMF(intLoop).mdecDKIN

@@ -242,7 +242,7 @@ Module mod取置
                             .intTAXKUBN = gobjSYOHN.mudtSYOHN(0).mintURITAX
                             ' Component quantity is the per-set quantity times the set line
                             ' quantity. For example, 2 per set on 3 sets gives 6.
-                            .decKOSU = CDec(gobjSETMF.mudtSETMF(intCntR).mdecKOSU) * udtM.decKOSU
+                            .decKOSU = gobjSETMF.mudtSETMF(intCntR).mdecKOSU * udtM.decKOSU
                             .decDKIN = gobjSETMF.mudtSETMF(intCntR).mdecDKIN
                             .decDKINS = gobjSETMF.mudtSETMF(intCntR).mdecDKINS
                             .decUKIN = gobjSETMF.mudtSETMF(intCntR).mdecUKIN

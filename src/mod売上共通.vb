@@ -94,7 +94,7 @@ Module mod売上共通
         ' Field 29 is read only when the record has at least 30 fields; otherwise the product's
         ' set class is used. Pack flag 3 gives class 1 and 4 gives class 2, with the parent line
         ' taken from field 28. Any other value leaves these three fields at their initial values.
-        If CInt(UBound(strFields)) >= 29 Then '20130920
+        If UBound(strFields) >= 29 Then '20130920
             Select Case CInt(strFields(29))
                 Case 0
                     udtM.intMKUBN = gobjSYOHN.mudtSYOHN(0).mintSETKUB

@@ -331,7 +331,6 @@ Friend Module mod棚卸
     Public Function fnc棚卸_1伝票_Insert() As Boolean
 
         Dim blnRet As Boolean = False 'DBアクセス結果
-        Dim strWork() As String
 
         '書込み
         gobjTNATZ.mudtM = New clsTNAT.ClsTNAT.Data_M(mlstM.Count) {}
@@ -370,8 +369,7 @@ Friend Module mod棚卸
 
         ' i is the number of attempts made, from 1 to 3, because the loop exits before
         ' incrementing.
-        strWork = New String() {"棚卸Insert Ret=", blnRet.ToString, "  リトライ回数=", i.ToString, "  明細件数=", gobjTNATZ.mintM_udt_Max.ToString, "  バラ件数=", gobjTNATZ.mintMB_udt_Max.ToString}
-        Write_Log("棚卸Insert", String.Concat(strWork))
+        Write_Log("棚卸Insert", String.Concat(New String() {"棚卸Insert Ret=", blnRet.ToString, "  リトライ回数=", i.ToString, "  明細件数=", gobjTNATZ.mintM_udt_Max.ToString, "  バラ件数=", gobjTNATZ.mintMB_udt_Max.ToString}))
 
         'クリア
         subClear棚卸()
