@@ -17,33 +17,33 @@ Partial Public Class frmMT0103B
         intX = 1       '"01"
         ' Fields are cut back to back in this fixed order, so changing any width in the ini shifts
         ' every later field; strRowData needs at least 14 elements.
-        strRowData(0) = str1Line.Substring(intX, CInt(gudtMyIni.Xml桁数_区分))
+        strRowData(HtFldNum.区分) = str1Line.Substring(intX, CInt(gudtMyIni.Xml桁数_区分))
         intX += CInt(gudtMyIni.Xml桁数_区分)
-        strRowData(1) = str1Line.Substring(intX, CInt(gudtMyIni.Xml桁数_店番))
+        strRowData(HtFldNum.店番) = str1Line.Substring(intX, CInt(gudtMyIni.Xml桁数_店番))
         intX += CInt(gudtMyIni.Xml桁数_店番)
-        strRowData(2) = str1Line.Substring(intX, CInt(gudtMyIni.Xml桁数_号機))
+        strRowData(HtFldNum.号機) = str1Line.Substring(intX, CInt(gudtMyIni.Xml桁数_号機))
         intX += CInt(gudtMyIni.Xml桁数_号機)
-        strRowData(3) = str1Line.Substring(intX, CInt(gudtMyIni.Xml桁数_汎用))
+        strRowData(HtFldNum.汎用) = str1Line.Substring(intX, CInt(gudtMyIni.Xml桁数_汎用))
         intX += CInt(gudtMyIni.Xml桁数_汎用)
-        strRowData(4) = str1Line.Substring(intX, CInt(gudtMyIni.Xml桁数_JAN))
+        strRowData(HtFldNum.商品) = str1Line.Substring(intX, CInt(gudtMyIni.Xml桁数_JAN))
         intX += CInt(gudtMyIni.Xml桁数_JAN)
-        strRowData(5) = str1Line.Substring(intX, CInt(gudtMyIni.Xml桁数_数量))
+        strRowData(HtFldNum.数量) = str1Line.Substring(intX, CInt(gudtMyIni.Xml桁数_数量))
         intX += CInt(gudtMyIni.Xml桁数_数量)
-        strRowData(6) = str1Line.Substring(intX, CInt(gudtMyIni.Xml桁数_日付))
+        strRowData(HtFldNum.日付) = str1Line.Substring(intX, CInt(gudtMyIni.Xml桁数_日付))
         intX += CInt(gudtMyIni.Xml桁数_日付)
-        strRowData(7) = str1Line.Substring(intX, CInt(gudtMyIni.Xml桁数_時刻))
+        strRowData(HtFldNum.時刻) = str1Line.Substring(intX, CInt(gudtMyIni.Xml桁数_時刻))
         intX += CInt(gudtMyIni.Xml桁数_時刻)
-        strRowData(8) = str1Line.Substring(intX, CInt(gudtMyIni.Xml桁数_担当))
+        strRowData(HtFldNum.担当) = str1Line.Substring(intX, CInt(gudtMyIni.Xml桁数_担当))
         intX += CInt(gudtMyIni.Xml桁数_担当)
-        strRowData(9) = str1Line.Substring(intX, CInt(gudtMyIni.Xml桁数_仕入先))
+        strRowData(HtFldNum.仕入) = str1Line.Substring(intX, CInt(gudtMyIni.Xml桁数_仕入先))
         intX += CInt(gudtMyIni.Xml桁数_仕入先)
-        strRowData(10) = str1Line.Substring(intX, CInt(gudtMyIni.Xml桁数_帳合先))
+        strRowData(HtFldNum.帳合) = str1Line.Substring(intX, CInt(gudtMyIni.Xml桁数_帳合先))
         intX += CInt(gudtMyIni.Xml桁数_帳合先)
-        strRowData(11) = str1Line.Substring(intX, CInt(gudtMyIni.Xml桁数_原価))
+        strRowData(HtFldNum.原価) = str1Line.Substring(intX, CInt(gudtMyIni.Xml桁数_原価))
         intX += CInt(gudtMyIni.Xml桁数_原価)
-        strRowData(12) = str1Line.Substring(intX, CInt(gudtMyIni.Xml桁数_売価))
+        strRowData(HtFldNum.売価) = str1Line.Substring(intX, CInt(gudtMyIni.Xml桁数_売価))
         intX += CInt(gudtMyIni.Xml桁数_売価)
-        strRowData(13) = str1Line.Substring(intX, CInt(gudtMyIni.Xml桁数_部門FLG))
+        strRowData(HtFldNum.部門FLG) = str1Line.Substring(intX, CInt(gudtMyIni.Xml桁数_部門FLG))
     End Sub
 
 	Private Sub subCheckDbInsert(ByVal strRowData() As String)
@@ -55,7 +55,7 @@ Partial Public Class frmMT0103B
 		'-----------------
 		'伝票・行（部門）が変わったら、棚卸・仕入・移動出を DBにInsertする
 
-		strKbn = strRowData(0)
+		strKbn = strRowData(HtFldNum.区分)
         ' Changes detected by fncCheckChange are written before the per-kind flushes below.
         If fncCheckChange(strRowData) Then
             subCheckInsert()
@@ -65,7 +65,7 @@ Partial Public Class frmMT0103B
 			' The slip number is compared with the last purchase row stored. A change, or a return
 			' row (returns add to the same totals, gobjSITZ.mudtT), writes the pending slip before
 			' the current row is added, and the count resets even if the insert fails.
-			If CInt(strRowData(3)) <> mint前回仕入伝票 Or strKbn = "50" Or strKbn = "53" Then
+			If CInt(strRowData(HtFldNum.汎用)) <> mint前回仕入伝票 Or strKbn = "50" Or strKbn = "53" Then
 				If gintIniMATE = 1 Then
 					blnRet = fnc仕入_1伝票_Insert()
 				Else
@@ -78,7 +78,7 @@ Partial Public Class frmMT0103B
 
 		If 0 < mint返品Count AndAlso (strKbn = "50" Or strKbn = "53" Or strKbn = "21" Or strKbn = "22" Or strKbn = "23") Then
 			' Same rule for returns: a new slip number or a purchase row flushes the pending return slip.
-			If CInt(strRowData(3)) <> mint前回返品伝票 Or Not (strKbn = "50" Or strKbn = "53") Then
+			If CInt(strRowData(HtFldNum.汎用)) <> mint前回返品伝票 Or Not (strKbn = "50" Or strKbn = "53") Then
 				If gintIniMATE = 1 Then
 					blnRet = fnc返品_1伝票_Insert()
 				Else
@@ -90,7 +90,7 @@ Partial Public Class frmMT0103B
 		End If
 
         ' A transfer's store pair (field 3) is its slip's key: a new pair writes the pending slip.
-        If 0 < mint移動出行番号 AndAlso (strKbn = "40" Or strKbn = "41") AndAlso strRowData(3) <> mstr前回移動 Then
+        If 0 < mint移動出行番号 AndAlso (strKbn = "40" Or strKbn = "41") AndAlso strRowData(HtFldNum.汎用) <> mstr前回移動 Then
             blnRet = fnc移動_1伝票_Insert()
             mint移動出行番号 = 0
         End If
@@ -120,7 +120,7 @@ Partial Public Class frmMT0103B
     ''' 店番・号機（伝票のキー）が前のレコードと変わったら True（最初のレコードは False）
     ''' </summary>
     Private Function fncCheckChange(ByVal strRowData() As String) As Boolean
-        Dim strKey As String = strRowData(1) & "," & strRowData(2)
+        Dim strKey As String = strRowData(HtFldNum.店番) & "," & strRowData(HtFldNum.号機)
         Dim blnChange As Boolean = (mstr前回Key <> "" AndAlso mstr前回Key <> strKey)
         mstr前回Key = strKey
         Return blnChange
@@ -153,10 +153,10 @@ Partial Public Class frmMT0103B
         If gblnUseHT処理日 Then
             ' Prefixing "20" gives a two-digit year its century before the value becomes the
             ' processing date.
-            gintPC処理日 = CInt("20" & strRowData(6))
+            gintPC処理日 = CInt("20" & strRowData(HtFldNum.日付))
         End If
 
-        strKbn = strRowData(0)
+        strKbn = strRowData(HtFldNum.区分)
 
         intSyohnErrStatus = 0
         intHacyErrStatus = 0
@@ -168,17 +168,17 @@ Partial Public Class frmMT0103B
             ' For transfers, field 3 carries two stores: characters 0-3 are the outgoing store and
             ' 4-7 the incoming one, e.g. "01230045" gives 123 out and 45 in. The field must be at
             ' least 8 wide.
-            intTenpoCD = CInt(strRowData(3).Substring(0, 4))
+            intTenpoCD = CInt(strRowData(HtFldNum.汎用).Substring(0, 4))
         Else
-            intTenpoCD = CInt(strRowData(1))
+            intTenpoCD = CInt(strRowData(HtFldNum.店番))
         End If
 
         str店舗名称 = fncGetNM_MyTable(gdtbTENPO, intTenpoCD)
         If str店舗名称 = C_NM_NG Then
             If strKbn = "40" Or strKbn = "41" Then
-                strErrMsg &= "　／出庫店舗 未登録 " & strRowData(3).Substring(0, 4)
+                strErrMsg &= "　／出庫店舗 未登録 " & strRowData(HtFldNum.汎用).Substring(0, 4)
             Else
-                strErrMsg &= "　／店舗未登録" & strRowData(1)
+                strErrMsg &= "　／店舗未登録" & strRowData(HtFldNum.店番)
             End If
             '----------------------------------
             subAppendErrFile(strRowData, strErrMsg, " ", " ")
@@ -202,10 +202,10 @@ Partial Public Class frmMT0103B
             With gobjHACY
                 .mudtKey.intTENPO = intTenpoCD
                 .mudtKey.intKUBN = 1
-                .mudtKey.intSIIRE = CInt(strRowData(9))   '仕入先
+                .mudtKey.intSIIRE = CInt(strRowData(HtFldNum.仕入))   '仕入先
 
             End With
-            blnRet = gobjHACY.FncFindJAN(CLng(strRowData(4)))
+            blnRet = gobjHACY.FncFindJAN(CLng(strRowData(HtFldNum.商品)))
             If blnRet = False Or gobjHACY.mintM_Raed_Max = 0 Then
                 ' ReDim clears the order rows, so a record kept under gblnErrOK does not carry
                 ' rows left by an earlier lookup.
@@ -230,11 +230,11 @@ Partial Public Class frmMT0103B
 
             ' With the department flag "1", the JAN field carries a department code. A product
             ' entry with code 0 is built from that department.
-            If strRowData(13) = "1" Then
+            If strRowData(HtFldNum.部門FLG) = "1" Then
                 'Read Bumon
                 ReDim gobjBumon.mudtBUMON(0)
                 gobjBumon.mudtBUMON(0).mintKAISYA = gintIni会社
-                gobjBumon.mudtBUMON(0).mintCD = CInt(strRowData(4))
+                gobjBumon.mudtBUMON(0).mintCD = CInt(strRowData(HtFldNum.商品))
                 blnRet = gobjBumon.fnc部門_get()
                 With gobjSYOHN
                     .mudtSYOHN(0).mlngCD = 0
@@ -265,7 +265,7 @@ Partial Public Class frmMT0103B
                 With gobjSYOHN
                     .mudtSYOHN(0).mintKAISYA = gintIni会社
                     .mudtSYOHN(0).mintTENPO = intTenpoCD
-                    .mudtSYOHN(0).mlngCD = CLng(strRowData(4))
+                    .mudtSYOHN(0).mlngCD = CLng(strRowData(HtFldNum.商品))
                 End With
                 blnRet = gobjSYOHN.fnc商品_get()
                 ' A product with a delete date counts as unregistered.
@@ -373,7 +373,7 @@ Partial Public Class frmMT0103B
 
             Case "21", "22", "23"
                 ' Stored before the add so subCheckDbInsert can detect the next slip change.
-                mint前回仕入伝票 = CInt(strRowData(3))
+                mint前回仕入伝票 = CInt(strRowData(HtFldNum.汎用))
 
                 If gintIniMATE = 1 Then
                     intRet = fncAdd仕入明細(strRowData, gobjSYOHN.mudtSYOHN(0), intHacyErrStatus)
@@ -422,7 +422,7 @@ Partial Public Class frmMT0103B
                 End If
 
             Case "50", "53"
-                mint前回返品伝票 = CInt(strRowData(3))
+                mint前回返品伝票 = CInt(strRowData(HtFldNum.汎用))
 
                 If gintIniMATE = 1 Then
                     intRet = fncAdd返品明細(strRowData, gobjSYOHN.mudtSYOHN(0), intHacyErrStatus)
@@ -459,11 +459,11 @@ Partial Public Class frmMT0103B
             Case "40", "41"
                 ' The store name is replaced by the incoming store for the rest of this record's
                 ' log lines.
-                str店舗名称 = fncGetNM_MyTable(gdtbTENPO, CInt(strRowData(3).Substring(4, 4)))
+                str店舗名称 = fncGetNM_MyTable(gdtbTENPO, CInt(strRowData(HtFldNum.汎用).Substring(4, 4)))
                 If str店舗名称 = C_NM_NG Then
                     If intHacyErrStatus = 0 Then
                         '----------------------------------
-                        subAppendErrFile(strRowData, "　／入庫店舗 未登録 " & strRowData(3).Substring(4, 4), " ", " ")
+                        subAppendErrFile(strRowData, "　／入庫店舗 未登録 " & strRowData(HtFldNum.汎用).Substring(4, 4), " ", " ")
                         '----------------------------------
                         mint内容不正件数 += 1
                     End If
@@ -475,7 +475,7 @@ Partial Public Class frmMT0103B
 
                 End If
                 ' Outgoing and incoming stores are compared as 4-character text.
-                If strRowData(3).Substring(0, 4) = (strRowData(3).Substring(4, 4)) Then
+                If strRowData(HtFldNum.汎用).Substring(0, 4) = (strRowData(HtFldNum.汎用).Substring(4, 4)) Then
                     If intHacyErrStatus = 0 Then
                         '----------------------------------
                         subAppendErrFile(strRowData, "　／移動店舗番号 同一", str店舗名称, " ")
@@ -492,7 +492,7 @@ Partial Public Class frmMT0103B
                 ' Transfer and disposal numbers are incremented before the add, so they start at
                 ' 1.
                 mint移動出行番号 += 1
-                mstr前回移動 = strRowData(3)
+                mstr前回移動 = strRowData(HtFldNum.汎用)
                 intRet = fncAdd移動明細(strRowData, gobjSYOHN.mudtSYOHN(0), mint移動出行番号, intHacyErrStatus)
                 If intRet = -1 Then
                     '----------------------------------

@@ -30,8 +30,8 @@ Module mod仕入
 
         Dim i区分 As Integer = 1
         ' Fields 11 and 12 must be numeric, or the conversion throws.
-        Dim i原価 As Decimal = CType(strRowData(11), Decimal)
-        Dim i売価 As Decimal = CType(strRowData(12), Decimal)
+        Dim i原価 As Decimal = CType(strRowData(HtFldNum.原価), Decimal)
+        Dim i売価 As Decimal = CType(strRowData(HtFldNum.売価), Decimal)
         Dim i仕入先_仮 As Integer = 0
         Dim i相手先CD_仮 As Integer = 0
         Dim i消費税転嫁 As Integer = 0
@@ -41,9 +41,9 @@ Module mod仕入
         Dim intRetCode As Integer = 0
         Dim blnRetCode As Boolean
 
-        If strRowData(0) = "23" Then i区分 = 11
-        i相手先CD_仮 = CInt(strRowData(10))
-        i仕入先_仮 = CInt(strRowData(9))
+        If strRowData(HtFldNum.区分) = "23" Then i区分 = 11
+        i相手先CD_仮 = CInt(strRowData(HtFldNum.帳合))
+        i仕入先_仮 = CInt(strRowData(HtFldNum.仕入))
 
         ' The counterpart is looked up only when it differs from the supplier. A counterpart code
         ' of 0 counts as an error.
@@ -115,15 +115,15 @@ Module mod仕入
         End If
 
         mudtKey.intS_DATE = gintPC処理日
-        mudtKey.intTENPO = CInt(strRowData(1))
+        mudtKey.intTENPO = CInt(strRowData(HtFldNum.店番))
         mudtKey.intKUBN = i区分
         mudtKey.intSIIRE = i仕入先_仮
         ' Prepends the century digits to a field that starts with a two-digit year.
-        mudtKey.intDDATE = CInt("20" & strRowData(6))
-        mudtKey.intDENP = CInt(strRowData(3))
+        mudtKey.intDDATE = CInt("20" & strRowData(HtFldNum.日付))
+        mudtKey.intDENP = CInt(strRowData(HtFldNum.汎用))
         mudtKey.intCYOUAI = i相手先CD_仮
 
-        gobjSITZ.mlngTANTO = CLng(strRowData(8))
+        gobjSITZ.mlngTANTO = CLng(strRowData(HtFldNum.担当))
 
         ' Line numbers start at 1. Zero-quantity rows are not stored, so they use no number.
         udtM.intLine = mlstM.Count + 1
@@ -139,7 +139,7 @@ Module mod仕入
         udtM.intHAHOU = gobjSIIRE.mudtSIIRE(0).mintHAHOU
         udtM.intITAK = udtSYOHN.mintITAK
         udtM.intTAXKUBN = udtSYOHN.mintSIRTAX
-        udtM.decKOSU = CDec(strRowData(5))
+        udtM.decKOSU = CDec(strRowData(HtFldNum.数量))
         udtM.decDKIN = udtSYOHN.mdecDKIN
         udtM.decDKINS = udtSYOHN.mdecDKINS
         udtM.decUKIN = udtSYOHN.mdecUKIN

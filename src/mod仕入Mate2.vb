@@ -40,14 +40,14 @@ Module mod仕入Mate2
         intGyoCYO = 10
         intCyouai = 0
         intErrFlg = 0
-        decUANKA = CDec(strRowData(11))
-        decBAIKA = CDec(strRowData(12))
+        decUANKA = CDec(strRowData(HtFldNum.原価))
+        decBAIKA = CDec(strRowData(HtFldNum.売価))
 
-        If strRowData(0) = "23" Then
+        If strRowData(HtFldNum.区分) = "23" Then
             intSIIRE_KBN = 11
         End If
-        intCyouai = CInt(strRowData(10))
-        intSIIRE = CInt(strRowData(9))
+        intCyouai = CInt(strRowData(HtFldNum.帳合))
+        intSIIRE = CInt(strRowData(HtFldNum.仕入))
 
         ' When column 10 names a different supplier, it must be nonzero and on file. A matching or
         ' zero-equal pair skips this check.
@@ -119,14 +119,14 @@ Module mod仕入Mate2
         End If
 
         mudtKey.intS_DATE = gintPC処理日
-        mudtKey.intTENPO = CInt(strRowData(1))
+        mudtKey.intTENPO = CInt(strRowData(HtFldNum.店番))
         mudtKey.intKUBN = intSIIRE_KBN
         mudtKey.intSIIRE = intSIIRE
         ' '20' is added in front of the field text before conversion.
-        mudtKey.intDDATE = CInt("20" & strRowData(6))
-        mudtKey.intDENP = CInt(strRowData(3))
+        mudtKey.intDDATE = CInt("20" & strRowData(HtFldNum.日付))
+        mudtKey.intDENP = CInt(strRowData(HtFldNum.汎用))
         mudtKey.intCYOUAI = intCyouai
-        gobjSITZ.mlngTANTO = CLng(strRowData(8))
+        gobjSITZ.mlngTANTO = CLng(strRowData(HtFldNum.担当))
 
         ' Line numbers are 1-based and taken before adding. Zero-quantity rows are never added, so
         ' they do not use up a number.
@@ -144,7 +144,7 @@ Module mod仕入Mate2
         udtM.intITAK = udtSYOHN.mintITAK
         udtM.intTAXKUBN = udtSYOHN.mintSIRTAX
 
-        udtM.decKOSU = CDec(strRowData(5))
+        udtM.decKOSU = CDec(strRowData(HtFldNum.数量))
         udtM.decDKIN = udtSYOHN.mdecDKIN
         udtM.decDKINS = udtSYOHN.mdecDKINS
         udtM.decUKIN = udtSYOHN.mdecUKIN
@@ -380,15 +380,15 @@ Module mod仕入Mate2
         intCyouai = 0
         intErrFlg = 0
 
-        decUANKA = CDec(strRowData(11))
-        decBAIKA = CDec(strRowData(12))
+        decUANKA = CDec(strRowData(HtFldNum.原価))
+        decBAIKA = CDec(strRowData(HtFldNum.売価))
 
 
-        If strRowData(0) = "23" Then
+        If strRowData(HtFldNum.区分) = "23" Then
             intSIIRE_KBN = 11
         End If
-        intCyouai = CInt(strRowData(10))
-        intSIIRE = CInt(strRowData(9))
+        intCyouai = CInt(strRowData(HtFldNum.帳合))
+        intSIIRE = CInt(strRowData(HtFldNum.仕入))
 
         If intSIIRE <> intCyouai Then
             If intCyouai = 0 Then
@@ -436,14 +436,14 @@ Module mod仕入Mate2
         End If
 
         mudtKey.intS_DATE = gintPC処理日
-        mudtKey.intTENPO = CInt(strRowData(1))
+        mudtKey.intTENPO = CInt(strRowData(HtFldNum.店番))
         mudtKey.intKUBN = intSIIRE_KBN
         mudtKey.intSIIRE = intSIIRE
-        mudtKey.intDDATE = CInt("20" & strRowData(6))
-        mudtKey.intDENP = CInt(strRowData(3))
+        mudtKey.intDDATE = CInt("20" & strRowData(HtFldNum.日付))
+        mudtKey.intDENP = CInt(strRowData(HtFldNum.汎用))
         mudtKey.intCYOUAI = intCyouai
 
-        gobjSITZ.mlngTANTO = CLng(strRowData(8))
+        gobjSITZ.mlngTANTO = CLng(strRowData(HtFldNum.担当))
 
         udtM.intLine = mlstM.Count + 1
         udtM.intMKUBN = SET_KBN._0_通常
@@ -459,7 +459,7 @@ Module mod仕入Mate2
         udtM.intITAK = udtHACM.intITAK
         udtM.intTAXKUBN = udtHACM.intTAXKUBN
 
-        udtM.decKOSU = CDec(strRowData(5))
+        udtM.decKOSU = CDec(strRowData(HtFldNum.数量))
         udtM.decDKIN = udtHACM.decDKIN
         udtM.decDKINS = udtHACM.decDKINS
         udtM.decUKIN = udtHACM.decUKIN

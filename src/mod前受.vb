@@ -19,7 +19,7 @@ Module mod前受
         Dim udtM As New clsTRTZ.ClsTRTZ.Data_M
         Dim decGenka As Decimal
 
-        lngJan = CLng(strFields(12))
+        lngJan = CLng(strFields(Field_M.JAN))
         ' This resets the department array to one element, so the lookup below starts from a fresh
         ' record.
         ReDim gobjBumon.mudtBUMON(0)
@@ -29,13 +29,13 @@ Module mod前受
             ' No
             ' Get genkaritu
             gobjBumon.mudtBUMON(0).mintKAISYA = gintNowKaisya
-            gobjBumon.mudtBUMON(0).mintCD = CInt(strFields(10))
+            gobjBumon.mudtBUMON(0).mintCD = CInt(strFields(Field_M.BUMON))
             blnFound = gobjBumon.fnc部門_get()
             decGenka = gobjBumon.mudtBUMON(0).mdecGENKARITU
             ' The fallback ratio lookup runs only when the department was found but has a zero
             ' ratio.
             If (decGenka = 0) And (blnFound = True) Then
-                decGenka = Get原価率(gobjBumon.mudtBUMON(0).mintCD, strFields(2))
+                decGenka = Get原価率(gobjBumon.mudtBUMON(0).mintCD, strFields(Field_M.TENPO))
             End If
 
             '---Set data
@@ -46,11 +46,11 @@ Module mod前受
                 .mudtSYOHN(0).mintITAK = gobjBumon.mudtBUMON(0).mintIKUBN
                 ' Cost is the sale price times ratio / 100, rounded to a whole amount. A price of
                 ' 1000 at ratio 60 gives 600.
-                .mudtSYOHN(0).mdecDKIN = CDec(strFields(17)) * decGenka / 100
+                .mudtSYOHN(0).mdecDKIN = CDec(strFields(Field_M.URKIN)) * decGenka / 100
                 .mudtSYOHN(0).mdecDKIN = fncRound(.mudtSYOHN(0).mdecDKIN, 0, gint端数処理)
                 .mudtSYOHN(0).mdecDKINS = fncGet税込額(.mudtSYOHN(0).mdecDKIN, gint端数処理, .mudtSYOHN(0).mintBUMON)
-                .mudtSYOHN(0).mdecUKIN = CDec(strFields(17))
-                .mudtSYOHN(0).mdecUKINS = CDec(strFields(18))
+                .mudtSYOHN(0).mdecUKIN = CDec(strFields(Field_M.URKIN))
+                .mudtSYOHN(0).mdecUKINS = CDec(strFields(Field_M.URKINS))
 
             End With
         Else
@@ -62,7 +62,7 @@ Module mod前受
             If (gintSyohnTenpoLock = Byte_定数.gbyte有効) Then
                 gobjSYOHN.mudtSYOHN(0).mintTENPO = 0
             Else
-                gobjSYOHN.mudtSYOHN(0).mintTENPO = CInt(strFields(2))
+                gobjSYOHN.mudtSYOHN(0).mintTENPO = CInt(strFields(Field_M.TENPO))
             End If
             With gobjSYOHN
                 .mudtSYOHN(0).mintKAISYA = gintNowKaisya
@@ -96,7 +96,7 @@ Module mod前受
 
         ' set M区分/G行
         If (UBound(strFields) >= 29) Then
-            Select Case CInt(strFields(29))
+            Select Case CInt(strFields(Field_M.MKUBN))
                 Case 0      '0:通常
                     udtM.intMKUBN = 0       '0:通常
                     udtM.intBGYO = 0        '0:通常
@@ -104,13 +104,13 @@ Module mod前受
                 Case 3, 4   '3:バラ+セット(ヘッダ)　4:バラ+セット(明細)
                     ' Export value 3 maps to 1 (set header) and 4 maps to 2 (set detail). Field 28
                     ' gives the line the set belongs to.
-                    If CInt(strFields(29)) = 3 Then
+                    If CInt(strFields(Field_M.MKUBN)) = 3 Then
                         udtM.intMKUBN = 1       '1:バラ+セット(ヘッダ)
                     Else
                         udtM.intMKUBN = 2       '2:バラ+セット(明細)
                     End If
-                    udtM.intBGYO = CInt(strFields(28))  '対象行番号
-                    udtM.intPACKFLAG = CInt(strFields(29)) '3:バラ+セット(ヘッダ)　4:バラ+セット(明細)
+                    udtM.intBGYO = CInt(strFields(Field_M.BGYO))  '対象行番号
+                    udtM.intPACKFLAG = CInt(strFields(Field_M.MKUBN)) '3:バラ+セット(ヘッダ)　4:バラ+セット(明細)
             End Select
         Else
             udtM.intMKUBN = 0       '0:通常
@@ -118,55 +118,55 @@ Module mod前受
             udtM.intPACKFLAG = 0    '0:通常
         End If
 
-        udtM.intGYO = CInt(strFields(8))
-        udtM.lngTANTO = CLng(strFields(9))
+        udtM.intGYO = CInt(strFields(Field_M.GYO))
+        udtM.lngTANTO = CLng(strFields(Field_M.TANTO))
         udtM.intSIIRE = gobjSYOHN.mudtSYOHN(0).mintSIIRE
         udtM.intMAKER = gobjSYOHN.mudtSYOHN(0).mintMAKER
-        udtM.intBUMON = CInt(strFields(10))
-        udtM.intKYKSU = CInt(strFields(11))
+        udtM.intBUMON = CInt(strFields(Field_M.BUMON))
+        udtM.intKYKSU = CInt(strFields(Field_M.KYKSU))
         udtM.lngJan_Old = 0
         udtM.decZKOSU_Old = 0
         udtM.decZDKEI_Old = 0
         udtM.decZUKEI_Old = 0
-        udtM.lngJAN = CLng(strFields(12))
-        udtM.intMIX = CInt(strFields(13))
+        udtM.lngJAN = CLng(strFields(Field_M.JAN))
+        udtM.intMIX = CInt(strFields(Field_M.MIX))
         udtM.intITAK = gobjSYOHN.mudtSYOHN(0).mintITAK
-        udtM.intTOKUBAI = CInt(strFields(14))
-        udtM.intTAXKUBN = CInt(strFields(15))
-        udtM.decKOSU = CDec(strFields(16))
+        udtM.intTOKUBAI = CInt(strFields(Field_M.TOKUBAI))
+        udtM.intTAXKUBN = CInt(strFields(Field_M.TAXKUBN))
+        udtM.decKOSU = CDec(strFields(Field_M.KOSU))
         udtM.decDKIN = gobjSYOHN.mudtSYOHN(0).mdecDKIN
         udtM.decDKINS = gobjSYOHN.mudtSYOHN(0).mdecDKINS
         udtM.decUKIN = gobjSYOHN.mudtSYOHN(0).mdecUKIN
         udtM.decUKINS = gobjSYOHN.mudtSYOHN(0).mdecUKINS
-        udtM.decURKIN = CDec(strFields(17))
-        udtM.decURKINS = CDec(strFields(18))
+        udtM.decURKIN = CDec(strFields(Field_M.URKIN))
+        udtM.decURKINS = CDec(strFields(Field_M.URKINS))
         ' Extended amounts are unit times quantity, rounded to a whole amount. Cost uses the cost
         ' rounding mode and sale uses the sales rounding mode.
         udtM.decDKEI = fncRound(udtM.decDKIN * udtM.decKOSU, 0, gintRound売上_原価)
         udtM.decDKEIS = fncRound(udtM.decDKINS * udtM.decKOSU, 0, gintRound売上_原価)
         udtM.decUKEI = fncRound(udtM.decUKIN * udtM.decKOSU, 0, gintRound売上_売価)
         udtM.decUKEIS = fncRound(udtM.decUKINS * udtM.decKOSU, 0, gintRound売上_売価)
-        udtM.decURKEN = CDec(strFields(19))
-        udtM.decURKES = CDec(strFields(20))
-        udtM.intNKUBN = CInt(strFields(21))
+        udtM.decURKEN = CDec(strFields(Field_M.URKEI))
+        udtM.decURKES = CDec(strFields(Field_M.URKEIS))
+        udtM.intNKUBN = CInt(strFields(Field_M.NKUBN))
         ' When the flag is off, field 22 only decides whether there is a discount. Its amount is
         ' master sale total minus actual sale total, so 3000 - 2700 gives 300.
         If (gbln値引計算 = True) Then
-            udtM.decNEBK = CDec(strFields(22))
+            udtM.decNEBK = CDec(strFields(Field_M.NEBK))
         Else
-            If (CDec(strFields(22)) = 0) Then
+            If (CDec(strFields(Field_M.NEBK)) = 0) Then
                 udtM.decNEBK = 0
             Else
                 udtM.decNEBK = udtM.decUKEI - udtM.decURKEN
             End If
         End If
-        udtM.decNEBKS = CDec(strFields(23))
-        udtM.decSKEIANBN = CDec(strFields(24))
-        udtM.decMIXANBN = CDec(strFields(25))
+        udtM.decNEBKS = CDec(strFields(Field_M.NEBKS))
+        udtM.decSKEIANBN = CDec(strFields(Field_M.SKEIANBN))
+        udtM.decMIXANBN = CDec(strFields(Field_M.MIXANBN))
         udtM.decTAXANBN = 0
-        udtM.intKYKSO = CDec(strFields(26))
-        udtM.intKYKSO1 = CInt(strFields(26))
-        udtM.intUTIME = CInt(strFields(27))
+        udtM.intKYKSO = CDec(strFields(Field_M.KYKSO))
+        udtM.intKYKSO1 = CInt(strFields(Field_M.KYKSO))
+        udtM.intUTIME = CInt(strFields(Field_M.UTIME))
         udtM.intZKOSIN = 0
         ' Concatenating with "" turns a Nothing string into "".
         udtM.strHINBAN = "" & gobjSYOHN.mudtSYOHN(0).mstrHINBAN
@@ -427,23 +427,23 @@ Module mod前受
         udtT.intGYO = lstT.Count
         ' Total records use a different field layout from item records. Here field 10 is the count
         ' and field 11 the time.
-        udtT.lngTANTO = CLng(strFields(9))
-        udtT.intKYKSO = CInt(strFields(10))
-        udtT.intUTIME = CInt(strFields(11))
-        udtT.intDKUBN = CInt(strFields(12))
-        udtT.DecDATA1 = CDec(strFields(13))
-        udtT.DecDATA2 = CDec(strFields(14))
-        udtT.DecDATA3 = CDec(strFields(15))
-        udtT.DecDATA4 = CDec(strFields(16))
-        udtT.DecDATA5 = CDec(strFields(17))
-        udtT.DecDATA6 = CDec(strFields(18))
-        udtT.DecDATA7 = CDec(strFields(19))
-        udtT.DecDATA8 = CDec(strFields(20))
-        udtT.DecDATA9 = CDec(strFields(21))
-        udtT.DecDATA10 = CDec(strFields(22))
-        udtT.DecDATA11 = CDec(strFields(23))
-        udtT.DecDATA12 = CDec(strFields(24))
-        udtT.DecDATA13 = CDec(strFields(25))
+        udtT.lngTANTO = CLng(strFields(Field_G.TANTO))
+        udtT.intKYKSO = CInt(strFields(Field_G.KYKSO))
+        udtT.intUTIME = CInt(strFields(Field_G.UTIME))
+        udtT.intDKUBN = CInt(strFields(Field_G.DKUBN))
+        udtT.DecDATA1 = CDec(strFields(Field_G.DATA1))
+        udtT.DecDATA2 = CDec(strFields(Field_G.DATA2))
+        udtT.DecDATA3 = CDec(strFields(Field_G.DATA3))
+        udtT.DecDATA4 = CDec(strFields(Field_G.DATA4))
+        udtT.DecDATA5 = CDec(strFields(Field_G.DATA5))
+        udtT.DecDATA6 = CDec(strFields(Field_G.DATA6))
+        udtT.DecDATA7 = CDec(strFields(Field_G.DATA7))
+        udtT.DecDATA8 = CDec(strFields(Field_G.DATA8))
+        udtT.DecDATA9 = CDec(strFields(Field_G.DATA9))
+        udtT.DecDATA10 = CDec(strFields(Field_G.DATA10))
+        udtT.DecDATA11 = CDec(strFields(Field_G.DATA11))
+        udtT.DecDATA12 = CDec(strFields(Field_G.DATA12))
+        udtT.DecDATA13 = CDec(strFields(Field_G.DATA13))
         udtT.strMEMO1 = " "
         udtT.strMEMO2 = " "
         ' add in list
@@ -454,11 +454,11 @@ Module mod前受
             ' not change it.
             If (lstT.Count = 1) Then
                 ' key一致判定用に最初に1回だけ
-                .mudtKey.intS_DATE = CInt(strFields(1))   '伝票日付
-                .mudtKey.intTENPO = CInt(strFields(2))    '店舗コード
-                .mudtKey.intREGNO = CInt(strFields(3))    'レジ番号
-                .mudtKey.intKUBN = CInt(strFields(4))     '処理区分
-                .mudtKey.lngCCD = CLng(strFields(5))      '得意先コード
+                .mudtKey.intS_DATE = CInt(strFields(Field_G.S_DATE))   '伝票日付
+                .mudtKey.intTENPO = CInt(strFields(Field_G.TENPO))    '店舗コード
+                .mudtKey.intREGNO = CInt(strFields(Field_G.REGNO))    'レジ番号
+                .mudtKey.intKUBN = CInt(strFields(Field_G.KUBN))     '処理区分
+                .mudtKey.lngCCD = CLng(strFields(Field_G.CCD))      '得意先コード
                 ' DB登録用
                 gobjKmf.mintKaisya = gintNowKaisya
                 ' Only a positive client code is resolved through the customer master. Otherwise
@@ -475,8 +475,8 @@ Module mod前受
                     ' マスタにない場合は、得意先コードを顧客コードにする
                     .mudtKey.lngKYAKU = .mudtKey.lngCCD
                 End If
-                .mudtKey.intDDATE = CInt(strFields(6))    '伝票日付
-                .mudtKey.intDENP = CInt(strFields(7))     '伝票番号
+                .mudtKey.intDDATE = CInt(strFields(Field_G.DDATE))    '伝票日付
+                .mudtKey.intDENP = CInt(strFields(Field_G.DENP))     '伝票番号
             End If
         End With
     End Sub

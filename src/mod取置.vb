@@ -11,20 +11,20 @@ Module mod取置
 
         fncSetMeisaiData_TR = False
         Dim udtM As New clsTRTZ.ClsTRTZ.Data_M
-        Dim lngCD As Long = CLng(strFields(12))
+        Dim lngCD As Long = CLng(strFields(Field_M.JAN))
 
         ReDim gobjBumon.mudtBUMON(0)
         ' A zero product code marks a department sale. Prices come from the record and the
         ' department's cost rate, not from a product.
         If lngCD = 0 Then
             gobjBumon.mudtBUMON(0).mintKAISYA = gintNowKaisya
-            gobjBumon.mudtBUMON(0).mintCD = CInt(strFields(10))
+            gobjBumon.mudtBUMON(0).mintCD = CInt(strFields(Field_M.BUMON))
             fncSetMeisaiData_TR = gobjBumon.fnc部門_get()
             Dim decGENKARITU As Decimal = gobjBumon.mudtBUMON(0).mdecGENKARITU
             ' A zero cost rate on a found department is replaced by the rate for that department
             ' and the record's store.
             If decGENKARITU = 0 And fncSetMeisaiData_TR Then
-                decGENKARITU = Get原価率(gobjBumon.mudtBUMON(0).mintCD, strFields(2))
+                decGENKARITU = Get原価率(gobjBumon.mudtBUMON(0).mintCD, strFields(Field_M.TENPO))
             End If
             gobjSYOHN.sub商品_Clear_All()
             With gobjSYOHN
@@ -34,11 +34,11 @@ Module mod取置
                     .mintITAK = gobjBumon.mudtBUMON(0).mintIKUBN
                     ' Cost is the selling price times the cost rate percent, rounded by gint端数処理.
                     ' For example, 1000 at 65 gives 650.
-                    .mdecDKIN = CDec(strFields(17)) * decGENKARITU / 100
+                    .mdecDKIN = CDec(strFields(Field_M.URKIN)) * decGENKARITU / 100
                     .mdecDKIN = fncRound(.mdecDKIN, 0, gint端数処理)
                     .mdecDKINS = fncGet税込額(.mdecDKIN, gint端数処理, .mintBUMON)
-                    .mdecUKIN = CDec(strFields(17))
-                    .mdecUKINS = CDec(strFields(18))
+                    .mdecUKIN = CDec(strFields(Field_M.URKIN))
+                    .mdecUKINS = CDec(strFields(Field_M.URKINS))
                 End With
             End With
         Else
@@ -48,7 +48,7 @@ Module mod取置
             If gintSyohnTenpoLock = Byte_定数.gbyte有効 Then
                 gobjSYOHN.mudtSYOHN(0).mintTENPO = 0
             Else
-                gobjSYOHN.mudtSYOHN(0).mintTENPO = CInt(strFields(2))
+                gobjSYOHN.mudtSYOHN(0).mintTENPO = CInt(strFields(Field_M.TENPO))
             End If
             With gobjSYOHN
                 With .mudtSYOHN(0)
@@ -83,50 +83,50 @@ Module mod取置
             ' Line numbers are 1-based positions in lstM. Set components reuse this number.
             .intLine = lstM.Count + 1
             .intMKUBN = gobjSYOHN.mudtSYOHN(0).mintSETKUB
-            .intGYO = CInt(strFields(8))
+            .intGYO = CInt(strFields(Field_M.GYO))
             .intBGYO = 0
-            .lngTANTO = CInt(strFields(9))
+            .lngTANTO = CInt(strFields(Field_M.TANTO))
             .intSIIRE = gobjSYOHN.mudtSYOHN(0).mintSIIRE
             .intMAKER = gobjSYOHN.mudtSYOHN(0).mintMAKER
-            .intBUMON = CInt(strFields(10))
-            .intKYKSU = CInt(strFields(11))
+            .intBUMON = CInt(strFields(Field_M.BUMON))
+            .intKYKSU = CInt(strFields(Field_M.KYKSU))
             .lngJan_Old = 0
             .decZKOSU_Old = 0
             .decZDKEI_Old = 0
             .decZUKEI_Old = 0
 
-            .lngJAN = CLng(strFields(12))
-            .intMIX = CInt(strFields(13))
+            .lngJAN = CLng(strFields(Field_M.JAN))
+            .intMIX = CInt(strFields(Field_M.MIX))
             .intITAK = gobjSYOHN.mudtSYOHN(0).mintITAK
-            .intTOKUBAI = CInt(strFields(14))
-            .intTAXKUBN = CInt(strFields(15))
-            .decKOSU = CDec(strFields(16))
+            .intTOKUBAI = CInt(strFields(Field_M.TOKUBAI))
+            .intTAXKUBN = CInt(strFields(Field_M.TAXKUBN))
+            .decKOSU = CDec(strFields(Field_M.KOSU))
             .decDKIN = gobjSYOHN.mudtSYOHN(0).mdecDKIN
             .decDKINS = gobjSYOHN.mudtSYOHN(0).mdecDKINS
             .decUKIN = gobjSYOHN.mudtSYOHN(0).mdecUKIN
             .decUKINS = gobjSYOHN.mudtSYOHN(0).mdecUKINS
-            .decURKIN = CDec(strFields(17))
-            .decURKINS = CDec(strFields(18))
+            .decURKIN = CDec(strFields(Field_M.URKIN))
+            .decURKINS = CDec(strFields(Field_M.URKINS))
             .decDKEI = .decDKIN * .decKOSU
             .decDKEIS = .decDKINS * .decKOSU
             .decUKEI = .decUKIN * .decKOSU
             .decUKEIS = .decUKINS * .decKOSU
-            .decURKEN = CDec(strFields(19))
+            .decURKEN = CDec(strFields(Field_M.URKEI))
             ' When field 23 is zero, the sale amount equals the unit-price total, so the markdown
             ' on the next lines is 0.
-            If CDec(strFields(23)) = 0 Then .decURKEN = .decUKEI
-            .decURKES = CDec(strFields(20))
-            .intNKUBN = CInt(strFields(21))
+            If CDec(strFields(Field_M.NEBKS)) = 0 Then .decURKEN = .decUKEI
+            .decURKES = CDec(strFields(Field_M.URKEIS))
+            .intNKUBN = CInt(strFields(Field_M.NKUBN))
             ' Markdown is the unit-price total minus the sale amount. For example, 1000 × 2 = 2000
             ' against 1800 gives 200.
             .decNEBK = .decUKEI - .decURKEN
-            .decNEBKS = CDec(strFields(23))
-            .decSKEIANBN = CDec(strFields(24))
-            .decMIXANBN = CDec(strFields(25))
+            .decNEBKS = CDec(strFields(Field_M.NEBKS))
+            .decSKEIANBN = CDec(strFields(Field_M.SKEIANBN))
+            .decMIXANBN = CDec(strFields(Field_M.MIXANBN))
             .decTAXANBN = 0
-            .intKYKSO = CDec(strFields(26))
-            .intKYKSO1 = CInt(strFields(26))
-            .intUTIME = CInt(strFields(27))
+            .intKYKSO = CDec(strFields(Field_M.KYKSO))
+            .intKYKSO1 = CInt(strFields(Field_M.KYKSO))
+            .intUTIME = CInt(strFields(Field_M.UTIME))
 
             .intZKOSIN = 0
 
@@ -335,23 +335,23 @@ Module mod取置
         With udtT
             ' The count is read before Add, so the first totals record gets row 0.
             .intGYO = lstT.Count
-            .lngTANTO = CLng(strFields(9))
-            .intKYKSO = CInt(strFields(10))
-            .intUTIME = CInt(strFields(11))
-            .intDKUBN = CInt(strFields(12))
-            .DecDATA1 = CDec(strFields(13))
-            .DecDATA2 = CDec(strFields(14))
-            .DecDATA3 = CDec(strFields(15))
-            .DecDATA4 = CDec(strFields(16))
-            .DecDATA5 = CDec(strFields(17))
-            .DecDATA6 = CDec(strFields(18))
-            .DecDATA7 = CDec(strFields(19))
-            .DecDATA8 = CDec(strFields(20))
-            .DecDATA9 = CDec(strFields(21))
-            .DecDATA10 = CDec(strFields(22))
-            .DecDATA11 = CDec(strFields(23))
-            .DecDATA12 = CDec(strFields(24))
-            .DecDATA13 = CDec(strFields(25))
+            .lngTANTO = CLng(strFields(Field_G.TANTO))
+            .intKYKSO = CInt(strFields(Field_G.KYKSO))
+            .intUTIME = CInt(strFields(Field_G.UTIME))
+            .intDKUBN = CInt(strFields(Field_G.DKUBN))
+            .DecDATA1 = CDec(strFields(Field_G.DATA1))
+            .DecDATA2 = CDec(strFields(Field_G.DATA2))
+            .DecDATA3 = CDec(strFields(Field_G.DATA3))
+            .DecDATA4 = CDec(strFields(Field_G.DATA4))
+            .DecDATA5 = CDec(strFields(Field_G.DATA5))
+            .DecDATA6 = CDec(strFields(Field_G.DATA6))
+            .DecDATA7 = CDec(strFields(Field_G.DATA7))
+            .DecDATA8 = CDec(strFields(Field_G.DATA8))
+            .DecDATA9 = CDec(strFields(Field_G.DATA9))
+            .DecDATA10 = CDec(strFields(Field_G.DATA10))
+            .DecDATA11 = CDec(strFields(Field_G.DATA11))
+            .DecDATA12 = CDec(strFields(Field_G.DATA12))
+            .DecDATA13 = CDec(strFields(Field_G.DATA13))
 
             .strMEMO1 = " "
             .strMEMO2 = " "
@@ -361,11 +361,11 @@ Module mod取置
         ' change it.
         If lstT.Count = 1 Then
             With gobjTRTZ
-                .mudtKey.intS_DATE = CInt(strFields(1))
-                .mudtKey.intTENPO = CInt(strFields(2))
-                .mudtKey.intREGNO = CInt(strFields(3))
-                .mudtKey.intKUBN = CInt(strFields(4))
-                .mudtKey.lngCCD = CLng(strFields(5))
+                .mudtKey.intS_DATE = CInt(strFields(Field_G.S_DATE))
+                .mudtKey.intTENPO = CInt(strFields(Field_G.TENPO))
+                .mudtKey.intREGNO = CInt(strFields(Field_G.REGNO))
+                .mudtKey.intKUBN = CInt(strFields(Field_G.KUBN))
+                .mudtKey.lngCCD = CLng(strFields(Field_G.CCD))
                 gobjKmf.mintKaisya = gintNowKaisya
                 ' A positive customer code is resolved through the customer master. If it is not
                 ' found, the code itself becomes the customer number and a placeholder customer is
@@ -382,8 +382,8 @@ Module mod取置
                     .mudtKey.lngKYAKU = .mudtKey.lngCCD
                 End If
 
-                .mudtKey.intDDATE = CInt(strFields(6))
-                .mudtKey.intDENP = CInt(strFields(7))
+                .mudtKey.intDDATE = CInt(strFields(Field_G.DDATE))
+                .mudtKey.intDENP = CInt(strFields(Field_G.DENP))
             End With
 
         End If

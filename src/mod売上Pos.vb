@@ -90,8 +90,8 @@ Module mod売上Pos
                                 ' MKUBN 1 that are not packs. A missing split item is logged, and
                                 ' the detail row is kept.
                                 If mlstM(mlstM.Count - 1).intMKUBN = SET_KBN._1_SET品 And mlstM(mlstM.Count - 1).intPACKFLAG = 0 Then
-                                    If 0 > mod売上共通.fncAdd売上バラ(mlstM(mlstM.Count - 1), mlstBara, CInt(strFieldData(2))) Then
-                                        Write_Log("ToDBfromPos", "■異常売上ﾃﾞｰﾀ。バラ商品情報 無し。    " & "JAN = " & strFieldData(12) & "    " & "部門番号=" & strFieldData(10) & "    " & "伝票番号=" & strFieldData(2) & "    " & "ﾌｧｲﾙ名=" & strFileName)
+                                    If 0 > mod売上共通.fncAdd売上バラ(mlstM(mlstM.Count - 1), mlstBara, CInt(strFieldData(Field_M.TENPO))) Then
+                                        Write_Log("ToDBfromPos", "■異常売上ﾃﾞｰﾀ。バラ商品情報 無し。    " & "JAN = " & strFieldData(Field_M.JAN) & "    " & "部門番号=" & strFieldData(Field_M.BUMON) & "    " & "伝票番号=" & strFieldData(Field_M.TENPO) & "    " & "ﾌｧｲﾙ名=" & strFileName)
                                     End If
                                 End If
                             End If
@@ -101,7 +101,7 @@ Module mod売上Pos
                             mod売上共通.subSetGoukeiData(strFieldData, mlstT)
 
                             '売上合計データ基本のみ受け入れ
-                            If Trim(strFieldData(12)) = "0" Then
+                            If Trim(strFieldData(Field_G.DKUBN)) = "0" Then
 
                                 ' The transaction type is read from the shared key object after
                                 ' the totals row has been added, not from the field array.
@@ -167,8 +167,8 @@ Module mod売上Pos
                                 ' Unlike sales, layaway details are expanded without checking the
                                 ' pack flag.
                                 If mlstM_TR(mlstM_TR.Count - 1).intMKUBN = SET_KBN._1_SET品 Then
-                                    If 0 > mod取置.fncAdd売上バラ_TR(mlstM_TR(mlstM_TR.Count - 1), mlstBara_TR, CInt(strFieldData(2))) Then
-                                        Write_Log("ToDBfromPos", "■異常取置ﾃﾞｰﾀ。バラ商品情報 無し。    " & "JAN = " & strFieldData(12) & "    " & "部門番号=" & strFieldData(10) & "    " & "伝票番号=" & strFieldData(2) & "    " & "ﾌｧｲﾙ名=" & strFileName)
+                                    If 0 > mod取置.fncAdd売上バラ_TR(mlstM_TR(mlstM_TR.Count - 1), mlstBara_TR, CInt(strFieldData(Field_M.TENPO))) Then
+                                        Write_Log("ToDBfromPos", "■異常取置ﾃﾞｰﾀ。バラ商品情報 無し。    " & "JAN = " & strFieldData(Field_M.JAN) & "    " & "部門番号=" & strFieldData(Field_M.BUMON) & "    " & "伝票番号=" & strFieldData(Field_M.TENPO) & "    " & "ﾌｧｲﾙ名=" & strFileName)
                                     End If
                                 End If
                             End If
@@ -177,7 +177,7 @@ Module mod売上Pos
                             mod取置.subSetGoukeiData_TR(strFieldData, mlstT_TR)
 
                             '売上合計データ基本のみ受け入れ
-                            If Trim(strFieldData(12)) = "0" Then
+                            If Trim(strFieldData(Field_G.DKUBN)) = "0" Then
 
                                 Dim intKubn As Integer = gobjTRTZ.mudtKey.intKUBN
                                 Dim intRec As Integer = mlstT_TR.Count - 1
@@ -228,8 +228,8 @@ Module mod売上Pos
                             If mod前受.fncSetMeisaiData_MA(strFieldData, mlstM_MA) Then
 
                                 If mlstM_MA(mlstM_MA.Count - 1).intMKUBN = SET_KBN._1_SET品 Then
-                                    If 0 > mod前受.fncAddバラ_MA(mlstM_MA(mlstM_MA.Count - 1), mlstBara_MA, CInt(strFieldData(2))) Then
-                                        Write_Log("ToDBfromPos", "■異常売上ﾃﾞｰﾀ。バラ商品情報 無し。    " & "JAN = " & strFieldData(12) & "    " & "部門番号=" & strFieldData(10) & "    " & "伝票番号=" & strFieldData(2) & "    " & "ﾌｧｲﾙ名=" & strFileName)
+                                    If 0 > mod前受.fncAddバラ_MA(mlstM_MA(mlstM_MA.Count - 1), mlstBara_MA, CInt(strFieldData(Field_M.TENPO))) Then
+                                        Write_Log("ToDBfromPos", "■異常売上ﾃﾞｰﾀ。バラ商品情報 無し。    " & "JAN = " & strFieldData(Field_M.JAN) & "    " & "部門番号=" & strFieldData(Field_M.BUMON) & "    " & "伝票番号=" & strFieldData(Field_M.TENPO) & "    " & "ﾌｧｲﾙ名=" & strFileName)
                                     End If
                                 End If
                             End If
@@ -238,7 +238,7 @@ Module mod売上Pos
                             mod前受.subSetGoukeiData_MA(strFieldData, mlstT_MA)
 
                             '売上合計データ基本のみ受け入れ
-                            If Trim(strFieldData(12)) = "0" Then
+                            If Trim(strFieldData(Field_G.DKUBN)) = "0" Then
 
                                 ' Layaway and advance payments take their type from the TRTZ key,
                                 ' not the URTZ key used for sales.

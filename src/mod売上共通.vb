@@ -18,7 +18,7 @@ Module mod売上共通
         Dim udtM As New clsURTZ.ClsURTZ.Data_M
         Dim decGenkaRitu As Decimal
 
-        Dim Jan As Long = CLng(strFields(12))
+        Dim Jan As Long = CLng(strFields(Field_M.JAN))
         ReDim gobjBumon.mudtBUMON(0)
 
         ' Product code 0 means no product, so a provisional record is built from the department in
@@ -27,7 +27,7 @@ Module mod売上共通
 
             'マスターが無い場合は部門粗利率を原価として仮登録する 20130905
             gobjBumon.mudtBUMON(0).mintKAISYA = gintNowKaisya
-            gobjBumon.mudtBUMON(0).mintCD = CInt(strFields(10))
+            gobjBumon.mudtBUMON(0).mintCD = CInt(strFields(Field_M.BUMON))
             blnFind = gobjBumon.fnc部門_get()
 
             '仮登録する原価は粗利率。この場合は進捗累計テーブルの粗利率を使う
@@ -35,7 +35,7 @@ Module mod売上共通
             ' A department ratio of 0 is replaced by the recent cost ratio from Get原価率, but only
             ' when the department was found.
             If decGenkaRitu = 0 And blnFind = True Then
-                decGenkaRitu = Get原価率(gobjBumon.mudtBUMON(0).mintCD, strFields(2))
+                decGenkaRitu = Get原価率(gobjBumon.mudtBUMON(0).mintCD, strFields(Field_M.TENPO))
             End If
 
             With gobjSYOHN
@@ -46,11 +46,11 @@ Module mod売上共通
                 .mudtSYOHN(0).mintITAK = gobjBumon.mudtBUMON(0).mintIKUBN
                 ' Provisional cost is price times cost ratio in percent: 1000 at 60 gives 600,
                 ' which is then rounded to whole units with gint端数処理.
-                .mudtSYOHN(0).mdecDKIN = CDec(strFields(17)) * decGenkaRitu / 100
+                .mudtSYOHN(0).mdecDKIN = CDec(strFields(Field_M.URKIN)) * decGenkaRitu / 100
                 .mudtSYOHN(0).mdecDKIN = fncRound(.mudtSYOHN(0).mdecDKIN, 0, gint端数処理)    '20130708　小数第２位四捨五入
                 .mudtSYOHN(0).mdecDKINS = fncGet税込額(.mudtSYOHN(0).mdecDKIN, gint端数処理, .mudtSYOHN(0).mintBUMON)
-                .mudtSYOHN(0).mdecUKIN = CDec(strFields(17))
-                .mudtSYOHN(0).mdecUKINS = CDec(strFields(18))
+                .mudtSYOHN(0).mdecUKIN = CDec(strFields(Field_M.URKIN))
+                .mudtSYOHN(0).mdecUKINS = CDec(strFields(Field_M.URKINS))
             End With
         Else
             '商品検索
@@ -59,7 +59,7 @@ Module mod売上共通
             If gintSyohnTenpoLock = Byte_定数.gbyte有効 Then
                 gobjSYOHN.mudtSYOHN(0).mintTENPO = 0
             Else
-                gobjSYOHN.mudtSYOHN(0).mintTENPO = CInt(strFields(2))
+                gobjSYOHN.mudtSYOHN(0).mintTENPO = CInt(strFields(Field_M.TENPO))
             End If
             With gobjSYOHN
                 .mudtSYOHN(0).mintKAISYA = gintNowKaisya
@@ -95,31 +95,31 @@ Module mod売上共通
         ' set class is used. Pack flag 3 gives class 1 and 4 gives class 2, with the parent line
         ' taken from field 28. Any other value leaves these three fields at their initial values.
         If UBound(strFields) >= 29 Then '20130920
-            Select Case CInt(strFields(29))
+            Select Case CInt(strFields(Field_M.MKUBN))
                 Case 0
                     udtM.intMKUBN = gobjSYOHN.mudtSYOHN(0).mintSETKUB
                     udtM.intBGYO = 0
                     udtM.intPACKFLAG = 0
                 Case 3, 4
-                    If CInt(strFields(29)) = 3 Then
+                    If CInt(strFields(Field_M.MKUBN)) = 3 Then
                         udtM.intMKUBN = 1
                     Else
                         udtM.intMKUBN = 2
                     End If
-                    udtM.intBGYO = CInt(strFields(28))
-                    udtM.intPACKFLAG = CInt(strFields(29))
+                    udtM.intBGYO = CInt(strFields(Field_M.BGYO))
+                    udtM.intPACKFLAG = CInt(strFields(Field_M.MKUBN))
             End Select
         Else
             udtM.intMKUBN = gobjSYOHN.mudtSYOHN(0).mintSETKUB
             udtM.intBGYO = 0
             udtM.intPACKFLAG = 0
         End If
-        udtM.intGYO = CInt(strFields(8))
-        udtM.lngTANTO = CLng(strFields(9))
+        udtM.intGYO = CInt(strFields(Field_M.GYO))
+        udtM.lngTANTO = CLng(strFields(Field_M.TANTO))
         udtM.intSIIRE = gobjSYOHN.mudtSYOHN(0).mintSIIRE
         udtM.intMAKER = gobjSYOHN.mudtSYOHN(0).mintMAKER
-        udtM.intBUMON = CInt(strFields(10))
-        udtM.intKYKSU = CInt(strFields(11))
+        udtM.intBUMON = CInt(strFields(Field_M.BUMON))
+        udtM.intKYKSU = CInt(strFields(Field_M.KYKSU))
 
         '再計算の場合 前回のｷｰを保存
         udtM.lngJan_Old = 0
@@ -127,12 +127,12 @@ Module mod売上共通
         udtM.decZDKEI_Old = 0
         udtM.decZUKEI_Old = 0
 
-        udtM.lngJAN = CLng(strFields(12))
-        udtM.intMIX = CInt(strFields(13))
+        udtM.lngJAN = CLng(strFields(Field_M.JAN))
+        udtM.intMIX = CInt(strFields(Field_M.MIX))
         udtM.intITAK = gobjSYOHN.mudtSYOHN(0).mintITAK
-        udtM.intTOKUBAI = CInt(strFields(14))
-        udtM.intTAXKUBN = CInt(strFields(15))
-        udtM.decKOSU = CDec(strFields(16))
+        udtM.intTOKUBAI = CInt(strFields(Field_M.TOKUBAI))
+        udtM.intTAXKUBN = CInt(strFields(Field_M.TAXKUBN))
+        udtM.decKOSU = CDec(strFields(Field_M.KOSU))
 
         '個数×単価＝金額ではない場合があるので、金額は自律マスタの金額を使用する。
         udtM.decDKIN = gobjSYOHN.mudtSYOHN(0).mdecDKIN
@@ -140,8 +140,8 @@ Module mod売上共通
         udtM.decUKIN = gobjSYOHN.mudtSYOHN(0).mdecUKIN
         udtM.decUKINS = gobjSYOHN.mudtSYOHN(0).mdecUKINS
 
-        udtM.decURKIN = CDec(strFields(17))
-        udtM.decURKINS = CDec(strFields(18))
+        udtM.decURKIN = CDec(strFields(Field_M.URKIN))
+        udtM.decURKINS = CDec(strFields(Field_M.URKINS))
 
         ' Example: cost 123.4 × quantity 3 = 370.2, rounded to 0 decimals with gintRound売上_原価.
         ' Price totals use gintRound売上_売価.
@@ -150,28 +150,28 @@ Module mod売上共通
         udtM.decUKEI = fncRound(udtM.decUKIN * udtM.decKOSU, 0, gintRound売上_売価)   '20160607更新
         udtM.decUKEIS = fncRound(udtM.decUKINS * udtM.decKOSU, 0, gintRound売上_売価)
 
-        udtM.decURKEN = CDec(strFields(19))
-        udtM.decURKES = CDec(strFields(20))
-        udtM.intNKUBN = CInt(strFields(21))
+        udtM.decURKEN = CDec(strFields(Field_M.URKEI))
+        udtM.decURKES = CDec(strFields(Field_M.URKEIS))
+        udtM.intNKUBN = CInt(strFields(Field_M.NKUBN))
 
         '値引計算方法に合わせて計算する 20170220A
         If gbln値引計算 = True Then
-            udtM.decNEBK = CDec(strFields(22))
+            udtM.decNEBK = CDec(strFields(Field_M.NEBK))
         Else
-            If CDec(strFields(22)) = 0 Then
+            If CDec(strFields(Field_M.NEBK)) = 0 Then
                 udtM.decNEBK = 0                                      '20170924依頼082着服。
             Else
                 udtM.decNEBK = udtM.decUKEI - udtM.decURKEN
             End If
         End If
 
-        udtM.decNEBKS = CDec(strFields(23))
-        udtM.decSKEIANBN = CDec(strFields(24))
-        udtM.decMIXANBN = CDec(strFields(25))
+        udtM.decNEBKS = CDec(strFields(Field_M.NEBKS))
+        udtM.decSKEIANBN = CDec(strFields(Field_M.SKEIANBN))
+        udtM.decMIXANBN = CDec(strFields(Field_M.MIXANBN))
         udtM.decTAXANBN = 0
-        udtM.intKYKSO = CDec(strFields(26))
-        udtM.intKYKSO1 = CInt(strFields(26))
-        udtM.intUTIME = CInt(strFields(27))
+        udtM.intKYKSO = CDec(strFields(Field_M.KYKSO))
+        udtM.intKYKSO1 = CInt(strFields(Field_M.KYKSO))
+        udtM.intUTIME = CInt(strFields(Field_M.UTIME))
         udtM.intZKOSIN = 0 '前回更新された
         '-------------------------------------------------
         '商品データからの設定
@@ -247,7 +247,7 @@ Module mod売上共通
         '-------------------------------------------------
         '売単価、売上額
         '-------------------------------------------------
-        If 0 < CLng(strFields(12)) AndAlso gblnUpdateFlagSyohn = True AndAlso udtM.decNEBKS = 0 Then
+        If 0 < CLng(strFields(Field_M.JAN)) AndAlso gblnUpdateFlagSyohn = True AndAlso udtM.decNEBKS = 0 Then
             If udtM.decNEBK = 0 AndAlso udtM.decSKEIANBN = 0 AndAlso udtM.decMIXANBN = 0 Then
                 Call UpdateSyohnUKIN(strFields)
             End If
@@ -257,9 +257,9 @@ Module mod売上共通
         '美建連項目纏 20170427
         '-------------------------------------------------
         If strFields.Length > 34 Then
-            udtM.intMENKUBN = CInt(strFields(34))
-            udtM.intMEN_KIN = CInt(strFields(35))
-            udtM.strMEN_STATE = fncTrimByteSize(Trim(strFields(36)), 3)
+            udtM.intMENKUBN = CInt(strFields(Field_M.MENKUBN))
+            udtM.intMEN_KIN = CInt(strFields(Field_M.MEN_KIN))
+            udtM.strMEN_STATE = fncTrimByteSize(Trim(strFields(Field_M.MEN_STATE)), 3)
             'マスター参照する
             udtM.intMEN_STATE_CD = Get国籍Code(udtM.strMEN_STATE)
         End If
@@ -539,23 +539,23 @@ Module mod売上共通
         ' GYO is zero-based, because it is taken before the add.
         udtT.intGYO = lstT.Count
 
-        udtT.lngTANTO = CLng(strFields(9))
-        udtT.intKYKSO = CInt(strFields(10))
-        udtT.intUTIME = CInt(strFields(11))
-        udtT.intDKUBN = CInt(strFields(12))
-        udtT.DecDATA1 = CDec(strFields(13))
-        udtT.DecDATA2 = CDec(strFields(14))
-        udtT.DecDATA3 = CDec(strFields(15))
-        udtT.DecDATA4 = CDec(strFields(16))
-        udtT.DecDATA5 = CDec(strFields(17))
-        udtT.DecDATA6 = CDec(strFields(18))
-        udtT.DecDATA7 = CDec(strFields(19))
-        udtT.DecDATA8 = CDec(strFields(20))
-        udtT.DecDATA9 = CDec(strFields(21))
-        udtT.DecDATA10 = CDec(strFields(22))
-        udtT.DecDATA11 = CDec(strFields(23))
-        udtT.DecDATA12 = CDec(strFields(24))
-        udtT.DecDATA13 = CDec(strFields(25))
+        udtT.lngTANTO = CLng(strFields(Field_G.TANTO))
+        udtT.intKYKSO = CInt(strFields(Field_G.KYKSO))
+        udtT.intUTIME = CInt(strFields(Field_G.UTIME))
+        udtT.intDKUBN = CInt(strFields(Field_G.DKUBN))
+        udtT.DecDATA1 = CDec(strFields(Field_G.DATA1))
+        udtT.DecDATA2 = CDec(strFields(Field_G.DATA2))
+        udtT.DecDATA3 = CDec(strFields(Field_G.DATA3))
+        udtT.DecDATA4 = CDec(strFields(Field_G.DATA4))
+        udtT.DecDATA5 = CDec(strFields(Field_G.DATA5))
+        udtT.DecDATA6 = CDec(strFields(Field_G.DATA6))
+        udtT.DecDATA7 = CDec(strFields(Field_G.DATA7))
+        udtT.DecDATA8 = CDec(strFields(Field_G.DATA8))
+        udtT.DecDATA9 = CDec(strFields(Field_G.DATA9))
+        udtT.DecDATA10 = CDec(strFields(Field_G.DATA10))
+        udtT.DecDATA11 = CDec(strFields(Field_G.DATA11))
+        udtT.DecDATA12 = CDec(strFields(Field_G.DATA12))
+        udtT.DecDATA13 = CDec(strFields(Field_G.DATA13))
 
         udtT.strMEMO1 = " "
         udtT.strMEMO2 = " "
@@ -566,12 +566,12 @@ Module mod売上共通
         If udtT.intDKUBN = 28 And udtT.DecDATA13 <> 1 Then
             With gobjKmf
                 .mudtKMF(0).mintKAISYA = gintNowKaisya
-                .mudtKMF(0).mlngCCD = CLng(strFields(5))
+                .mudtKMF(0).mlngCCD = CLng(strFields(Field_G.CCD))
                 blnFind = .fnc顧客_get2()
                 If blnFind = True Then
                     udtT.DecDATA5 = .mudtKMF(0).mintPOINT + udtT.DecDATA2 + udtT.DecDATA4
                 Else
-                    Write_Log("subSetGoukeiData", "■顧客ﾏｽﾀｰ取得失敗 CCD=" & strFields(5))
+                    Write_Log("subSetGoukeiData", "■顧客ﾏｽﾀｰ取得失敗 CCD=" & strFields(Field_G.CCD))
                 End If
             End With
         End If
@@ -581,11 +581,11 @@ Module mod売上共通
         ' Only the first total row sets the key; later rows of the same slip leave it unchanged.
         If lstT.Count = 1 Then
             With gobjURTZ
-                .mudtKey.intS_DATE = CInt(strFields(1))
-                .mudtKey.intTENPO = CInt(strFields(2))
-                .mudtKey.intREGNO = CInt(strFields(3))
-                .mudtKey.intKUBN = CInt(strFields(4))
-                .mudtKey.lngCCD = CLng(strFields(5))
+                .mudtKey.intS_DATE = CInt(strFields(Field_G.S_DATE))
+                .mudtKey.intTENPO = CInt(strFields(Field_G.TENPO))
+                .mudtKey.intREGNO = CInt(strFields(Field_G.REGNO))
+                .mudtKey.intKUBN = CInt(strFields(Field_G.KUBN))
+                .mudtKey.lngCCD = CLng(strFields(Field_G.CCD))
                 gobjKmf.mintKaisya = gintNowKaisya
                 'ｷｬｯｼｭカードCD=0の場合は即顧客NO
                 If 0 < .mudtKey.lngCCD Then
@@ -598,8 +598,8 @@ Module mod売上共通
                 Else
                     .mudtKey.lngKYAKU = .mudtKey.lngCCD
                 End If
-                .mudtKey.intDDATE = CInt(strFields(6))
-                .mudtKey.intDENP = CInt(strFields(7))
+                .mudtKey.intDDATE = CInt(strFields(Field_G.DDATE))
+                .mudtKey.intDENP = CInt(strFields(Field_G.DENP))
             End With
         End If
 
@@ -880,7 +880,7 @@ Module mod売上共通
         If gintSyohnTenpoLock = Byte_定数.gbyte有効 Then
             gobjSYOHN.mudtSYOHN(0).mintTENPO = 0
         Else
-            gobjSYOHN.mudtSYOHN(0).mintTENPO = strFields(2)
+            gobjSYOHN.mudtSYOHN(0).mintTENPO = strFields(Field_M.TENPO)
         End If
         ' 全店フラグのチェック
         If blnFlag = True Then
@@ -890,7 +890,7 @@ Module mod売上共通
             gobjBumon.mudtBUMON = New clsBUMON.mclsBUMON.Data(0) {}
             With gobjBumon
                 .mudtBUMON(0).mintKAISYA = gintNowKaisya
-                .mudtBUMON(0).mintCD = CInt(strFields(10))
+                .mudtBUMON(0).mintCD = CInt(strFields(Field_M.BUMON))
             End With
             If gobjBumon.fnc部門_get Then
                 strNM = gobjBumon.mudtBUMON(0).mstrNM
@@ -899,7 +899,7 @@ Module mod売上共通
                 SIRTAX = gobjBumon.mudtBUMON(0).mintSIRTAX
                 decGenkaRitu = gobjBumon.mudtBUMON(0).mdecGENKARITU
                 If decGenkaRitu = 0 Then
-                    decGenkaRitu = Get原価率(gobjBumon.mudtBUMON(0).mintCD, strFields(2))
+                    decGenkaRitu = Get原価率(gobjBumon.mudtBUMON(0).mintCD, strFields(Field_M.TENPO))
                 End If
                 intPBAISU = gobjBumon.mudtBUMON(0).mintPBAISU
             End If
@@ -907,19 +907,19 @@ Module mod売上共通
             ' 商品マスタの項目設定
             With gobjSYOHN
                 .mudtSYOHN(0).mintKAISYA = gintNowKaisya
-                .mudtSYOHN(0).mlngCD = strFields(12)
+                .mudtSYOHN(0).mlngCD = strFields(Field_M.JAN)
                 .mudtSYOHN(0).mlngSCD = .mudtSYOHN(0).mlngCD
                 .mudtSYOHN(0).mstrNM = strNM
                 .mudtSYOHN(0).mstrKANA = strKANA
-                .mudtSYOHN(0).mintBUMON = strFields(10)
+                .mudtSYOHN(0).mintBUMON = strFields(Field_M.BUMON)
                 .mudtSYOHN(0).mintMAKER = GetMakerFromJan(.mudtSYOHN(0).mlngCD)
                 .mudtSYOHN(0).mintURITAX = URITAX
                 .mudtSYOHN(0).mintSIRTAX = SIRTAX
                 .mudtSYOHN(0).mintPBAISU = intPBAISU 'PCﾊﾞｲｽ:20190116
-                .mudtSYOHN(0).mintMIX = strFields(13)
-                .mudtSYOHN(0).mlngTANTO = strFields(9)
-                .mudtSYOHN(0).mdecUKIN = CDec(strFields(17))
-                .mudtSYOHN(0).mdecUKINS = CDec(strFields(18))
+                .mudtSYOHN(0).mintMIX = strFields(Field_M.MIX)
+                .mudtSYOHN(0).mlngTANTO = strFields(Field_M.TANTO)
+                .mudtSYOHN(0).mdecUKIN = CDec(strFields(Field_M.URKIN))
+                .mudtSYOHN(0).mdecUKINS = CDec(strFields(Field_M.URKINS))
                 ' Example: price 1000 at ratio 35 gives cost 350, rounded to whole units.
                 .mudtSYOHN(0).mdecDKIN = .mudtSYOHN(0).mdecUKIN * decGenkaRitu / 100
                 .mudtSYOHN(0).mdecDKIN = fncRound(.mudtSYOHN(0).mdecDKIN, 0, gint端数処理) '20130708　小数第2位を四捨五入
@@ -935,7 +935,7 @@ Module mod売上共通
             .mintKaisya = gintNowKaisya
             .mintTenpo = .mudtSYOHN(0).mintTENPO
             .mlngCd = .mudtSYOHN(0).mlngCD
-            .mlngSyohnPR_TANTO = strFields(9)
+            .mlngSyohnPR_TANTO = strFields(Field_M.TANTO)
             ' Mode 3 drives the delete below, which removes any record under this key, such as one
             ' flagged deleted. The insert then runs in mode 1.
             .mintSyohnPR_Mode = 3
@@ -1106,21 +1106,21 @@ Module mod売上共通
 
         With gobjSYOHN
             .mudtSYOHN(0).mintKAISYA = gintNowKaisya
-            .mudtSYOHN(0).mintTENPO = If(gintSyohnTenpoLock = Byte_定数.gbyte有効, 0, CInt(strFields(2)))
-            .mudtSYOHN(0).mlngCD = strFields(12)
+            .mudtSYOHN(0).mintTENPO = If(gintSyohnTenpoLock = Byte_定数.gbyte有効, 0, CInt(strFields(Field_M.TENPO)))
+            .mudtSYOHN(0).mlngCD = strFields(Field_M.JAN)
             .mudtSYOHN(0).mintTNMTNO = gintIni端末
             .mudtSYOHN(0).mstrPGMID = gstrPGMID
-            .mudtSYOHN(0).mdecUKINS = CDec(strFields(18))
-            .mudtSYOHN(0).mdecUKIN = CDec(strFields(17))
+            .mudtSYOHN(0).mdecUKINS = CDec(strFields(Field_M.URKINS))
+            .mudtSYOHN(0).mdecUKIN = CDec(strFields(Field_M.URKIN))
         End With
 
-        gobjSYOHN.mlngSyohnPR_TANTO = CLng(strFields(9))
+        gobjSYOHN.mlngSyohnPR_TANTO = CLng(strFields(Field_M.TANTO))
         gobjSYOHN.mintSyohnPR_Mode = 2  '13 ->  2 へ変更 20130207
         UpdateSyohnUKIN = gobjSYOHN.fnc商品_変更()
 
         ' Failure is logged with the product code and returned to the caller.
         If UpdateSyohnUKIN = False Then
-            Write_Log("UpdateSyohnUKIN", "■SYOHN UPDATE Failure CD=" & strFields(12))
+            Write_Log("UpdateSyohnUKIN", "■SYOHN UPDATE Failure CD=" & strFields(Field_M.JAN))
         End If
 
     End Function

@@ -20,26 +20,26 @@ Module mod廃棄
         Dim intErrCod As Integer = 0
         Dim decGENKA, deckingaku As Decimal
 
-        decGENKA = CDec(strRowData(11))     ' 11:原価
-        deckingaku = CDec(strRowData(12))   ' 12:売価
+        decGENKA = CDec(strRowData(HtFldNum.原価))     ' 11:原価
+        deckingaku = CDec(strRowData(HtFldNum.売価))   ' 12:売価
         ' The key is overwritten on every row, so the slip is keyed by the last row added before
         ' the insert.
         mudtKey.intKAISYA = gintIni会社
         mudtKey.intS_DATE = gintPC処理日
-        mudtKey.intTENPO = CInt(strRowData(1))
-        mudtKey.intATEN = CInt(strRowData(1))
+        mudtKey.intTENPO = CInt(strRowData(HtFldNum.店番))
+        mudtKey.intATEN = CInt(strRowData(HtFldNum.店番))
         mudtKey.intKUBN = intKubun
         ' The "20" prefix turns the two-digit year in column 6 into an eight-digit date.
-        mudtKey.intDDATE = CInt("20" & strRowData(6))   ' 6:納品日
+        mudtKey.intDDATE = CInt("20" & strRowData(HtFldNum.日付))   ' 6:納品日
         mudtKey.intDENP = 0
-        gobjIDOTZ.mlngTANTO = CLng(strRowData(8))
+        gobjIDOTZ.mlngTANTO = CLng(strRowData(HtFldNum.担当))
         ' Line numbers follow the lines actually added, so zero-quantity rows take no number.
         ' Components share their parent's intLine and intGYO.
         udtM.intLine = mlstM.Count + 1
         udtM.intMKUBN = udtSYOHN.mintSETKUB   ' ｾｯﾄ区分を個別商品のまま設定。(本当は親商品区分を設定)
         udtM.intGYO = int行番号
         udtM.intBGYO = 0
-        udtM.lngTANTO = CLng(strRowData(8))
+        udtM.lngTANTO = CLng(strRowData(HtFldNum.担当))
         udtM.intSIIRE = udtSYOHN.mintSIIRE
         udtM.intMAKER = udtSYOHN.mintMAKER
         udtM.intBUMON = udtSYOHN.mintBUMON
@@ -47,7 +47,7 @@ Module mod廃棄
         udtM.lngJAN = udtSYOHN.mlngCD
         udtM.intITAK = udtSYOHN.mintITAK
         udtM.intTAXKUBN = udtSYOHN.mintSIRTAX
-        udtM.decKOSU = CDec(strRowData(5))              ' 5:確定数
+        udtM.decKOSU = CDec(strRowData(HtFldNum.数量))              ' 5:確定数
 
         udtM.decDKIN = udtSYOHN.mdecDKIN
         udtM.decDKINS = udtSYOHN.mdecDKINS

@@ -36,19 +36,19 @@ Friend Module mod棚卸
         Dim int行 As Integer = 1
         Dim ret As Integer = 0
         Dim cnt As Integer = 0
-        Dim decSINKA As Decimal = CDec(strRowData(11))
-        Dim decSHNK As Decimal = CDec(strRowData(12))
+        Dim decSINKA As Decimal = CDec(strRowData(HtFldNum.原価))
+        Dim decSHNK As Decimal = CDec(strRowData(HtFldNum.売価))
 
         With mudtKey
             .intKAISYA = gintIni会社
-            .intTENPO = CInt(strRowData(1))
-            .intHTNO = CInt(strRowData(2))
+            .intTENPO = CInt(strRowData(HtFldNum.店番))
+            .intHTNO = CInt(strRowData(HtFldNum.号機))
             .intDENP = 0
             .intKUBN = int行
         End With
 
         ' Overwritten on every call, so the last record's requester code is used for the slip.
-        gobjTNATZ.mlngTANTO = CLng(strRowData(8))
+        gobjTNATZ.mlngTANTO = CLng(strRowData(HtFldNum.担当))
 
         With udtM
             ' The index is 1-based to match the copy at index 1 in the insert. Zero-quantity lines
@@ -60,20 +60,20 @@ Friend Module mod棚卸
             .intSDATE = gintPC処理日        '作成日付
             ' Six digits are taken as HHmmss, and four digits are padded, so "0930" becomes 93000.
             ' Any other length leaves intSTIME at 0.
-            If strRowData(7).Length = 6 Then    '作成時刻
-                .intSTIME = CInt(strRowData(7))
-            ElseIf strRowData(7).Length = 4 Then
-                .intSTIME = CInt(strRowData(7) & "00")
+            If strRowData(HtFldNum.時刻).Length = 6 Then    '作成時刻
+                .intSTIME = CInt(strRowData(HtFldNum.時刻))
+            ElseIf strRowData(HtFldNum.時刻).Length = 4 Then
+                .intSTIME = CInt(strRowData(HtFldNum.時刻) & "00")
             End If
-            .intTANA = CInt(strRowData(3))  '棚卸番号
-            .lngTANTO = CLng(strRowData(8)) '依頼者コード
+            .intTANA = CInt(strRowData(HtFldNum.汎用))  '棚卸番号
+            .lngTANTO = CLng(strRowData(HtFldNum.担当)) '依頼者コード
             .intSIIRE = udtSYOHN.mintSIIRE  '仕入先名
             .intMAKER = udtSYOHN.mintMAKER  'かな名（メーカー名？）
             .intBUMON = udtSYOHN.mintBUMON  '部門
             .lngJAN = udtSYOHN.mlngCD       'JAN.CD
             .intITAK = udtSYOHN.mintITAK    '委託区分
             .intTAXKUBN = udtSYOHN.mintSIRTAX
-            .decKOSU = CDec(strRowData(5))  '棚入数（数量）（更新後）
+            .decKOSU = CDec(strRowData(HtFldNum.数量))  '棚入数（数量）（更新後）
             .decDKIN = udtSYOHN.mdecDKIN    '原単価（仕入）税抜
             .decDKINS = udtSYOHN.mdecDKINS  '原単価（仕入）税込
             .decUKIN = udtSYOHN.mdecUKIN    '上代（売上）単価

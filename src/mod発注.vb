@@ -22,19 +22,19 @@ Friend Module mod発注
         Dim blnRet As Boolean
         Dim int納品日 As Integer = 0
         ' Field 3 is read here with CLng before the IsNumeric check below.
-        Dim l発注番号 As Long = CLng(strRowData(3))
+        Dim l発注番号 As Long = CLng(strRowData(HtFldNum.汎用))
         Dim int仕入先 As Integer = udtSYOHN.mintSIIRE
         Dim int課税区分 As Integer = udtSYOHN.mintSIRTAX
         Dim int取消YN As Integer = 0
         Dim intRet As Integer = -1
 
         Dim int税転嫁区分 As Integer = 0
-        Dim decSINKA As Decimal = CDec(strRowData(11))
-        Dim decSHNK As Decimal = CDec(strRowData(12))
+        Dim decSINKA As Decimal = CDec(strRowData(HtFldNum.原価))
+        Dim decSHNK As Decimal = CDec(strRowData(HtFldNum.売価))
 
         '確認票に発注先が入っている場合
-        If 86 <= gintDataKeta AndAlso 0 < Val(strRowData(9)) Then
-            int仕入先 = CInt(strRowData(9))
+        If 86 <= gintDataKeta AndAlso 0 < Val(strRowData(HtFldNum.仕入)) Then
+            int仕入先 = CInt(strRowData(HtFldNum.仕入))
         End If
 
         gobjSIIRE.mudtSIIRE = New clsSIIRE.mclsSIIRE.Data(0) {}
@@ -53,10 +53,10 @@ Friend Module mod発注
         End If
 
         '納品日の決定（発注番号の後ろ８桁）
-        If IsNumeric(strRowData(3)) = True Then
+        If IsNumeric(strRowData(HtFldNum.汎用)) = True Then
             ' The order number plus 20000000 gives a yyyyMMdd date, for example 250415 becomes
             ' 20250415.
-            int納品日 = CInt(strRowData(3)) + 20000000
+            int納品日 = CInt(strRowData(HtFldNum.汎用)) + 20000000
         Else
             '発注番号数値変換不可の場合
             If blnRet = True Then
@@ -66,7 +66,7 @@ Friend Module mod発注
 
         gobjSYOHN_H.mudtSYOHN_H = New clsSYOHN_H.mclsSYOHN_H.Data(0) {}
         gobjSYOHN_H.mudtSYOHN_H(0).mintKAISYA = gintIni会社
-        gobjSYOHN_H.mudtSYOHN_H(0).mintTENPO = CInt(strRowData(1))
+        gobjSYOHN_H.mudtSYOHN_H(0).mintTENPO = CInt(strRowData(HtFldNum.店番))
         gobjSYOHN_H.mudtSYOHN_H(0).mlngCD = udtSYOHN.mlngCD
         blnRet = gobjSYOHN_H.fnc発注商品_get()
         If blnRet = True And gobjSYOHN_H.mudtSYOHN_H(0).mintHATDATE = 1 Then
@@ -95,18 +95,18 @@ Friend Module mod発注
 
             With .mudtM(1)
                 .intKAISYA = gintIni会社
-                .intTENPO = CInt(strRowData(1)) ' 店舗
+                .intTENPO = CInt(strRowData(HtFldNum.店番)) ' 店舗
                 .intSDATE = gintPC処理日        ' 作成日付
                 .intNDATE = int納品日           ' 納品日
                 ' A six-digit yyMMdd value such as "250415" becomes 20250415.
-                .intHDATE = CInt("20" & strRowData(6)) ' 発注年月日（予定）
-                .lngJAN = CLng(strRowData(4)) 'JAN(検索キー)
+                .intHDATE = CInt("20" & strRowData(HtFldNum.日付)) ' 発注年月日（予定）
+                .lngJAN = CLng(strRowData(HtFldNum.商品)) 'JAN(検索キー)
                 .strJANNM = udtSYOHN.mstrNM     ' 品名漢字（JAN.より）
                 .intBUNRI = gobjBumon.mudtBUMON(0).mintGRUP
                 .intBUMON = udtSYOHN.mintBUMON ' 部門
                 .intSIIRE = int仕入先           ' 仕入先 
                 .strSIIRENM = gobjSIIRE.mudtSIIRE(0).mstrNM ' 仕入先名
-                .lngTANTO = CLng(strRowData(8)) ' 依頼者コード
+                .lngTANTO = CLng(strRowData(HtFldNum.担当)) ' 依頼者コード
                 .intKUBN = 0
                 .intHAHOU = gobjSIIRE.mudtSIIRE(0).mintHAHOU '発注方法
                 .intIKUBN = udtSYOHN.mintITAK
@@ -140,16 +140,16 @@ Friend Module mod発注
                 ' inclusive values are used.
                 .decUKINS = udtSYOHN.mdecUKINS  '売上後原単価
                 .decDKINS = udtSYOHN.mdecDKINS            '仕入後原単価
-                .decKOSU = CDec(strRowData(5)) '棚入数（数量）
+                .decKOSU = CDec(strRowData(HtFldNum.数量)) '棚入数（数量）
                 .intKOSI = 0 '込数：単品
                 .strMEMO1 = " " : .strMEMO2 = " "
-                .intHTNO = CInt(strRowData(2)) ' 発注伝票番号
+                .intHTNO = CInt(strRowData(HtFldNum.号機)) ' 発注伝票番号
                 .intTNMTNO = gintIni端末
                 .strPGMID = gstrPGMID
             End With
             .mintM_udt_Max = 1
             .mintKaisya = gintIni会社
-            .mlngTANTO = CLng(strRowData(8)) ' 依頼者コード
+            .mlngTANTO = CLng(strRowData(HtFldNum.担当)) ' 依頼者コード
             .mintTNMTNO = gintIni端末
             .mstrPGMID = gstrPGMID
         End With

@@ -69,16 +69,16 @@ Module mod移動
         Dim intNDATE As Integer = 0
         Dim intZKOSIN As Integer = 0
         Dim intErrFlagKubun As Integer = 0
-        Dim decDKIN As Decimal = CDec(strRowData(11)) 'R:原単価
-        Dim decUKIN As Decimal = CDec(strRowData(12)) 'S:売単価
+        Dim decDKIN As Decimal = CDec(strRowData(HtFldNum.原価)) 'R:原単価
+        Dim decUKIN As Decimal = CDec(strRowData(HtFldNum.売価)) 'S:売単価
         ' Column 3 holds two four-digit store codes, the source store first and the destination
         ' store second. For example, "01230456" gives 123 and 456. A value shorter than eight
         ' characters throws here.
-        Dim intTENPO As Integer = CInt(strRowData(3).Substring(0, 4))
-        Dim intATEN As Integer = CInt(strRowData(3).Substring(4, 4))
+        Dim intTENPO As Integer = CInt(strRowData(HtFldNum.汎用).Substring(0, 4))
+        Dim intATEN As Integer = CInt(strRowData(HtFldNum.汎用).Substring(4, 4))
 
         Dim intKUBUN As Integer
-        If strRowData(0) = "40" Then
+        If strRowData(HtFldNum.区分) = "40" Then
             intKUBUN = 1
         Else
             intKUBUN = 1
@@ -94,9 +94,9 @@ Module mod移動
         mudtKey.intKUBN = intKUBUN       '処理区分
         ' The six-digit ship date gains the century prefix "20" so it becomes an eight-digit
         ' number.
-        mudtKey.intDDATE = CInt("20" & strRowData(6))     '出庫日
+        mudtKey.intDDATE = CInt("20" & strRowData(HtFldNum.日付))     '出庫日
         mudtKey.intDENP = 0             '伝票NO
-        gobjIDOTZ.mlngTANTO = CLng(strRowData(8))
+        gobjIDOTZ.mlngTANTO = CLng(strRowData(HtFldNum.担当))
 
         '<<<データＲｏｗ作成>>>
         udtM.intLine = mlstM.Count + 1       'LineNO                   999
@@ -104,7 +104,7 @@ Module mod移動
         udtM.intMKUBN = udtSYOHN.mintSETKUB
         udtM.intGYO = int行番号                  '行NO（末端の入力順   999
         udtM.intBGYO = 0                     '得意先行No               999
-        udtM.lngTANTO = CLng(strRowData(8))
+        udtM.lngTANTO = CLng(strRowData(HtFldNum.担当))
         udtM.intSIIRE = udtSYOHN.mintSIIRE                '指定仕入先       999
         udtM.intMAKER = udtSYOHN.mintMAKER               'メーカーコード      999
         udtM.intBUMON = udtSYOHN.mintBUMON                         '部門               999
@@ -112,7 +112,7 @@ Module mod移動
         udtM.lngJAN = udtSYOHN.mlngCD               'ＪＡＮコード OR 品番
         udtM.intITAK = udtSYOHN.mintITAK      '委託区分  0：現単，1：委託      9
         udtM.intTAXKUBN = udtSYOHN.mintSIRTAX                 '消費税区分       9
-        udtM.decKOSU = CDec(strRowData(5))                  '個数             999999
+        udtM.decKOSU = CDec(strRowData(HtFldNum.数量))                  '個数             999999
         udtM.decDKIN = udtSYOHN.mdecDKIN                    '卸売単価         999999999
         udtM.decDKINS = udtSYOHN.mdecDKINS                  '卸売単価（税込）   999999999
         udtM.decUKIN = udtSYOHN.mdecUKIN                    '売上単価         999999999

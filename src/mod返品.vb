@@ -32,19 +32,19 @@ Module mod返品
         Dim blnResult As Boolean
 
         '単価情報を取得
-        munClaimKingaku = CDec(strRowData(11))
-        munUketoriKingaku = CDec(strRowData(12))
+        munClaimKingaku = CDec(strRowData(HtFldNum.原価))
+        munUketoriKingaku = CDec(strRowData(HtFldNum.売価))
 
         ' Record type "53" uses slip class 12. All other types use 2.
-        If strRowData(0) = "53" Then
+        If strRowData(HtFldNum.区分) = "53" Then
             mintSiiireKbn = 12
         End If
 
         '帳合先コードの設定
-        mintCyouai = CInt(strRowData(10))
+        mintCyouai = CInt(strRowData(HtFldNum.帳合))
 
         '仕入先コードの設定
-        mintSiireSu = CInt(strRowData(9))
+        mintSiireSu = CInt(strRowData(HtFldNum.仕入))
 
         '帳合先の存在チェック
         If mintSiireSu <> mintCyouai Then
@@ -122,16 +122,16 @@ Module mod返品
 
         '-----　キー情報の設定　-----
         mudtKey.intS_DATE = gintPC処理日
-        mudtKey.intTENPO = strRowData(1)
+        mudtKey.intTENPO = strRowData(HtFldNum.店番)
         mudtKey.intKUBN = mintSiiireKbn
         mudtKey.intSIIRE = mintSiireSu
         ' A six-digit date field is prefixed with "20" to give an eight-digit year-first value.
-        mudtKey.intDDATE = CInt("20" & strRowData(6))
-        mudtKey.intDENP = strRowData(3)
+        mudtKey.intDDATE = CInt("20" & strRowData(HtFldNum.日付))
+        mudtKey.intDENP = strRowData(HtFldNum.汎用)
         mudtKey.intCYOUAI = mintCyouai
 
         '-----　明細情報の設定　-----
-        gobjSITZ.mlngTANTO = CLng(strRowData(8))
+        gobjSITZ.mlngTANTO = CLng(strRowData(HtFldNum.担当))
 
         udtM.intLine = mlstM.Count + 1
         udtM.intMKUBN = udtSYOHN.mintSETKUB
@@ -145,7 +145,7 @@ Module mod返品
         udtM.intITAK = udtSYOHN.mintITAK
         udtM.intTAXKUBN = udtSYOHN.mintSIRTAX
 
-        udtM.decKOSU = CDec(strRowData(5))
+        udtM.decKOSU = CDec(strRowData(HtFldNum.数量))
         udtM.decDKIN = udtSYOHN.mdecDKIN
         udtM.decDKINS = udtSYOHN.mdecDKINS
         udtM.decUKIN = udtSYOHN.mdecUKIN

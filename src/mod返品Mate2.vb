@@ -51,18 +51,18 @@ Module mod返品Mate2
 
         ' Option Strict is Off, so the text converts to Decimal implicitly. Non-numeric text
         ' throws instead of becoming 0.
-        decFukaDKEI = strRowData(11)
-        decFukaUKEI = strRowData(12)
+        decFukaDKEI = strRowData(HtFldNum.原価)
+        decFukaUKEI = strRowData(HtFldNum.売価)
 
 
         ' Type "53" rows create slip kind 12; all other rows use 2.
-        If strRowData(0) = "53" Then
+        If strRowData(HtFldNum.区分) = "53" Then
             intDENKUBN = 12
         End If
         '仕入先コード(前)
-        intSIIRECD前 = strRowData(10)
+        intSIIRECD前 = strRowData(HtFldNum.帳合)
         '仕入先コード
-        intSIIRECD = strRowData(9)
+        intSIIRECD = strRowData(HtFldNum.仕入)
         '仕入先ＣＤ不一致チェック
         If intSIIRECD <> intSIIRECD前 Then
             ' A code that changed while the previous code is 0 is an error. If errors are allowed,
@@ -126,13 +126,13 @@ Module mod返品Mate2
 
         '伝票情報のセット
         mudtKey.intS_DATE = gintPC処理日
-        mudtKey.intTENPO = strRowData(1)
+        mudtKey.intTENPO = strRowData(HtFldNum.店番)
         mudtKey.intKUBN = intDENKUBN
         mudtKey.intSIIRE = intSIIRECD
         ' A six-digit year-month-day value becomes eight digits by prefixing "20".
-        mudtKey.intDDATE = "20" & strRowData(6)
-        mudtKey.intDENP = strRowData(3)
-        gobjSITZ.mlngTANTO = strRowData(8)
+        mudtKey.intDDATE = "20" & strRowData(HtFldNum.日付)
+        mudtKey.intDENP = strRowData(HtFldNum.汎用)
+        gobjSITZ.mlngTANTO = strRowData(HtFldNum.担当)
 
         ' Line numbers are 1-based and follow the lines stored so far. A zero-quantity row is not
         ' stored, so the next row reuses its number.
@@ -148,7 +148,7 @@ Module mod返品Mate2
         udtM.intHAHOU = gobjSIIRE.mudtSIIRE(0).mintHAHOU
         udtM.intITAK = udtSYOHN.mintITAK
         udtM.intTAXKUBN = udtSYOHN.mintSIRTAX               'Byte_TAXKUBN = 1 明細折返し
-        udtM.decKOSU = strRowData(5)
+        udtM.decKOSU = strRowData(HtFldNum.数量)
 
         '消費税区分
         Select Case udtM.intTAXKUBN
