@@ -373,13 +373,12 @@ Partial Public Class frmMT0103B
 
     Private Sub subCheckSize_Move(ByVal strFileName As String, ByVal strBackFile As String, ByVal lngMaxKbyte As Long)
 
-        Dim lngKbyte As Long
+        Dim lngByte As Long
 
         If My.Computer.FileSystem.FileExists(strFileName) Then
 
-            ' This value is in bytes, despite the variable name.
-            lngKbyte = My.Computer.FileSystem.GetFileInfo(strFileName).Length
-            If lngKbyte > lngMaxKbyte * 1024 Then
+            lngByte = My.Computer.FileSystem.GetFileInfo(strFileName).Length
+            If lngByte > lngMaxKbyte * 1024 Then
 
                 ' The backup is overwritten each time, so only one earlier log is kept.
                 My.Computer.FileSystem.CopyFile(strFileName, strBackFile, True)

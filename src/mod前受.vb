@@ -17,7 +17,7 @@ Module mod前受
         Dim blnFound As Boolean
         Dim lngJan As Long
         Dim udtM As New clsTRTZ.ClsTRTZ.Data_M
-        Dim decGenka As Decimal
+        Dim decGenkaRitu As Decimal
 
         lngJan = CLng(strFields(Field_M.JAN))
         ' This resets the department array to one element, so the lookup below starts from a fresh
@@ -31,11 +31,11 @@ Module mod前受
             gobjBumon.mudtBUMON(0).mintKAISYA = gintNowKaisya
             gobjBumon.mudtBUMON(0).mintCD = CInt(strFields(Field_M.BUMON))
             blnFound = gobjBumon.fnc部門_get()
-            decGenka = gobjBumon.mudtBUMON(0).mdecGENKARITU
+            decGenkaRitu = gobjBumon.mudtBUMON(0).mdecGENKARITU
             ' The fallback ratio lookup runs only when the department was found but has a zero
             ' ratio.
-            If (decGenka = 0) And (blnFound = True) Then
-                decGenka = Get原価率(gobjBumon.mudtBUMON(0).mintCD, strFields(Field_M.TENPO))
+            If (decGenkaRitu = 0) And (blnFound = True) Then
+                decGenkaRitu = Get原価率(gobjBumon.mudtBUMON(0).mintCD, strFields(Field_M.TENPO))
             End If
 
             '---Set data
@@ -46,7 +46,7 @@ Module mod前受
                 .mudtSYOHN(0).mintITAK = gobjBumon.mudtBUMON(0).mintIKUBN
                 ' Cost is the sale price times ratio / 100, rounded to a whole amount. A price of
                 ' 1000 at ratio 60 gives 600.
-                .mudtSYOHN(0).mdecDKIN = CDec(strFields(Field_M.URKIN)) * decGenka / 100
+                .mudtSYOHN(0).mdecDKIN = CDec(strFields(Field_M.URKIN)) * decGenkaRitu / 100
                 .mudtSYOHN(0).mdecDKIN = fncRound(.mudtSYOHN(0).mdecDKIN, 0, gint端数処理)
                 .mudtSYOHN(0).mdecDKINS = fncGet税込額(.mudtSYOHN(0).mdecDKIN, gint端数処理, .mudtSYOHN(0).mintBUMON)
                 .mudtSYOHN(0).mdecUKIN = CDec(strFields(Field_M.URKIN))

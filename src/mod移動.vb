@@ -275,12 +275,12 @@ Module mod移動
             End If
         End With
         ' The count is returned as is when it is zero or negative, so no components are added.
-        Dim lngCount As Integer = gobjSETMF.fncGetAll()
-        If lngCount <= 0 Then
-            Return lngCount
+        Dim intCount As Integer = gobjSETMF.fncGetAll()
+        If intCount <= 0 Then
+            Return intCount
         End If
-        ' Set master entries are indexed from 1 to lngCount.
-        For i = 1 To lngCount
+        ' Set master entries are indexed from 1 to intCount.
+        For i = 1 To intCount
 
 
             gobjSYOHN.sub商品_Clear_All()
@@ -394,7 +394,7 @@ Module mod移動
                 End If
             End With
         Next
-        Return lngCount
+        Return intCount
 
     End Function
 #Region "◆移動データInsert処理"
